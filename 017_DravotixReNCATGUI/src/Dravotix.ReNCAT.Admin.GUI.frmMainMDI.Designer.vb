@@ -1,0 +1,59 @@
+Partial Class frmMainMDI
+    Inherits System.Windows.Forms.Form
+
+    Private WithEvents tsmView As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditDuplicateRow As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsWindowsCloseAll As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsFileProperties As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsToolsLogFootPrint As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsToolSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Private WithEvents tsToolsImportCDM As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents ToolStripSeparator17 As System.Windows.Forms.ToolStripSeparator
+    Private WithEvents tsbSpeparator10 As System.Windows.Forms.ToolStripSeparator
+    Private WithEvents tsbSpeparator11 As System.Windows.Forms.ToolStripSeparator
+    Private WithEvents tsbSpeparator1 As System.Windows.Forms.ToolStripSeparator
+    Private WithEvents tsEditAddMultipleRows As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsToolbar As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsStatusBar As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents ToolStripSeparator21 As ToolStripSeparator
+    Private WithEvents tsViewErrors As ToolStripMenuItem
+    Private WithEvents tsViewChangeHistory As ToolStripMenuItem
+    Private WithEvents ToolStripSeparator22 As ToolStripSeparator
+    Private WithEvents tsToolTrackChanges As ToolStripMenuItem
+    Private WithEvents tsToolsShowChanges As ToolStripMenuItem
+    Private WithEvents tsToolsExportHistory As ToolStripMenuItem
+    Private WithEvents tsToolsClearHistory As ToolStripMenuItem
+    Private WithEvents ToolStripSeparator23 As ToolStripSeparator
+    Private WithEvents tsViewDiagnosticResults As ToolStripMenuItem
+    Private WithEvents ExecutionMenuSeparator As ToolStripSeparator
+    Private WithEvents tsbSpeparator8 As ToolStripSeparator
+    Private WithEvents tsHelpUserGuide As ToolStripMenuItem
+    Private WithEvents ToolStripSeparator6 As ToolStripSeparator
+    Private WithEvents tsFileExport As ToolStripMenuItem
+    Private WithEvents tsmHelp As ToolStripMenuItem
+    Private WithEvents tsbVersion As ToolStripLabel
+    Private WithEvents tscViewFlattenedGrid As ToolStripMenuItem
+    Private WithEvents sbProgress As ToolStripProgressBar
+    Private WithEvents sbMain As ToolStripStatusLabel
+    Private WithEvents sbFile As ToolStripStatusLabel
+    Private WithEvents sbRows As ToolStripStatusLabel
+    Private WithEvents sbTime As ToolStripStatusLabel
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Private WithEvents tsFileNew As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsFileOpen As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsFileSave As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsFilePrint As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsFilePrintPreview As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditUndo As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditRedo As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditCut As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditCopy As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsWindowsTileHorizontally As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsWindowsTileVertically As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsWindowsCascade As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditPaste As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditAddRow As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsEditDeleteRow As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents tsWindowsNext As System.Windows.Forms.ToolStripMenuItem
+
+End Class

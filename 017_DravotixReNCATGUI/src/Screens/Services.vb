@@ -1,0 +1,16 @@
+Imports Dravotix.ReNCAT.GUI.DBEntityUI
+
+Namespace Screens
+Friend Module Services
+
+    ''' <summary>
+    ''' Unlike the other screens, the final column setting and form title stay at their defaults.
+    ''' </summary>
+    Public Function CreateForm(dataSet As DBEngine.DBDataSet) As UIForm
+        Dim view As New TableEntityView(dataSet.Tables("iFacilityServices"))
+        Dim form As New Screens.frmSingleEntityGrid(view)
+        Return form
+    End Function
+
+End Module
+End Namespace

@@ -1,0 +1,17 @@
+Module Util
+
+	Public Function FormatTimeSpan(ByVal span As TimeSpan) As String
+		' Hours appear only when nonzero: 1h 5m 9s gives "1:05:09", and 5m 9s gives "05:09".
+		If span.Hours > 0 Then
+			Return span.ToString("h\:mm\:ss")
+		Else
+			Return span.ToString("mm\:ss")
+		End If
+	End Function
+
+	Public Sub CenterControl(toCenter As Control, relativeTo As Control)
+		toCenter.Left = CInt(relativeTo.Left + (relativeTo.Width - toCenter.Width) / 2)
+		toCenter.Top = CInt(relativeTo.Top + (relativeTo.Height - toCenter.Height) / 2)
+	End Sub
+
+End Module
