@@ -27,7 +27,7 @@ Public Class DecisionExpression
   ''' <summary>
   ''' Widening lets a LinearExpression be used wherever a DecisionExpression is expected.
   ''' </summary>
-  Public Shared Widening Operator CType(ByVal expr As LinearExpression) As DecisionExpression
+  Public Shared Overloads Widening Operator CType(ByVal expr As LinearExpression) As DecisionExpression
     Return New DecisionExpression(expr)
   End Operator
 

@@ -111,13 +111,13 @@ Public Class LinearExpression
 
     '----------------------------------------------------------------------------------------------------------
     Public Shared Operator <=(ByVal lhs As LinearExpression, ByVal rhs As LinearExpression) As ConstraintExpression
-        Return New ConstraintExpression(lhs, ComparisonSense.LessThanOrEqual, rhs)
+        Return New ConstraintExpression(lhs, ComparisonSense.LessEqual, rhs)
     End Operator
     Public Shared Operator >=(ByVal lhs As LinearExpression, ByVal rhs As LinearExpression) As ConstraintExpression
-        Return New ConstraintExpression(lhs, ComparisonSense.GreaterThanOrEqual, rhs)
+        Return New ConstraintExpression(lhs, ComparisonSense.GreaterEqual, rhs)
     End Operator
     Public Shared Operator =(ByVal lhs As LinearExpression, ByVal rhs As LinearExpression) As ConstraintExpression
-        Return New ConstraintExpression(lhs, ComparisonSense.EqualTo, rhs)
+        Return New ConstraintExpression(lhs, ComparisonSense.Equal, rhs)
     End Operator
     Public Shared Operator <>(ByVal lhs As LinearExpression, ByVal rhs As LinearExpression) As ConstraintExpression
         ' Visual Basic requires <> alongside =. This overload exists only to throw.
@@ -129,17 +129,17 @@ Public Class LinearExpression
         ' LinearExpressions.
         Dim n As New LinearExpression()
         n.AddNumericTerm(num)
-        Return New ConstraintExpression(expr, ComparisonSense.LessThanOrEqual, n)
+        Return New ConstraintExpression(expr, ComparisonSense.LessEqual, n)
     End Operator
     Public Shared Operator >=(ByVal expr As LinearExpression, ByVal num As Double) As ConstraintExpression
         Dim n As New LinearExpression()
         n.AddNumericTerm(num)
-        Return New ConstraintExpression(expr, ComparisonSense.GreaterThanOrEqual, n)
+        Return New ConstraintExpression(expr, ComparisonSense.GreaterEqual, n)
     End Operator
     Public Shared Operator =(ByVal expr As LinearExpression, ByVal num As Double) As ConstraintExpression
         Dim n As New LinearExpression()
         n.AddNumericTerm(num)
-        Return New ConstraintExpression(expr, ComparisonSense.EqualTo, n)
+        Return New ConstraintExpression(expr, ComparisonSense.Equal, n)
     End Operator
     Public Shared Operator <>(ByVal expr As LinearExpression, ByVal num As Double) As ConstraintExpression
         Throw New InvalidOperationException("Not Equal is not a valid constraint definition operator")
@@ -148,17 +148,17 @@ Public Class LinearExpression
     Public Shared Operator <=(ByVal num As Double, ByVal expr As LinearExpression) As ConstraintExpression
         Dim n As New LinearExpression()
         n.AddNumericTerm(num)
-        Return New ConstraintExpression(n, ComparisonSense.LessThanOrEqual, expr)
+        Return New ConstraintExpression(n, ComparisonSense.LessEqual, expr)
     End Operator
     Public Shared Operator >=(ByVal num As Double, ByVal expr As LinearExpression) As ConstraintExpression
         Dim n As New LinearExpression()
         n.AddNumericTerm(num)
-        Return New ConstraintExpression(n, ComparisonSense.GreaterThanOrEqual, expr)
+        Return New ConstraintExpression(n, ComparisonSense.GreaterEqual, expr)
     End Operator
     Public Shared Operator =(ByVal num As Double, ByVal expr As LinearExpression) As ConstraintExpression
         Dim n As New LinearExpression()
         n.AddNumericTerm(num)
-        Return New ConstraintExpression(n, ComparisonSense.EqualTo, expr)
+        Return New ConstraintExpression(n, ComparisonSense.Equal, expr)
     End Operator
     Public Shared Operator <>(ByVal num As Double, ByVal expr As LinearExpression) As ConstraintExpression
         Throw New InvalidOperationException("Not Equal is not a valid constraint definition operator")

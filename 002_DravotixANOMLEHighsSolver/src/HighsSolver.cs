@@ -89,9 +89,9 @@ namespace Dravotix.ANOMLE.HighsSolver
         {
             // Every row is stored as "left minus right >= constant" (or "= constant"), so a <=
             // constraint swaps its sides first. For example, y + 5 <= 2x + 3 becomes 2x - y >= 2.
-            if (sense == ComparisonSense.LessThanOrEqual)
+            if (sense == ComparisonSense.LessEqual)
             {
-                sense = ComparisonSense.GreaterThanOrEqual;
+                sense = ComparisonSense.GreaterEqual;
                 ILinearExpression tmp = left;
                 left = right;
                 right = tmp;

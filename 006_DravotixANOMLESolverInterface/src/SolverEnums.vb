@@ -6,7 +6,7 @@ Public Enum DecisionDomain As Byte
     ''' </summary>
     Continuous
     Binary
-    [Int]
+    [Integer]
 End Enum
 
 ''' <summary>Comparison sense</summary>

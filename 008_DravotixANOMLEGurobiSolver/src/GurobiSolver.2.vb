@@ -317,7 +317,7 @@ Partial Public Class GurobiSolver : Implements ISolver
                 Return GRB.INTEGER
             Case DecisionDomain.Binary
                 Return GRB.BINARY
-            Case DecisionDomain.Real
+            Case DecisionDomain.Continuous
                 Return GRB.CONTINUOUS
             Case Else
                 ' This exception is caught and logged by AddDecisionVariable.
@@ -327,11 +327,11 @@ Partial Public Class GurobiSolver : Implements ISolver
 
     Private Shared Function ConstraintSenseToGrbSense(sense As ComparisonSense) As Char
         Select Case (sense)
-            Case ComparisonSense.LessThanOrEqual
+            Case ComparisonSense.LessEqual
                 Return GRB.LESS_EQUAL
             Case ComparisonSense.Equal
                 Return GRB.EQUAL
-            Case ComparisonSense.GreaterThanOrEqual
+            Case ComparisonSense.GreaterEqual
                 Return GRB.GREATER_EQUAL
             Case Else
                 ' An unrecognized sense becomes an equality.

@@ -210,7 +210,7 @@ Public Class CbcSolver
         ' Solve was called without a prepared process, so this run is reported as a user
         ' signal.
         If _cbcProcess Is Nothing Then
-            Return New SolverResult With {.TerminationStatus = RunTerminationStatus.UserSignal}
+            Return New SolverResult With {.TerminationStatus = RunTerminationStatus.DidNotAttempt}
         End If
 
         Dim cbcOutput As String
@@ -231,7 +231,7 @@ Public Class CbcSolver
         _cbcProcess = Nothing
 
         If cbcOutput Is Nothing Then
-            Return New SolverResult() With {.TerminationStatus = RunTerminationStatus.SolverError}
+            Return New SolverResult() With {.TerminationStatus = RunTerminationStatus.SolverSetupError}
         End If
 
         Dim r = ParseOutput(cbcOutput.ToString())
@@ -323,7 +323,7 @@ Public Class CbcSolver
     Private Function SenseToString(sense As ComparisonSense) As String
         Select Case sense
             Case ComparisonSense.Equal : Return "="
-            Case ComparisonSense.Less_Equal : Return "<="
+            Case ComparisonSense.LessEqual : Return "<="
             ' Any sense other than Equal or Less_Equal is written as >=.
             Case Else : Return ">="
         End Select
@@ -465,12 +465,13 @@ Public Class CbcSolver
         Next
 
         Dim result As SolverResult = Nothing
+        Dim status As String = ""
         Dim reader = New StringReader(output)
         Dim line = reader.ReadLine()
         ' Lines before the objective line are echoed to the log stream without line breaks.
         ' Everything after that line is read as the variable listing.
         While line IsNot Nothing
-            Dim m = Regex.Match(line, ".* - objective value (.+)")
+            Dim m = Regex.Match(line, "(.*) - objective value (.+)")
             If Not m.Success Then
                 _outputStream.Write(line)
                 line = reader.ReadLine()
@@ -478,7 +479,8 @@ Public Class CbcSolver
             End If
 
             ' This should be the last informational line, followed by the variable values
-            Dim v2 = Double.Parse(m.Groups(1).Value) + _objective.NumericTerm
+            status = m.Groups(1).Value
+            Dim v2 = Double.Parse(m.Groups(2).Value) + _objective.NumericTerm
             result.FinalObjectiveValue = v2
             result.FinalBestBound = v2
             result.FinalGap = 0
@@ -503,7 +505,12 @@ Public Class CbcSolver
             line = reader.ReadLine()
         End While
 
-        result.TerminationStatus = RunTerminationStatus.Success
+        ' CBC lists values for infeasible ("Infeasible", "Integer infeasible") and unbounded
+        ' models too: those are no results.
+        If status.Contains("nfeasible") OrElse status.Contains("nbounded") Then
+            Return New SolverResult With {.TerminationStatus = RunTerminationStatus.Infeasible}
+        End If
+        result.TerminationStatus = If(status.StartsWith("Stopped on time"), RunTerminationStatus.TimeLimit, RunTerminationStatus.Optimal)
         result.HasResults = True
         Return result
     End Function

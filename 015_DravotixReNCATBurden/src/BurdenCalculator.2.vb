@@ -149,7 +149,7 @@ Public Class BurdenCalculator(Of FacilityT, FacilityCategoryT, PopulationBlockT,
   ''' it is not affected by any <see cref="IEffortVariationProvider(Of FacilityT)">effort variations</see>.
   ''' </summary>
   ''' <returns>The blue-sky burden</returns>
-  Public Function CalculateBlueSkyBurden() As Double
+  Public Function CalculateBlueSkyBurden() As Double Implements IBurdenProvider.CalculateBlueSkyBurden
     Dim facilityStates As New BlueSkyFacilityStatusProvider(Of FacilityT)
     Return CalculateBurden(facilityStates)
   End Function
@@ -233,7 +233,7 @@ Public Class BurdenCalculator(Of FacilityT, FacilityCategoryT, PopulationBlockT,
   ''' <param name="block">The population block of interest</param>
   ''' <param name="facility">The facility of interest</param>
   ''' <returns>The effort required from the facility to achieve a service level for the block</returns>
-  Public Function CalculateEffortToFacility(block As PopulationBlockT, facility As FacilityT) As Double
+  Public Function CalculateEffortToFacility(block As PopulationBlockT, facility As FacilityT) As Double Implements IBurdenProvider(Of FacilityT, PopulationBlockT, ServiceCategoryT).CalculateEffortToFacility
     ' This uses the model's effort coefficients, so effort variations are ignored, and the block
     ' weight is not applied. A zero attainment factor divides by zero.
     Dim zero_dist_effort As Double = Model.GetZeroDistanceEffort(facility)

@@ -5,6 +5,6 @@ Public Interface IAggregateBurdenProvider(Of FacilityT)
     ''' Each scenario pairs a Double with one set of facility states.
     ''' </summary>
     Function CalculateAggregateBurden(
-        ByVal scenarios As IEnumerable(Of (Double, IFacilityStatusProvider(Of FacilityT)))) _
+        ByVal scenarios As IEnumerable(Of (EventProbability As Double, FacilityStatus As IFacilityStatusProvider(Of FacilityT)))) _
         As Double
 End Interface

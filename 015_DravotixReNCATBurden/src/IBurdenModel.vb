@@ -44,3 +44,10 @@ Public Interface IBurdenModel(Of FacilityT, FacilityCategoryT, PopulationBlockT,
 
     Function GetServiceWeight(ByVal serviceType As ServiceCategoryT) As Double
 End Interface
+
+''' <summary>
+''' Single-index form, where facilities, facility categories, blocks and services share IndexT.
+''' </summary>
+Public Interface IBurdenModel(Of IndexT)
+    Inherits IBurdenModel(Of IndexT, IndexT, IndexT, IndexT)
+End Interface

@@ -24,3 +24,10 @@ Public Interface IBurdenProvider(Of FacilityT, PopulationBlockT, ServiceCategory
     ''' </summary>
     Function GetBurdenDetail(ByVal facilityStates As IFacilityStatusProvider(Of FacilityT)) As BurdenDetail(Of PopulationBlockT, ServiceCategoryT)
 End Interface
+
+''' <summary>
+''' Single-index form, where facilities, blocks and services share IndexT.
+''' </summary>
+Public Interface IBurdenProvider(Of IndexT)
+    Inherits IBurdenProvider(Of IndexT, IndexT, IndexT)
+End Interface

@@ -14,7 +14,7 @@ Public Module TryIt
 
         ' Gives one NON_NEG_INT variable for each of the periods 1, 2 and 3, each bounded to [0,
         ' 1] and named "hello" plus a suffix.
-        Define(dvar_of_t, "hello", DecisionDomain.NON_NEG_INT, time_periods, Function(t) 0.0, Function(t) 1.0)
+        Define(dvar_of_t, "hello", DecisionDomain.Integer, time_periods, Function(t) 0.0, Function(t) 1.0)
 
         ' Define an ExressionTemplate that will add together all dvars for time periods
         ' strictly before the input time period

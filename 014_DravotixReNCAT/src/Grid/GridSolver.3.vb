@@ -46,7 +46,7 @@ Partial Public Class GridSolver
                         'update the variable index
                         facActTerms(0) = New KeyValuePair(Of Int32, Double)(_facToEnabledDVarIndex((f, t)), 1.0)
                         'add constraint
-                        solver.AddRemoveableConstraint(facActLHS, ComparisonSense.GreaterThan, facActRHS)
+                        solver.AddRemoveableConstraint(facActLHS, ComparisonSense.GreaterEqual, facActRHS)
                     End If
                 Next
             End If
