@@ -51,7 +51,7 @@ Partial Public Class frmMainMDI
     For Each oForm As Form In Me.MdiChildren
       ' Only UIForm children outside the NavInput category are closed. Navigation input screens
       ' stay open after a save.
-      If TypeOf oForm Is UIForm AndAlso CType(oForm, UIForm).Category <> UIForm.eFormCat.NavInput Then
+      If TypeOf oForm Is UIForm AndAlso CType(oForm, UIForm).Category <> eFormCategory.Input Then
         RemoveMDIChild(oForm)
         oForm.Close()
       End If
@@ -119,7 +119,7 @@ Partial Public Class frmMainMDI
 
     ' Close child data screen and results
     For Each oForm As UIForm In Me.MdiChildren
-      If oForm.Category <> UIForm.eFormCat.NavInput Then
+      If oForm.Category <> eFormCategory.Input Then
         RemoveMDIChild(oForm)
         oForm.Close()
       End If
@@ -224,7 +224,7 @@ Partial Public Class frmMainMDI
 
     Dim logger As ValidationLogger(Of DBEngine.DBDataSet) = ValidateInput()
 
-    Dim iErrorCount As Integer = logger.IssuesBySeverity(ValidationIssue.SeverityLevel.Errors).Count
+    Dim iErrorCount As Integer = logger.IssuesBySeverity(ValidationIssue.SeverityLevel.[Error]).Count
 
     If iErrorCount > 0 Then
       Dim sMsg As String = Message.VerifyFileSaveWithOneError
@@ -334,7 +334,7 @@ Partial Public Class frmMainMDI
   Private Function SimulationInitTrial() As Boolean
     Dim oLogger As ValidationLogger(Of DBEngine.DBDataSet) = ValidateInput()
 
-    Dim iErrorCount As Integer = oLogger.IssuesBySeverity(ValidationIssue.SeverityLevel.Errors).Count
+    Dim iErrorCount As Integer = oLogger.IssuesBySeverity(ValidationIssue.SeverityLevel.[Error]).Count
 
     ' Flag input has error
     If iErrorCount > 0 Then
@@ -345,7 +345,7 @@ Partial Public Class frmMainMDI
     Else
       ' Warnings are checked only when there are no errors. Errors block a run outright, while
       ' warnings let the user choose.
-      Dim warningIssues = oLogger.IssuesBySeverity(ValidationIssue.SeverityLevel.Warnings)
+      Dim warningIssues = oLogger.IssuesBySeverity(ValidationIssue.SeverityLevel.Warning)
       If warningIssues.Count > 0 Then
         Dim warningCountText = If(warningIssues.Count = 1, "is 1 warning", String.Format("are {0} warnings", warningIssues.Count))
 
@@ -465,8 +465,8 @@ Partial Public Class frmMainMDI
 
     If iSize = 0 Then Return "No errors were found."
 
-    Dim iErrorCount As Integer = logger.IssuesBySeverity(ValidationIssue.SeverityLevel.Errors).Count
-    Dim iWarningCount As Integer = logger.IssuesBySeverity(ValidationIssue.SeverityLevel.Warnings).Count
+    Dim iErrorCount As Integer = logger.IssuesBySeverity(ValidationIssue.SeverityLevel.[Error]).Count
+    Dim iWarningCount As Integer = logger.IssuesBySeverity(ValidationIssue.SeverityLevel.Warning).Count
 
     ' For example, 2 errors and 1 warning give "2 errors and 1 warning were found."
     Dim sErrorCount As String = If(iErrorCount = 0, "", String.Format("{0} error{1}", iErrorCount, If(iErrorCount > 1, "s", "")))
@@ -492,9 +492,9 @@ Partial Public Class frmMainMDI
 
   Private Function SeverityToImage(ByVal severity As ValidationIssue.SeverityLevel) As Drawing.Image
     Select Case severity
-      Case ValidationIssue.SeverityLevel.Errors
+      Case ValidationIssue.SeverityLevel.[Error]
         Return My.Resources.ErrorSmall
-      Case ValidationIssue.SeverityLevel.Warnings
+      Case ValidationIssue.SeverityLevel.Warning
         Return My.Resources.WarningSmall
       Case ValidationIssue.SeverityLevel.Information
         Return My.Resources.InformationSmall

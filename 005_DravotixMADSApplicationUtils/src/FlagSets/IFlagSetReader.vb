@@ -9,6 +9,12 @@ Public Interface IFlagSetReader
     ''' <returns> Value of the flag at a provided index. True indicates the flag is set. </returns>
     Function GetFlagState(index As Integer) As Boolean
 
+    ''' <summary> The same as GetFlagState, as the default property: flags(index) </summary>
+    Default ReadOnly Property FlagState(index As Integer) As Boolean
+
+    ''' <summary> Indices of the flags that are set, ascending </summary>
+    ReadOnly Property FlaggedIndices As IEnumerable(Of Integer)
+
     ''' <summary> Provides the number of flags represented by this flag set </summary>
     Readonly Property ItemCount As Integer
 

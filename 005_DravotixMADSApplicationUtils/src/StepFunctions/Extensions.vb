@@ -11,6 +11,7 @@ Public Module Extensions
 
 #Region "View extensions"
 
+    <Extension>
     Public Function AsNegated(Of TKey, TValue)(
                                     parent As IReadOnlyStepFunction(Of TKey, TValue)
                                     ) As IReadOnlyStepFunction(Of TKey, TValue)
@@ -122,7 +123,7 @@ Public Module Extensions
 
         Public ReadOnly Property StepPoints As IReadOnlyList(Of TKey) Implements IReadOnlyStepFunction(Of TKey, TValue).StepPoints
             Get
-                Dim comparer = Comparer(Of TKey).Default
+                Dim comparer = Collections.Generic.Comparer(Of TKey).Default
                 Dim nilValue = EqualityComparer(Of TValue).Default
 
                 Dim newSteps As New List(Of TKey)
@@ -165,7 +166,7 @@ Public Module Extensions
 
         Public ReadOnly Property ValueAt(atTime As TKey) As TValue Implements IReadOnlyStepFunction(Of TKey, TValue).ValueAt
             Get
-                Dim comparer = Comparer(Of TKey).Default
+                Dim comparer = Collections.Generic.Comparer(Of TKey).Default
                 ' The domain is half-open, from start inclusive to end exclusive.
                 If comparer.Compare(atTime, _start) >= 0 AndAlso comparer.Compare(atTime, _end) < 0 Then
                     Return _parent.ValueAt(atTime)
