@@ -74,6 +74,7 @@ namespace Dravotix.ANOMLE.HighsSolver
 
             // The cost starts at 0 and is set by SetObjective. Coefficients arrive later through
             // addRow.
+            if (domain == DecisionDomain.Binary) { lower_bound = Math.Max(lower_bound, 0); upper_bound = Math.Min(upper_bound, 1); }
             _h.addCol(0, lower_bound, upper_bound, Array.Empty<int>(), Array.Empty<double>());
             _h.changeColsIntegralityByRange(newVarIdx, newVarIdx, 
                 new[] { DomainToHighs(domain) });
@@ -222,7 +223,8 @@ namespace Dravotix.ANOMLE.HighsSolver
             // The current values are passed as a starting point. After a successful solve they are
             // the last solution.
             HighsSolution highsSolution = new HighsSolution(_varVals.ToArray(), null, null, null);
-            _h.setSolution(highsSolution);
+            // Double.MaxValue means no start value was given; HiGHS then gets no start at all.
+            if (!_varVals.Contains(double.MaxValue)) _h.setSolution(highsSolution);
             HighsStatus status = _h.run();
             HighsModelStatus resultStatus = _h.GetModelStatus();
             RunTerminationStatus terminationStatus = HighsToTerminationStatus(resultStatus);
@@ -309,25 +311,25 @@ namespace Dravotix.ANOMLE.HighsSolver
                 case HighsModelStatus.kObjectiveTarget:
                     return RunTerminationStatus.Optimal;
                 case HighsModelStatus.kTimeLimit:
-                    return RunTerminationStatus.LimitFeasible;
+                    return RunTerminationStatus.TimeLimit;
                 case HighsModelStatus.kNotset:
                 case HighsModelStatus.kLoadError:
                 case HighsModelStatus.kModelError:
                 case HighsModelStatus.kPresolveError:
                 case HighsModelStatus.kModelEmpty:
-                    return RunTerminationStatus.UnknownUnboundedUnknown;
+                    return RunTerminationStatus.PreProcessingError;
                 case HighsModelStatus.kPostsolveError:
-                    return RunTerminationStatus.UnknownStatusError;
+                    return RunTerminationStatus.PostProcessingError;
                 case HighsModelStatus.kSolveError:
-                    return RunTerminationStatus.SolverFailure;
+                    return RunTerminationStatus.SolverSetupError;
                 case HighsModelStatus.kInfeasible:
                 case HighsModelStatus.kUnboundedOrInfeasible:
                 case HighsModelStatus.kUnbounded:
                     return RunTerminationStatus.Infeasible;
                 case HighsModelStatus.kInterrupt:
-                    return RunTerminationStatus.Interrupted;
+                    return RunTerminationStatus.ManualInterrupt;
                 default:
-                    return RunTerminationStatus.UnknownStatusError;
+                    return RunTerminationStatus.PostProcessingError;
             }
         }
 

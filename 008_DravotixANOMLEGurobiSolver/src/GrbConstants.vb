@@ -42,36 +42,36 @@ Friend Class GrbConstants
     ''' to this class fails with TypeInitializationException.
     ''' </summary>
     Shared Sub New()
-        [INTEGER] = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbCharConstant("INTEGER")
-        BINARY = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbCharConstant("BINARY")
-        CONTINUOUS = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbCharConstant("CONTINUOUS")
-        LESS_EQUAL = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbCharConstant("LESS_EQUAL")
-        EQUAL = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbCharConstant("EQUAL")
-        GREATER_EQUAL = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbCharConstant("GREATER_EQUAL")
+        [INTEGER] = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbCharConstant("INTEGER")
+        BINARY = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbCharConstant("BINARY")
+        CONTINUOUS = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbCharConstant("CONTINUOUS")
+        LESS_EQUAL = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbCharConstant("LESS_EQUAL")
+        EQUAL = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbCharConstant("EQUAL")
+        GREATER_EQUAL = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbCharConstant("GREATER_EQUAL")
 
-        MINIMIZE = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbIntConstant("MINIMIZE")
-        MAXIMIZE = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetGrbIntConstant("MAXIMIZE")
+        MINIMIZE = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbIntConstant("MINIMIZE")
+        MAXIMIZE = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetGrbIntConstant("MAXIMIZE")
 
         ' Status and callback codes are integer fields of nested GRB types, so they are read
         ' from those types rather than by constant name.
         Dim statusType As Type = GetType(Gurobi.GRB.Status)
-        Status_OPTIMAL = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "OPTIMAL")
-        Status_TIME_LIMIT = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "TIME_LIMIT")
-        Status_INTERRUPTED = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "INTERRUPTED")
-        Status_INF_OR_UNBD = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "INF_OR_UNBD")
-        Status_INFEASIBLE = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "INFEASIBLE")
+        Status_OPTIMAL = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "OPTIMAL")
+        Status_TIME_LIMIT = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "TIME_LIMIT")
+        Status_INTERRUPTED = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "INTERRUPTED")
+        Status_INF_OR_UNBD = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "INF_OR_UNBD")
+        Status_INFEASIBLE = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(statusType, "INFEASIBLE")
 
         Dim callbackType As Type = GetType(Gurobi.GRB.Callback)
-        Callback_MIPSOL = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIPSOL")
-        Callback_MIPSOL_OBJBST = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIPSOL_OBJBST")
-        Callback_MIPSOL_OBJBND = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIPSOL_OBJBND")
+        Callback_MIPSOL = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIPSOL")
+        Callback_MIPSOL_OBJBST = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIPSOL_OBJBST")
+        Callback_MIPSOL_OBJBND = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIPSOL_OBJBND")
 
-        Callback_MIP = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIP")
-        Callback_MIP_OBJBND = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIP_OBJBND")
-        Callback_MIP_OBJBST = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIP_OBJBST")
+        Callback_MIP = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIP")
+        Callback_MIP_OBJBND = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIP_OBJBND")
+        Callback_MIP_OBJBST = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MIP_OBJBST")
 
-        Callback_MESSAGE = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MESSAGE")
-        Callback_MSG_STRING = Dravotix.MADS.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MSG_STRING")
+        Callback_MESSAGE = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MESSAGE")
+        Callback_MSG_STRING = Dravotix.BELVITRA.GurobiBridge.VersionCompatibility.GetIntegerFieldValue(callbackType, "MSG_STRING")
     End Sub
 
 End Class

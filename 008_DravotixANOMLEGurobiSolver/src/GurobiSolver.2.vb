@@ -1,7 +1,7 @@
 Imports Dravotix.ANOMLE.SolverInterface
 Imports Gurobi
 Imports System.IO
-Imports Dravotix.MADS.GurobiBridge
+Imports Dravotix.BELVITRA.GurobiBridge
 
 Partial Public Class GurobiSolver : Implements ISolver
     ''' <summary>
@@ -71,16 +71,16 @@ Partial Public Class GurobiSolver : Implements ISolver
         _gModel.Parameters.MIPGap = parameters.TargetGap
 
         Select Case (parameters.MipVariableSelectionStrategy)
-            Case MipVariableSelectionStrategy.None
+            Case MipVariableSelectionStrategy.Automatic
                 ' -1 leaves the branching choice to the solver.
                 _gModel.Parameters.VarBranch = -1
             Case MipVariableSelectionStrategy.PseudoreducedCosts
                 _gModel.Parameters.VarBranch = 2
             Case MipVariableSelectionStrategy.MinimumInfeasibility
                 _gModel.Parameters.VarBranch = 1
-            Case MipVariableSelectionStrategy.Strong
+            Case MipVariableSelectionStrategy.StrongBranching
                 _gModel.Parameters.VarBranch = 3
-            Case MipVariableSelectionStrategy.Pseudocost
+            Case MipVariableSelectionStrategy.PseudoCosts
                 _gModel.Parameters.VarBranch = 0
             Case Else
                 _gModel.GetEnv().VarBranch = -1
@@ -197,7 +197,7 @@ Partial Public Class GurobiSolver : Implements ISolver
 
     End Sub
 
-    Public Sub ClearRemoveableConstraints()
+    Public Sub ClearRemoveableConstraints() Implements ISolver.ClearRemoveableConstraints
         For Each c In _removeableConstraints
             _gModel.Remove(c)
         Next
@@ -250,7 +250,7 @@ Partial Public Class GurobiSolver : Implements ISolver
     Public Sub AbortSolve() Implements ISolver.AbortSolve
         ' This can be called during Solve. Optimize then returns with status INTERRUPTED and the
         ' reason Abort.
-        _callback.TriggerAbort(RunTerminationStatus.Abort)
+        _callback.TriggerAbort(RunTerminationStatus.ManualInterrupt)
     End Sub
 
     Public Sub ShutdownRun() Implements ISolver.ShutdownRun
@@ -377,7 +377,7 @@ Partial Public Class GurobiSolver : Implements ISolver
         Return _varList(variableIndex).X
     End Function
 
-    Public Function ObjectiveFunctionValue() As Double Implements ISolver.ObjectiveFunctionValue
+    Public Function ObjectiveFunctionValue() As Double
         Return _gModel.ObjVal
     End Function
 

@@ -98,7 +98,7 @@ Partial Public Class GurobiSolver
             'Incumbent value
             If solver_best_obj <> mBestObjective Then
                 mBestObjective = solver_best_obj
-                RaiseEvent ProgressUpdate(ISolver.StatusReportType.CurrentIncumbent, solver_best_obj) 'I am assuming gurobi's objectives match the sign of the problem(i.e. it doesn't normalize to minimization)
+                RaiseEvent ProgressUpdate(ISolver.StatusReportType.ObjectiveUpdate, solver_best_obj) 'I am assuming gurobi's objectives match the sign of the problem(i.e. it doesn't normalize to minimization)
             End If
 
             'Solver current bound
@@ -107,7 +107,7 @@ Partial Public Class GurobiSolver
             ' no further events.
             If currentRunGap < currentGurobiGap Then
                 currentGurobiGap = currentRunGap
-                RaiseEvent ProgressUpdate(ISolver.StatusReportType.CurrentOptimizationGap, currentRunGap)
+                RaiseEvent ProgressUpdate(ISolver.StatusReportType.SolverGapUpdate, currentRunGap)
             End If
 
             'Reporting bound - we will only report values less than 0 (we want to see improvements)
@@ -116,7 +116,7 @@ Partial Public Class GurobiSolver
                 ' The reporting bound only ever moves the way the condition above allows. It can
                 ' carry over between runs through PrepareForRun's starting bound.
                 mReportingBound = solver_bound
-                RaiseEvent ProgressUpdate(ISolver.StatusReportType.CurrentBestBound, mReportingBound)
+                RaiseEvent ProgressUpdate(ISolver.StatusReportType.BestBoundUpdate, mReportingBound)
             End If
 
             'Reporting gap
@@ -128,9 +128,9 @@ Partial Public Class GurobiSolver
                 ' When the reporting bound is within 1e-10 of zero, the gap is sent negated, so
                 ' listeners can tell this case by its sign.
                 If Math.Abs(mReportingBound) < 0.0000000001 Then
-                    RaiseEvent ProgressUpdate(ISolver.StatusReportType.OptimizationGap, -currentGap)
+                    RaiseEvent ProgressUpdate(ISolver.StatusReportType.ReportingGapUpdate, -currentGap)
                 Else
-                    RaiseEvent ProgressUpdate(ISolver.StatusReportType.OptimizationGap, currentGap)
+                    RaiseEvent ProgressUpdate(ISolver.StatusReportType.ReportingGapUpdate, currentGap)
                 End If
 
 

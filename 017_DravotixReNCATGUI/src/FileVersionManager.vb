@@ -157,7 +157,7 @@ Public MustInherit Class FileVersionManager
         Return True
     End Function
 
-    Protected Function MakeColumnOptional(ByVal cnxn As System.Data.OleDb.OleDbConnection, ByVal table_name As String, ByVal col_name As String) As Boolean
+    Protected Function MakeColumnOptional(ByVal cnxn As OleDbConnection, ByVal table_name As String, ByVal col_name As String) As Boolean
         Try
             ' The column is rebuilt as a nullable LONG whatever its former type, and its data
             ' is copied before the original is dropped. Failed statements return False rather

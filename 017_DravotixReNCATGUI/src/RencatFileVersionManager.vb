@@ -16,7 +16,7 @@ Public Class RencatFileVersionManager : Inherits FileVersionManager
     ''' <param name="dbConnection">An open OleDbConnection to the file to modify</param>
     ''' <returns>Boolean: True if successful, false otherwise</returns>
     ''' <remarks></remarks>
-    Protected Overrides Function PerformFileModifications(dbConnection As OleDb.OleDbConnection) As Boolean
+    Protected Overrides Function PerformFileModifications(dbConnection As OleDbConnection) As Boolean
         ' Keep the blocks in version order, because later ones alter tables created here, such as
         ' oGridSimpleSwitchStates and oSolutions.
         If (Me.FileVersion < FileVersionManager.GetVersionNumber(1, 1, 0)) Then
@@ -267,7 +267,7 @@ Me.ExecuteSQL(dbConnection, groupByQuery, 20)
         Return True
     End Function
     
-    Private Sub AddSortOrderData(dbConnection As OleDb.OleDbConnection, tableName As String)
+    Private Sub AddSortOrderData(dbConnection As OleDbConnection, tableName As String)
         Me.ExecuteSQL(
             dbConnection, "UPDATE " & tableName & " SET SortOrder = ID", 20)
 

@@ -1,0 +1,77 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Dravotix.ANOMLE;
+using Dravotix.ANOMLE.SolverInterface;
+using Xunit;
+
+public class HighsSolverTests
+{
+    // Builds the model, sends it through SolverPopulator (every start is the "no value"
+    // Double.MaxValue), solves it with HiGHS and reads the values back.
+    static SolverResult Solve(Model model, out Dictionary<DecisionVariable, double> values)
+    {
+        using (var solver = new Dravotix.ANOMLE.HighsSolver.HighsSolver())
+        {
+            Assert.True(solver.InitializeOptimizationSeries(TextWriter.Null));
+            var map = SolverPopulator.PopulateSolver(model, solver);
+            solver.InitializeRun(new PhaseControlParameters { TargetGap = 0.0, TimeLimitSeconds = 60, NumOfCores = 1 });
+            var result = solver.Solve();
+            values = new Dictionary<DecisionVariable, double>();
+            ResultsExtractor.SaveResultsToMap(solver, (Dictionary<DecisionVariable, int>)map, values);
+            return result;
+        }
+    }
+
+    // min 3a + 2b  s.t.  a + b >= 3.5,  a integer in [0, 10],  b in [0, 1] (+ a <= maxA): the CBC
+    // test's model. The LP relaxation gives 9.5; the integer optimum is a = 3, b = 0.5 (10).
+    static SolverResult SolveMip(double maxA, out Dictionary<DecisionVariable, double> values, out DecisionVariable a, out DecisionVariable b)
+    {
+        var model = new Model();
+        a = model.AddVar("a", DecisionDomain.Integer, 0, 10);
+        b = model.AddVar("b", DecisionDomain.Continuous, 0, 1);
+        model.AddConstraint(a + b >= 3.5);
+        model.AddConstraint(a <= maxA);
+        model.SetObjective(OptimizationSense.Minimize, 3 * a + 2 * b);
+        return Solve(model, out values);
+    }
+
+    [Fact]
+    public void SolvesMixedIntegerModelToTheSameOptimumAsCbc()
+    {
+        var result = SolveMip(10, out var values, out var a, out var b);
+
+        Assert.True(result.HasResults);
+        Assert.Equal(RunTerminationStatus.Optimal, result.TerminationStatus);
+        Assert.Equal(10.0, result.FinalObjectiveValue, 5);
+        Assert.Equal(3.0, values[a], 5);
+        Assert.Equal(0.5, values[b], 5);
+    }
+
+    [Fact]
+    public void InfeasibleModelReportsNoResults()
+    {
+        var result = SolveMip(2, out var values, out _, out _);
+
+        Assert.False(result.HasResults);
+        Assert.Equal(RunTerminationStatus.Infeasible, result.TerminationStatus);
+        Assert.Empty(values);
+    }
+
+    [Fact]
+    public void BinaryVariableWithoutStartStaysWithinZeroAndOne()
+    {
+        // GridSolver adds binaries with the default upper bound Double.MaxValue.
+        var model = new Model();
+        var b = model.AddVar("b", DecisionDomain.Binary);
+        model.AddConstraint(b <= 10);
+        model.SetObjective(OptimizationSense.Maximize, 1 * b);
+
+        var result = Solve(model, out var values);
+
+        Assert.True(result.HasResults);
+        Assert.Equal(1.0, result.FinalObjectiveValue, 5);
+        Assert.Equal(1.0, values[b], 5);
+    }
+}
