@@ -254,7 +254,7 @@ Public Class NavigationMenu
 
         ' Close raises FormClosing, which removes the form from the map in OnScreenClosed.
         ' Iterating over a copy avoids changing the dictionary while it is being enumerated.
-        For Each item In _formToRowMap.Keys.ToList()
+        For Each item As UIForm In _formToRowMap.Keys.ToList()
             item.Close()
         Next
         ' Clear leaves the map empty even for forms that stayed open after Close.
