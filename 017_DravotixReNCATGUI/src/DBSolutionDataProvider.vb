@@ -166,7 +166,7 @@ Public Class DBSolutionDataProvider
     Return _solData.IsFacilityActivated(CInt(facility.Tag))
   End Function
 
-  Public Function IsSwitchClosed(switch As SimpleSwitch) As Boolean
+  Public Function IsSwitchClosed(switch As SimpleSwitch) As Boolean Implements IGridDataProvider.IsSwitchClosed
     Dim switchID = CInt(switch.Tag)
     ' First throws if the solution stores no state for this switch.
     Return _solData.SwitchStates.First(Function(state) state.SwitchID = switchID).Closed

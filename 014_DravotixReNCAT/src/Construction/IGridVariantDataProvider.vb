@@ -12,6 +12,10 @@ Namespace Construction
         ReadOnly Property DisabledSubgridLines As IEnumerable(Of PowerLine)
         ReadOnly Property DeactivatedGridFacilities As IEnumerable(Of GridFacility)
         ReadOnly Property DeactivatedNonGridFacilities As IEnumerable(Of NonGridFacility)
+        ''' <summary>
+        ''' The line that stands for one disabled subgrid, found by the subgrid's ID.
+        ''' </summary>
+        Function GetDisabledSubgridLine(subgridId As Integer) As PowerLine
 
     End Interface
 

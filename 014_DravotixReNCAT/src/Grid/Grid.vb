@@ -63,7 +63,7 @@ Namespace Grid
         ''' Returns the same live list as SubGrids, typed as ISubGrid, so later Add and Remove calls
         ''' show through it.
         ''' </summary>
-        Private ReadOnly Property IGridDesign_SubGrids As IReadOnlyCollection(Of ISubGrid)
+        Private ReadOnly Property IGridDesign_SubGrids As IReadOnlyCollection(Of ISubGrid) Implements IGridDesign.SubGrids
             Get
                 Return SubGrids
             End Get

@@ -16,8 +16,9 @@ Namespace Grid
         ''' </summary>
         Private Function BuildBaseSolverModel(domain As Domain, genPurchaseOptions As IGenerationOptionProvider, lineUpgrades As ILineUpgradeOptionProvider, threats As IEnumerable(Of IThreatProfile)) As ANOMLE.Model
             Dim solver As New ANOMLE.Model
+            _generationOptions = genPurchaseOptions
 
-            Dim generatorRequired_kW = domain.GridFacilities.Sum(Function(f) f.Load_kW) +
+            generatorRequired_kW = domain.GridFacilities.Sum(Function(f) f.Load_kW) +
                 domain.PowerLines.Sum(Function(L) L.NonCriticalLoad_kW) +
                 domain.PowerLines.Sum(Function(L) L.AdditionalCriticalLoad_kW)
 
@@ -46,7 +47,7 @@ Namespace Grid
             Dim lineCapacitiesAvailable = domain.PowerLines.
                 Where(Function(L) L.Capacity_kW.HasValue) '(there's some overlap here with hardenable)
 
-            Dim upgradeCapacitiesFor As New Dictionary(Of PowerLine, List(Of LineUpgradeOption))
+            upgradeCapacitiesFor = New Dictionary(Of PowerLine, List(Of LineUpgradeOption))
             For Each L In lineCapacitiesAvailable
                 ' The current capacity at zero cost is always an option, so LineHasOneCapacity can
                 ' pick "no upgrade". For example, a 500 kW line offered 400 kW and 800 kW upgrades
@@ -179,29 +180,29 @@ Namespace Grid
 
             'compute deterministic portion of objective expressions
             Dim switchCostExpressions = From s In domain.Switches
-                                        Select CType(isSwitchClosed(s), ExpressionTerm) * Convert.ToDouble(s.CostWhenClosed) +
-                                          (1 - CType(isSwitchClosed(s), ExpressionTerm)) * Convert.ToDouble(s.CostWhenOpen)
+                                        Select CType(isSwitchClosed(s), ExpressionTerm) * System.Convert.ToDouble(s.CostWhenClosed) +
+                                          (1 - CType(isSwitchClosed(s), ExpressionTerm)) * System.Convert.ToDouble(s.CostWhenOpen)
             ' Each eligible line adds its disconnect cost once, through the threat-independent
             ' flag.
             Dim lineDisconnectCostExpressions = From L In disconnectEligibleLines
-                                                Select CType(incurLineDiscCost(L), ExpressionTerm) * Convert.ToDouble(L.NonCriticalDisconnectCost)
+                                                Select CType(incurLineDiscCost(L), ExpressionTerm) * System.Convert.ToDouble(L.NonCriticalDisconnectCost)
             Dim facDisconnectCostExpressions = From f In disconnectEligibleFacilities
-                                               Select CType(incurFacDiscCost(f), ExpressionTerm) * Convert.ToDouble(f.DisconnectCost)
+                                               Select CType(incurFacDiscCost(f), ExpressionTerm) * System.Convert.ToDouble(f.DisconnectCost)
             Dim purchaseExpressions = From L In domain.PowerLines
                                       From g In OptionsToPurchaseFor(L)
-                                      Select CType(genPurchases((L, g)), ExpressionTerm) * Convert.ToDouble(g.Cost)
+                                      Select CType(genPurchases((L, g)), ExpressionTerm) * System.Convert.ToDouble(g.Cost)
             ' HardeningCost.Value throws if a hardenable line has no hardening cost set.
             Dim hardeningExpressions = From L In hardenableLines
-                                       Select CType(lineIsHardened(L), ExpressionTerm) * Convert.ToDouble(L.HardeningCost.Value)
+                                       Select CType(lineIsHardened(L), ExpressionTerm) * System.Convert.ToDouble(L.HardeningCost.Value)
             ' Uses the same "strictly larger" filter as the per-line lists, so every costed option
             ' has a lineHasCapacity variable. GetAllUpgradeOptions must return those same option
             ' objects. Lines with no capacity compare as Nothing and are filtered out. The free
             ' current-capacity options contribute no cost.
             Dim capacityUpgradeExpressions = From opt In lineUpgrades.GetAllUpgradeOptions
                                              Where opt.Capacity > opt.Line.Capacity_kW
-                                             Select CType(lineHasCapacity(opt), ExpressionTerm) * Convert.ToDouble(opt.Cost)
+                                             Select CType(lineHasCapacity(opt), ExpressionTerm) * System.Convert.ToDouble(opt.Cost)
             Dim activationCostExpressions = From f In keyFacilitiesWithEnabledVar
-                                            Select CType(incurFacActivationCost(f), ExpressionTerm) * Convert.ToDouble(f.ActivationCost)
+                                            Select CType(incurFacActivationCost(f), ExpressionTerm) * System.Convert.ToDouble(f.ActivationCost)
 
 
             ' The objective holds only the costs of threat-independent choices.
@@ -218,11 +219,11 @@ Namespace Grid
             Dim FacilityLoadCapacity = domain.PowerLines.ToDictionary(
                 Function(L) L,
                 Function(L) (From g In OptionsToPurchaseFor(L)
-                             Select CType(genPurchases((L, g)), ExpressionTerm) * Convert.ToDouble(g.GenerationCapacity)).Sum
+                             Select CType(genPurchases((L, g)), ExpressionTerm) * System.Convert.ToDouble(g.GenerationCapacity)).Sum
             )
-            Dim PowerEntranceCapacity = New DefaultValueDictionary(Of (PowerLine, IThreatProfile), LinearExpression)(
+            PowerEntranceCapacity = New DefaultValueDictionary(Of (PowerLine, IThreatProfile), LinearExpression)(
                 Function(line) FacilityLoadCapacity(line.Item1))
-            Dim FacilityPowerStatus = facilityThreatPairsAtLine.ToDictionary(
+            FacilityPowerStatus = facilityThreatPairsAtLine.ToDictionary(
                 Function(lt) lt,
                 Function(lt) FacilityHasPower(lt.Item1, lt.Item2))
             Dim FacilityLoad_Lost = New DefaultValueDictionary(Of (PowerLine, IThreatProfile), LinearExpression)(
@@ -298,7 +299,7 @@ Namespace Grid
 
             solver.AddConstraints(swVarsSet, Function(e) LineFlowToggle_1(e))
 
-            Dim flowIsPositive = solver.AddVars(Of (SimpleSwitch, IThreatProfile))(
+            flowIsPositive = solver.AddVars(Of (SimpleSwitch, IThreatProfile))(
                 "flowIsPositive",
                 DecisionDomain.Binary,
                 switchThreatPairs,

@@ -184,6 +184,14 @@ Partial Public Class GridSolver
             End Get
         End Property
 
+        ''' <summary>
+        ''' The solver gives its disabled lines no IDs of their own, so the ID is the position in
+        ''' <see cref="DisabledSubgridLines"/>.
+        ''' </summary>
+        Public Function GetDisabledSubgridLine(subgridId As Integer) As PowerLine Implements IGridVariantDataProvider.GetDisabledSubgridLine
+            Return DisabledSubgridLines.ElementAt(subgridId)
+        End Function
+
     End Class
 
 #End Region

@@ -180,7 +180,7 @@ Namespace Grid
         ''' Disabled subgrids are left out and subgrids with reconnections appear as their overlay.
         ''' Each call builds a new list, so later changes don't show in a list already returned.
         ''' </summary>
-        Public ReadOnly Property SubGrids As IReadOnlyCollection(Of ISubGrid)
+        Public ReadOnly Property SubGrids As IReadOnlyCollection(Of ISubGrid) Implements IVariantGridDesign.SubGrids
             Get
                 Return _baseGrid.SubGrids.
                     Where(Function(subg) Not _disabledSubGrids.Contains(subg)).
@@ -305,7 +305,7 @@ Namespace Grid
                 End Get
             End Property
 
-            Public ReadOnly Property TotalGenerationCapacity_kW As Double
+            Public ReadOnly Property TotalGenerationCapacity_kW As Double Implements ISubGrid.TotalGenerationCapacity_kW
                 Get
                     Return Parent.TotalGenerationCapacity_kW
                 End Get

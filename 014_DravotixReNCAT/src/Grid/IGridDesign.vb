@@ -64,6 +64,8 @@ Namespace Grid
         Function GetSwitchCost([switch] As SimpleSwitch) As Decimal
         ReadOnly Property AllSwitches As IEnumerable(Of SimpleSwitch)
 
+        ReadOnly Property SubGrids As IReadOnlyCollection(Of ISubGrid)
+
     End Interface
 
 End Namespace

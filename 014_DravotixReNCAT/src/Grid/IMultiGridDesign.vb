@@ -1,7 +1,7 @@
 Imports Dravotix.ReNCAT.Model
 
 Namespace Grid
-    Friend Interface IMultiGridDesign
+    Public Interface IMultiGridDesign
 
         Property BaseGrid As IGridDesign
 

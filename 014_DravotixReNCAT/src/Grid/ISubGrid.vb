@@ -18,6 +18,7 @@ Namespace Grid
 
         ReadOnly Property NewlyAddedGenerationCapacity_kW As Double
         ReadOnly Property NewlyAddedGenerationCost As Decimal
+        ReadOnly Property TotalGenerationCapacity_kW As Double
 
         ReadOnly Property LinesWithDisconnectedNonCriticalLoads As IEnumerable(Of PowerLine)
 

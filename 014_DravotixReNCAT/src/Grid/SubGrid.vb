@@ -136,10 +136,9 @@ Friend Class SubGrid
     End Property
 
     ''' <summary>
-    ''' Purchased capacity plus the rated capacity of the original sources. This property is not
-    ''' part of ISubGrid.
+    ''' Purchased capacity plus the rated capacity of the original sources.
     ''' </summary>
-    Public ReadOnly Property TotalGenerationCapacity_kW As Double
+    Public ReadOnly Property TotalGenerationCapacity_kW As Double Implements ISubGrid.TotalGenerationCapacity_kW
         Get
             Dim result = Me._addedGenerationCapacity_kW
             result += Me._sources.Sum(Function(gen) gen.GenerationCapacity_kW)
@@ -198,7 +197,7 @@ Friend Class SubGrid
 
     Public ReadOnly Property HardenedLines As IEnumerable(Of PowerLine) Implements ISubGrid.HardenedLines
         Get
-            Return Me._lines.Where(Function(line) Me.Parent.IsLineNonCriticalLoadDisconnected(line))
+            Return Me._lines.Where(Function(line) Me.Parent.HardenedLines.Contains(line))
         End Get
     End Property
 

@@ -33,7 +33,7 @@ Public Class AssessmentModel
     ' Data related to the weights of each block for each service.
     Private ReadOnly _blockServiceWeights As New BlockServiceWeights
 
-    Private _burdenCalculator As BurdenCalculator
+    Private _burdenCalculator As Evaluation.Burden.BurdenCalculator
 
     ''' <summary>
     ''' Nothing until LinearSolverFactory is set, and it can only be set from inside this library.
@@ -107,13 +107,13 @@ Public Class AssessmentModel
         End Get
     End Property
 
-    Public ReadOnly Property BurdenDetailProvider As BurdenCalculator
+    Public ReadOnly Property BurdenDetailProvider As Evaluation.Burden.BurdenCalculator
         Get
             ' Lazy evaluation - prevents requirement that model data is established before BurdenCalculator is created.
             If Me._burdenCalculator Is Nothing Then
                 ' The calculator is built on first access through either property and then reused.
                 ' It is never rebuilt, so both properties return the same instance.
-                Me._burdenCalculator = New BurdenCalculator(Me._parent)
+                Me._burdenCalculator = New Evaluation.Burden.BurdenCalculator(Me._parent)
             End If
 
             Return Me._burdenCalculator

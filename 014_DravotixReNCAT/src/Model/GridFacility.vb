@@ -38,5 +38,11 @@ Public Class GridFacility
     ''' </summary>
     Public Property Line As PowerLine
 
+    ''' <summary>
+    ''' Gets or sets the distance, in meters, between the points where the line enters and leaves
+    ''' this facility's connection on its east and west sides. 0 when not given.
+    ''' </summary>
+    Public Property EastWestDistance_m As Double
+
 End Class
 End Namespace

@@ -10,6 +10,8 @@ Namespace Model
         ReadOnly Property DisabledPowerLines As IReadOnlyCollection(Of PowerLine)
         Function IsLineDisabled(ByVal line As PowerLine) As Boolean
         Function IsFacilityDisabled(ByVal facility As Facility) As Boolean
+        ReadOnly Property Weight As Double
+        ReadOnly Property Tag As Object
     End Interface
 
 End Namespace

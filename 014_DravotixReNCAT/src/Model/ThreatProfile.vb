@@ -9,13 +9,13 @@ Namespace Model
         ''' <summary>
         ''' Defaults to 0 until a caller assigns a weight.
         ''' </summary>
-        Public Property Weight As Double = 0
+        Public Property Weight As Double = 0 Implements IThreatProfile.Weight
 
         Public ReadOnly Property DisabledFacilities As New HashSet(Of Facility)
 
         Public ReadOnly Property DisabledPowerLines As New HashSet(Of PowerLine)
 
-        Public Property Tag As Object
+        Public Property Tag As Object Implements IThreatProfile.Tag
 
         Private ReadOnly Property IThreatProfile_DisabledFacilities As IReadOnlyCollection(Of Facility) Implements IThreatProfile.DisabledFacilities
             Get

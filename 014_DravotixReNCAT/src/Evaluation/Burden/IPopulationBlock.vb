@@ -10,6 +10,7 @@ Namespace Evaluation.Burden
         ReadOnly Property Centroid As GeoCoordinate
         ReadOnly Property AttainmentFactor As Double
         ReadOnly Property Weight As Double
+        ReadOnly Property Tag As Object
     End Interface
 
 End Namespace

@@ -20,11 +20,7 @@ Public Class PopulationBlock
         Me.Weight = weight
     End Sub
 
-    ''' <summary>
-    ''' Tag implements no IPopulationBlock member, so burden code that sees blocks through that
-    ''' interface cannot read it.
-    ''' </summary>
-    Public Property Tag As Object
+    Public Property Tag As Object Implements IPopulationBlock.Tag
 
     Public ReadOnly Property Name As String Implements IPopulationBlock.Name
 
