@@ -546,7 +546,7 @@ Public Class DBDataSetModelBuilder
 		' Then, iterate over the set of designs in the given results set and add them to
 		' the database tables now that the database tables have been cleaned out
 
-		For Each design In results.AllDesigns
+		For Each design As Solution In results.AllDesigns
 			Dim solutionRow = DataSet.Tables("oSolutions").NewRow()
 			Dim gridRow = DataSet.Tables("oGrids").NewRow()
 			'setting the primary key from the grid table insertion will automatically update the 

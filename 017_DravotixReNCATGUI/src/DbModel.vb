@@ -136,7 +136,7 @@ Public MustInherit Class DbModel
            newFileProvider.Open()
 
 		For Each table In _clearedTables
-			DataSet.Provider.ExecuteSql($"DELETE * FROM {table.Name}")
+			newFileProvider.ExecuteSql($"DELETE * FROM {table.Name}")
 		Next
 		_clearedTables.Clear()
 

@@ -25,7 +25,7 @@ Module DbUtilities
     row.UpdateRow(vals)
   End Sub
 
-  Public Sub WriteData(cmd As Common.DbCommand, commandText As String)
+  Public Sub WriteData(cmd As System.Data.Common.DbCommand, commandText As String)
     Dim i As Integer = 0
     cmd.CommandText = commandText
     ' Up to five attempts, with no delay between them. The fifth failure is rethrown to the

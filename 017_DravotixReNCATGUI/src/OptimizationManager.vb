@@ -84,7 +84,7 @@ Public Class OptimizationManager
         Get
             ' Only valid during a run: _jega is Nothing before the first run and is cleared when
             ' optimization completes.
-            Return _jega.EvaluationCount
+            Return If(_jega?.EvaluationCount, 0)
         End Get
     End Property
 
@@ -192,6 +192,7 @@ Public Class OptimizationManager
         ' Detached before anything else so the finished Jega instance keeps no reference to this
         ' object.
         UninstallJegaEventHandlers(sender)
+        RunState = eRunState.NotRunning
         If _mainSyncContext IsNot SynchronizationContext.Current Then
             _mainSyncContext.Post(Sub() RaiseEvent OptimizationComplete(Me, sucess), Nothing)
         Else
@@ -213,6 +214,7 @@ Public Class OptimizationManager
         ' Captured before the first Await, because the event handlers post back to it.
         _mainSyncContext = SynchronizationContext.Current
         _startTime = Now
+        RunState = eRunState.Running
 
         Dim model = Await DBDataSetModelBuilder.BuildModelAsync(dataSet)
         Dim solution = Await RunJegaOptimizationAsync(model, dataSet, progress, cancel)

@@ -154,7 +154,7 @@ Partial Public Class frmMainMDI
         MenuMain.Refresh()
     End Sub
 
-    Private Sub OnActiveFormStateChanged(ByVal sender As UI.IOperationTarget) Handles moActiveMDIForm.OperationStateChanged
+    Private Sub OnActiveFormStateChanged(ByVal sender As IOperationTarget) Handles moActiveMDIForm.OperationStateChanged
         UpdateChildMenuState()
     End Sub
 
@@ -488,7 +488,7 @@ Partial Public Class frmMainMDI
     End Sub
 
     Public Sub AdjustTheme()
-        UI.Style.Initialize()
+        Style.Initialize()
     End Sub
 
 

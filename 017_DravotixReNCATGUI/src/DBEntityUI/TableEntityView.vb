@@ -140,7 +140,7 @@ Namespace DBEntityUI
             _table.DataSet.EndUndoGrouping()
         End Sub
 
-        Public Function AddColumnDef(colName As String) As DBColumnDef
+        Public Overloads Function AddColumnDef(colName As String) As DBColumnDef
             Dim def As New DBColumnDef(Table.Columns(colName))
             MyBase.AddColumnDef(def)
             Return def
@@ -158,7 +158,7 @@ Namespace DBEntityUI
         End Sub
 
         Private Function PassesAllFilters(row As DBEngine.DBRow) As Boolean
-            For Each filter In ValueEqualsFilters
+            For Each filter As KeyValuePair(Of Object, Object) In ValueEqualsFilters
                 ' Object.Equals needs matching boxed types, so an Int16 5 does not equal an Int32
                 ' 5. Two Nothing values count as equal.
                 If Not Object.Equals(row(filter.Key), filter.Value) Then
@@ -170,7 +170,7 @@ Namespace DBEntityUI
 
 
         Protected Sub ApplyFilterValuesToRow(row As DBEngine.DBRow)
-            For Each filter In ValueEqualsFilters
+            For Each filter As KeyValuePair(Of Object, Object) In ValueEqualsFilters
                 ' Overwrites the row's value in every filtered column.
                 row(filter.Key) = filter.Value
             Next

@@ -47,7 +47,6 @@ Public Class InfrastructureModelWriter
         End If
 
         If DbUtilities.ActiveRows(db.Tables("iCountVaryingEffort")).Any Then
-            writer.WritePropertyName("variableEffort")
             WriteVaryingEffort(writer, db)
         End If
 

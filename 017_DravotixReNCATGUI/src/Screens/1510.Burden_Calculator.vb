@@ -149,8 +149,8 @@ Namespace Screens
             End Function
 
             Protected Overrides Function CreateDefaultSorter() As IComparer
-                Dim gridSort As New MultiColumnRowComparer(_facTable, "FacilityCategoryID", "SortOrder")
-                Dim nonGridSort As New MultiColumnRowComparer(_nonGridFacTable, "FacilityCategoryID", "SortOrder")
+                Dim gridSort As New MultiColumnRowComparer(_facTable, {"FacilityCategoryID", "SortOrder"})
+                Dim nonGridSort As New MultiColumnRowComparer(_nonGridFacTable, {"FacilityCategoryID", "SortOrder"})
                 Return Comparer(Of Integer).Create(Function(f1 As Integer, f2 As Integer) As Integer
                                                        ' Mixed signs: descending order puts grid facilities
                                                        ' (positive) before non-grid ones (negative).

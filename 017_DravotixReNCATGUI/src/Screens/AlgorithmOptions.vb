@@ -9,12 +9,12 @@ Namespace Screens
         ''' Edits the iAlgorithmOptions table in place. Rows can't be added or removed, so only the
         ''' existing options rows are edited.
         ''' </summary>
-        Public Function CreateForm(dataSet As DBDataSet) As UIFormDefinitions.UIForm
+        Public Function CreateForm(dataSet As DBDataSet) As UIForm
             Dim tableView As New DBEntityUI.TableEntityView(dataSet.Tables("iAlgorithmOptions"))
             tableView.ExtendFinalColumn = False
             tableView.CanAddRemoveEntities = False
 
-            Dim solverColumn As IEntityView.Column = tableView.GetColumn("SolverName")
+            Dim solverColumn As DBEntityUI.TableEntityView.DBColumnDef = tableView.GetColumn("SolverName")
             ' Solver choices are a fixed list here, while the other lists below come from the JEGA
             ' OptionNames.
             solverColumn.DropDownList = {
@@ -23,24 +23,24 @@ Namespace Screens
                 "CBC"
             }
 
-            Dim crosserColumn As IEntityView.Column = tableView.GetColumn("CrosserName")
+            Dim crosserColumn As DBEntityUI.TableEntityView.DBColumnDef = tableView.GetColumn("CrosserName")
             ' Taking these lists from OptionNames keeps the choices in step with the names JEGA
             ' defines.
             crosserColumn.DropDownList = OptionNames.Crossers
 
-            Dim fitnessAssessorColumn As IEntityView.Column = tableView.GetColumn("FitnessAssessor")
+            Dim fitnessAssessorColumn As DBEntityUI.TableEntityView.DBColumnDef = tableView.GetColumn("FitnessAssessor")
             fitnessAssessorColumn.DropDownList = OptionNames.FitnessAssessors
 
-            Dim mutatorColumn As IEntityView.Column = tableView.GetColumn("MutationMethod")
+            Dim mutatorColumn As DBEntityUI.TableEntityView.DBColumnDef = tableView.GetColumn("MutationMethod")
             mutatorColumn.DropDownList = OptionNames.Mutators
 
-            Dim logLevelColumn As IEntityView.Column = tableView.GetColumn("LogLevel")
+            Dim logLevelColumn As DBEntityUI.TableEntityView.DBColumnDef = tableView.GetColumn("LogLevel")
             logLevelColumn.DropDownList = OptionNames.LogLevels
 
-            Dim nichingMethodColumn As IEntityView.Column = tableView.GetColumn("NichingMethod")
+            Dim nichingMethodColumn As DBEntityUI.TableEntityView.DBColumnDef = tableView.GetColumn("NichingMethod")
             nichingMethodColumn.DropDownList = OptionNames.Nichers
 
-            Dim gridForm As New Screens.frmSingleEntityGrid(tableView)
+            Dim gridForm As New frmSingleEntityGrid(tableView)
 
             Return gridForm
         End Function

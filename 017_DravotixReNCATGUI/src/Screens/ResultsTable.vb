@@ -212,7 +212,7 @@ Namespace Screens
                     ' example, 2 units in one subgrid and 1 in another give 3. Options are matched
                     ' by reference.
                     Dim countNewGensThisGO As Integer = design.MultiGrid.BaseGrid.SubGrids.SelectMany(Function(subg) subg.NewlyAddedGenerators, Function(subg, purchase) New With {.subg = subg, .purchase = purchase}).
-                    Where(Function(c) c.purchase.Item1 Is CType(ckey, GeneratorOption)).Select(Function(c) c.purchase.Item2).Sum()
+                    Where(Function(c) c.purchase.Item1 = CType(ckey, GeneratorOption)).Select(Function(c) c.purchase.Item2).Sum()
 
                     ' Zero purchases show as an empty cell instead of 0.
                     Return If(countNewGensThisGO > 0, CObj(countNewGensThisGO), Nothing)

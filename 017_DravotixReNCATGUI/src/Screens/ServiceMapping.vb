@@ -7,8 +7,7 @@ Friend Module ServiceMapping
         ' BenefitLevel gives the cell values.
         Dim view As New DBEntityUI.EntityGrid2DView(table.Columns("FacilityCategoryID"),
                                                     table.Columns("ServiceID"),
-                                                    table.Columns("BenefitLevel"),
-                                                    Nothing)
+                                                    table.Columns("BenefitLevel"))
         view.ExtendFinalColumn = False
         ' Rows with IsNonGrid False come first, since False sorts below True, and ties fall back
         ' to SortOrder. A grid row with SortOrder 5 precedes a non-grid row with SortOrder 1.

@@ -8,7 +8,7 @@ Friend Module Services
     ''' </summary>
     Public Function CreateForm(dataSet As DBEngine.DBDataSet) As UIForm
         Dim view As New TableEntityView(dataSet.Tables("iFacilityServices"))
-        Dim form As New Screens.frmSingleEntityGrid(view)
+        Dim form As New frmSingleEntityGrid(view)
         Return form
     End Function
 

@@ -2,12 +2,12 @@ Namespace Screens
 Module ThreatLineDamage
     Public Function CreateLineDamageForm(dataSet As DBEngine.DBDataSet) As UIForm
         Dim view = New LineDamageView(dataSet.Tables("iThreatLineDamage"))
-        Dim form As UIForm = New DBEntityUI.frmSingleEntityGrid(view) With {.Text = "Power Line Damage and Hardening"}
+        Dim form As UIForm = New frmSingleEntityGrid(view) With {.Text = "Power Line Damage and Hardening"}
         Return form
     End Function
 
     Private Class LineDamageView
-        Inherits DBEntityUI.AbstractEntityView
+        Inherits AbstractEntityView
 
         Private ReadOnly _table As DBEngine.DBTable
 
@@ -40,7 +40,7 @@ Module ThreatLineDamage
             Get
                 ' One grid row per active power line, keyed by line ID, whether or not it has any
                 ' damage rows.
-                Return From row In DBEngine.DbUtilities.ActiveRows(_lineTable) Select row("ID")
+                Return From row In DbUtilities.ActiveRows(_lineTable) Select row("ID")
             End Get
         End Property
 
@@ -74,7 +74,7 @@ Module ThreatLineDamage
                         Dim line_id As Integer = CInt(rkey)
                         Dim threat_id As Integer = CInt(ckey)
                         ' Checked when an active damage row exists for this line and threat pair.
-                        Return DBEngine.DbUtilities.ActiveRows(_table).Any(
+                        Return DbUtilities.ActiveRows(_table).Any(
                         Function(row)
                             Return row("PowerLineID") = line_id AndAlso row("ThreatProfileID") = threat_id
                         End Function)
@@ -108,10 +108,10 @@ Module ThreatLineDamage
                         Dim threat_id As Integer = CInt(ckey)
                         Dim is_enabled As Boolean = CBool(value)
                         Console.WriteLine($"Looking for line {line_id} in threat {threat_id}")
-                        For Each row In DBEngine.DbUtilities.ActiveRows(_table)
+                        For Each row In DbUtilities.ActiveRows(_table)
                             Console.WriteLine($"  Existing row: line {row("PowerLineID")} threat {row("ThreatProfileID")}")
                         Next
-                        Dim row_to_update = DBEngine.DbUtilities.ActiveRows(_table).FirstOrDefault(
+                        Dim row_to_update = DbUtilities.ActiveRows(_table).FirstOrDefault(
                             Function(row)
                                 Return CInt(row("PowerLineID")) = line_id AndAlso CInt(row("ThreatProfileID")) = threat_id
                             End Function)
@@ -137,8 +137,8 @@ Module ThreatLineDamage
             Throw New NotImplementedException()
         End Function
 
-        Private Shared Function CreateThreatProfileColumn(threat_row As DBEngine.DBRow) As DBEntityUI.IEntityView.Column
-            Return New DBEntityUI.ColumnDefBase With {
+        Private Shared Function CreateThreatProfileColumn(threat_row As DBEngine.DBRow) As IEntityView.Column
+            Return New ColumnDefBase With {
             .GroupName = "Threat Profiles",
             .Caption = CStr(threat_row("Name")),
             .DataType = GetType(Boolean),
@@ -147,7 +147,7 @@ Module ThreatLineDamage
         }
         End Function
 
-        Private Shared Iterator Function CreateInitialColumns(table As DBEngine.DBTable) As IEnumerable(Of DBEntityUI.IEntityView.Column)
+        Private Shared Iterator Function CreateInitialColumns(table As DBEngine.DBTable) As IEnumerable(Of IEntityView.Column)
             Dim line_table As DBEngine.DBTable
 
             ' Power Line name column
@@ -170,7 +170,7 @@ Module ThreatLineDamage
             Dim threat_table As DBEngine.DBTable = table.Columns("ThreatProfileID").ForeignKeyColumn.Table
 
             ' Append a column for each threat profile
-            For Each threat_row In From r In DBEngine.DbUtilities.ActiveRows(threat_table) Order By CInt(r("SortOrder"))
+            For Each threat_row In From r In DbUtilities.ActiveRows(threat_table) Order By CInt(r("SortOrder"))
                 Yield CreateThreatProfileColumn(threat_row)
             Next
         End Function
@@ -207,7 +207,7 @@ Module ThreatLineDamage
                 Case DBEngine.eRowAction.Remove
                     RemoveColumnDef(GetColumn(new_id))
                 Case DBEngine.eRowAction.Update
-                    Dim col As DBEntityUI.ColumnDefBase = DirectCast(GetColumn(new_id), DBEntityUI.ColumnDefBase)
+                    Dim col As ColumnDefBase = DirectCast(GetColumn(new_id), ColumnDefBase)
                     ' The caption is only assigned when the profile name actually differs.
                     If CStr(e.Row("Name")) <> col.Caption Then
                         col.Caption = CStr(e.Row("Name"))
