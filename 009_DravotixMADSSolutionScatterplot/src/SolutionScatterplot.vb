@@ -813,7 +813,10 @@ Public Class SolutionScatterplot
     ''' </summary>
     Private Function ChartPointToScreenPoint(chart_point As Point) As Point
         Dim pt As Point = chrtPlot.PointToScreen(chart_point)
-        LogicalToPhysicalPoint(Me.Handle, pt)
+        Try
+            LogicalToPhysicalPoint(Me.Handle, pt)
+        Catch ex As EntryPointNotFoundException ' no per-monitor DPI call (Mono): logical pixels are physical
+        End Try
         Return New Point(pt.X, pt.Y)
     End Function
 

@@ -213,8 +213,8 @@ Partial Friend Class AxisControl
         Dim pos = tssData.BottomPosition
         ' An equal position reports BottomClick. A higher one reports BottomIncrease, a lower one
         ' BottomDecrease.
-        Dim filter = If(pos = _botGrabPos, ParallelCoordinateControl.FilterOperation.BottomClick,
-                        If(_botGrabPos < pos, ParallelCoordinateControl.FilterOperation.BottomIncrease, ParallelCoordinateControl.FilterOperation.BottomDecrease))
+        Dim filter = If(pos = _botGrabPos, ParallelCoordinateControl.FilterOperation.NoChange,
+                        If(_botGrabPos < pos, ParallelCoordinateControl.FilterOperation.BottomButtonUp, ParallelCoordinateControl.FilterOperation.BottomButtonDown))
         Owner.OnEndFilter(Axis, filter)
     End Sub
 
@@ -228,8 +228,8 @@ Partial Friend Class AxisControl
         ' A top handle released where it was grabbed ends without OnEndFilter, although
         ' OnBeginFilter was already sent.
         If pos = _topGrabPos Then Return
-        Dim filter As ParallelCoordinateControl.FilterOperation = If(_topGrabPos < pos, ParallelCoordinateControl.FilterOperation.TopIncrease,
-                                                                        ParallelCoordinateControl.FilterOperation.TopDecrease)
+        Dim filter As ParallelCoordinateControl.FilterOperation = If(_topGrabPos < pos, ParallelCoordinateControl.FilterOperation.TopButtonUp,
+                                                                        ParallelCoordinateControl.FilterOperation.TopButtonDown)
         Owner.OnEndFilter(Axis, filter)
     End Sub
 
@@ -259,6 +259,12 @@ Partial Friend Class AxisControl
             Invalidate(GetLabelRectangle())
         ElseIf e.PropertyName = "AllowSliding" Then
             ManageSliderButtons()
+        Else ' Mono's BindingSource does not follow PropertyChanged: the bound values are read here
+            tssData.SuspendEvents()
+            For Each b As Binding In tssData.DataBindings.Cast(Of Binding).Concat(DataBindings.Cast(Of Binding))
+                b.ReadValue()
+            Next
+            tssData.ResumeEvents()
         End If
     End Sub
 

@@ -71,9 +71,19 @@ Public Class Line
         End Set
     End Property
 
-    Protected Friend ReadOnly Property WantVisible As Boolean
+    Protected Friend Property WantVisible As Boolean
         Get
             Return _wantVisible
+        End Get
+        Friend Set(value As Boolean)
+            _wantVisible = value
+        End Set
+    End Property
+
+    ''' <summary> l(setWant) reads Visible(setWant) </summary>
+    Default Public ReadOnly Property IsVisible(setWant As Boolean) As Boolean
+        Get
+            Return Visible(setWant)
         End Get
     End Property
 

@@ -221,7 +221,7 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Friend Sub OnLineChangedColor(ByVal l As Line)
-    Me.RebuildLines()
+    If Me.FiringColorChangedEvent Then Me.RebuildLines()
   End Sub
 
   Friend Sub OnLineChangedWidth(ByVal l As Line)
@@ -570,10 +570,13 @@ Partial Public Class ParallelCoordinateControl
     MyBase.OnLoad(e)
   End Sub
 
-  Protected ReadOnly Property FiringSelectionEvents() As Boolean
+  Protected Property FiringSelectionEvents() As Boolean
     Get
       Return Me._bools(16)
     End Get
+    Set(ByVal value As Boolean)
+      Me._bools(16) = value
+    End Set
   End Property
 
   Protected Sub ManageColorMenu()

@@ -490,9 +490,9 @@ Partial Public Class ParallelCoordinateControl
     End Function
 
     Private Sub ResetStatusLabelContents()
-        ' Runs only while _bools(BoolProperties.ControlLoading) is True. The same guard is used by
+        ' Runs only while _bools(Bools.Loaded) is True. The same guard is used by
         ' ReloadGrids and the axis insert and remove routines.
-        If _bools(BoolProperties.ControlLoading) = False Then
+        If _bools(Bools.Loaded) = False Then
             Exit Sub
         End If
 
@@ -727,7 +727,7 @@ Partial Public Class ParallelCoordinateControl
     Private Sub ReloadGrids()
         'Do to the complexity of this routine, start by disallowing reentrancy for drawing
         'these structures when it is not yet time to do so.
-        If _bools(BoolProperties.ControlLoading) = False Then
+        If _bools(Bools.Loaded) = False Then
             Exit Sub
         End If
 
@@ -748,7 +748,7 @@ Partial Public Class ParallelCoordinateControl
 
 #Region "Axis Control Management"
     Private Sub InsertAxisGraphics(ByVal index As Integer, Optional ByVal reposition As Boolean = True)
-        If _bools(BoolProperties.ControlLoading) = False Then
+        If _bools(Bools.Loaded) = False Then
             Exit Sub
         End If
 
@@ -771,7 +771,7 @@ Partial Public Class ParallelCoordinateControl
     End Sub
 
     Private Sub RemoveAxisGraphics(ByVal index As Integer, Optional ByVal reposition As Boolean = True)
-        If _bools(BoolProperties.ControlLoading) = False Then
+        If _bools(Bools.Loaded) = False Then
             Exit Sub
         End If
 
@@ -843,7 +843,7 @@ Partial Public Class ParallelCoordinateControl
         ' Columns track their axis control's width, one pixel less for the column at index 0.
         Dim nbrEndCols As Integer = If(index = 0, 1, 0)
 
-        _bools(BoolProperties.GridEventsShielded) = False
+        _bools(Bools.ValidateGrids) = False
 
         ' DataGridView refuses rows while it has no columns, so RowCount is set only after a
         ' column has been inserted into a grid that started empty.
@@ -888,13 +888,13 @@ Partial Public Class ParallelCoordinateControl
         ResetLowerGridValues(index)
         ResetUpperGridValues(index)
 
-        _bools(BoolProperties.GridEventsShielded) = True
+        _bools(Bools.ValidateGrids) = True
     End Sub
 
     Private Sub axis_PropertyChanged(ByVal sender As Object, _
         ByVal e As PropertyChangedEventArgs)
 
-        If _bools(BoolProperties.ControlLoading) = False OrElse e.PropertyName <> "Caption" Then
+        If _bools(Bools.Loaded) = False OrElse e.PropertyName <> "Caption" Then
             Exit Sub
         End If
 

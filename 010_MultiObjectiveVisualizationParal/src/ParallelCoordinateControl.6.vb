@@ -432,6 +432,46 @@ Partial Public Class ParallelCoordinateControl
         NoChange = 5
     End Enum
     ''' <summary>
+    ''' Grid rows: the upper grid holds Max (row 0) over Top (row 1), the lower grid Bottom (row 0)
+    ''' over Min (row 1).
+    ''' </summary>
+    Friend Enum FilterRow
+        Max = 0
+        Top = 1
+        Bottom = 0
+        Min = 1
+    End Enum
+
+    ''' <summary>
+    ''' Me(flag) reads and writes a state flag; Redraw goes through the Redraw property, so turning
+    ''' it back on rebuilds the lines.
+    ''' </summary>
+    Default Friend Property Item(ByVal flag As Bools) As Boolean
+        Get
+            Return If(flag = Bools.Redraw, Me.Redraw, Me._bools(flag))
+        End Get
+        Set(ByVal value As Boolean)
+            If flag = Bools.Redraw Then Me.Redraw = value Else Me._bools(flag) = value
+        End Set
+    End Property
+
+    Private _firingColorChanged As Boolean = True
+    ''' <summary>
+    ''' While False, a line's colour change does not rebuild the lines; setting it back to True
+    ''' rebuilds them once.
+    ''' </summary>
+    Private Property FiringColorChangedEvent() As Boolean
+        Get
+            Return Me._firingColorChanged
+        End Get
+        Set(ByVal value As Boolean)
+            Me._firingColorChanged = value
+            If value Then Me.RebuildLines()
+        End Set
+    End Property
+
+    Public Property AllowUserToChangeLinesVisibility() As Boolean = True
+    ''' <summary>
     ''' The scheme is reassigned only if it wasn't Constant already or the colour really changed.
     ''' Re-picking the same colour under Constant leaves the scheme as it is.
     ''' </summary>
@@ -680,7 +720,7 @@ Partial Public Class ParallelCoordinateControl
     ''' Values index _bools. A new member past 17 also needs the BitArray in the constructor
     ''' enlarged.
     ''' </summary>
-    Private Enum Bools As Byte
+    Friend Enum Bools As Byte
         GradBackColor = 0
         AxisSliding = 1
         RealTimeFilter = 2

@@ -10,8 +10,9 @@ Public Class frmDoubleEntityGrid
     Public Sub New(leftView As IEntityView, rightView As IEntityView)
         MyBase.New()
         Me.Text = rightView.Caption
-        Dim split As New SplitContainer() With {.Dock = DockStyle.Fill, .SplitterDistance = 250}
+        Dim split As New SplitContainer() With {.Dock = DockStyle.Fill}
         Me.Controls.Add(split)
+        split.SplitterDistance = 250
         Me.LeftGrid = AddGrid(leftView, split.Panel1)
         Me.Grid = AddGrid(rightView, split.Panel2)
     End Sub
