@@ -605,6 +605,8 @@ Partial Public Class frmMainMDI
       form.MdiParent = Me
       form.WindowState = FormWindowState.Maximized
       form.Show()
+      ' Mono does not raise MdiChildActivate when an open child only gets the focus.
+      form.Activate()
       form.Focus()
       UpdateMainMenu(False)
       Cursor = Cursors.Default

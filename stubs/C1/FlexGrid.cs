@@ -165,7 +165,7 @@ namespace C1.Win.C1FlexGrid
         {
             object v = GetData(row, col);
             IDictionary map = Cols[col].DataMap;
-            if (map != null && v != null && map.Contains(v)) v = map[v];
+            if (map != null && v != null && row >= Rows.Fixed && map.Contains(v)) v = map[v];
             else if (v is IFormattable f && !string.IsNullOrEmpty(Cols[col].Format)) return f.ToString(Cols[col].Format, CultureInfo.CurrentCulture);
             return Convert.ToString(v, CultureInfo.CurrentCulture) ?? "";
         }

@@ -122,7 +122,9 @@ Module ThreatFacilityDamage
             Get
                 ' This getter has a side effect. It switches the active facility and damage
                 ' tables, and every later cell read or write uses whichever pair it chose.
-                Dim activeCatID = ValueEqualsFilters(ColKeys.FacilityCategory)
+                Dim activeCatID As Object = Nothing
+                ' Before a category is selected (or when there is none) no facility is shown.
+                If Not ValueEqualsFilters.TryGetValue(ColKeys.FacilityCategory, activeCatID) OrElse activeCatID Is Nothing Then Return Enumerable.Empty(Of Object)()
                 If DirectCast(_categoryTable.Lookups(DirectCast(activeCatID, Integer))("IsNonGrid"), Boolean) Then
                     _activeFacilityTable = _nonGridFacilityTable
                     _activeDamageTable = _nonGridDamageTable

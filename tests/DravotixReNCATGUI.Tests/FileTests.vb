@@ -1,0 +1,93 @@
+Imports System.IO
+
+''' <summary>Issue 11: the File jobs on project files, through the main window's handlers.</summary>
+<Collection("Main window")>
+Public Class FileTests
+    Private ReadOnly _main As MainWindow
+
+    Public Sub New(main As MainWindow)
+        _main = main
+    End Sub
+
+    ''' <summary>Adds a row on the active screen's grid and types values into it.</summary>
+    Private Sub AddRow(grid As EntityGrid, table As String, ParamArray values() As Object)
+        _main.Click("tsEditAddRow")
+        For i = 0 To values.Length - 1 Step 2
+            grid(grid.Row, _main.Col(grid, table, CStr(values(i)))) = values(i + 1)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub NewProjectFilledSavedClosedAndOpenedAgainKeepsItsData()
+        _main.NewFile()
+        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Line A")
+        AddRow(_main.OpenScreen("Population Blocks").Grid, "iPopulationBlocks", "Name", "Block 1")
+        Dim file = Path.Combine(_main.Dir, "project.rencat")
+
+        Dim shown = _main.Modal(Sub() _main.Click("tsFileSaveAs"), file, DialogResult.Yes)
+        Assert.True(IO.File.Exists(file), String.Join(" / ", shown))
+        Assert.Contains("project.rencat - ReNCAT", _main.Form.Text)
+        Assert.False(_main.Model.IsDirty)
+
+        _main.Click("tsFileClose")
+        Assert.Empty(_main.Form.MdiChildren)
+        Assert.Equal(ApplicationState.eRunState.NoModel, ApplicationState.RunState)
+
+        shown = _main.Modal(Sub() _main.Click("tsFileOpen"), file)
+        Assert.Empty(shown)
+        Assert.Equal("Line A", _main.Table("iPowerLines").Rows(0)("Name"))
+        Assert.Equal("Block 1", _main.Table("iPopulationBlocks").Rows(0)("Name"))
+        Assert.Equal(ApplicationState.eRunState.Editing, ApplicationState.RunState)
+        Dim screen = _main.OpenScreen("Power Lines")
+        Assert.Equal("Line A", screen.Grid(screen.Grid.Rows.Fixed, _main.Col(screen.Grid, "iPowerLines", "Name")))
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesTheEnteredDataAsJson()
+        _main.NewFile()
+        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Export Line")
+        Dim file = IO.Path.Combine(_main.Dir, "export.json")
+        Dim shown = _main.Modal(Sub() _main.Click("tsFileExport"), file, DialogResult.OK)
+        Assert.Equal({"Export Complete"}, shown)
+        Assert.Contains("""Export Line""", IO.File.ReadAllText(file))
+    End Sub
+
+    <Fact>
+    Public Sub RunDiagnosticsListsAFacilityWithoutAPowerLine()
+        _main.NewFile()
+        Dim screen = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        screen.LeftGrid.Focus()
+        AddRow(screen.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
+        screen.Grid.Focus()
+        AddRow(screen.Grid, "iFacilities", "Name", "General")
+        Dim shown = _main.Modal(Sub() _main.Click("tsProjectRunDiagnostics"), DialogResult.OK)
+
+        Assert.Equal({"1 warning was found."}, shown)
+        Dim errors = _main.Form.fgError
+        Assert.Equal(2, errors.Rows.Count)
+        Assert.Equal("Facility must be associated with a power line", errors(1, 3))
+        Assert.True(_main.Form.tbPageError.TabVisible)
+    End Sub
+
+    <Fact>
+    Public Sub AnOlderFileIsUpgradedOnOpen()
+        _main.NewFile()
+        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Old Line")
+        Dim file = IO.Path.Combine(_main.Dir, "old.rencat")
+        _main.Modal(Sub() _main.Click("tsFileSaveAs"), file, DialogResult.Yes)
+        _main.Click("tsFileClose")
+        ' The file as version 2.2.2 wrote it: no IsActivated column.
+        Dim provider As New DbProviderMdb64(file)
+        provider.Open()
+        provider.ExecuteSql("ALTER TABLE oGridFacilityConnection DROP COLUMN IsActivated")
+        provider.ExecuteSql("UPDATE DatabaseVersionInfo SET Build = 2")
+        provider.Close()
+
+        Dim upgraded = IO.Path.Combine(_main.Dir, "upgraded.rencat")
+        Dim shown = _main.Modal(Sub() _main.Click("tsFileOpen"), file, DialogResult.Yes, upgraded)
+        Assert.Single(shown)
+        Assert.Equal(FileVersionManager.eVersionStatus.Matches, New RencatFileVersionManager(upgraded).CheckFileVersion())
+        Assert.Equal("Old Line", _main.Table("iPowerLines").Rows(0)("Name"))
+        Assert.Contains("upgraded.rencat", _main.Form.Text)
+    End Sub
+End Class
