@@ -278,7 +278,7 @@ Public Class EntityGrid
     Public Sub Duplicate() Implements IOperationTarget.Duplicate
         If _view Is Nothing OrElse Not _view.CanAddRemoveEntities OrElse Not _view.BeforeAddEntities() Then Return
         Dim sources = SelectedDataRows.Select(Function(r) Me.Rows(r).UserData).ToList()
-        Dim editable = Enumerable.Range(0, Me.Cols.Count).Where(Function(c) Me.Cols(c).AllowEditing).Select(Function(c) Me.Cols(c).UserData).ToList()
+        Dim editable = Enumerable.Range(0, Me.Cols.Count).Where(Function(c) Me.Cols(c).AllowEditing AndAlso Not _view.Columns(c).IsSortOrder).Select(Function(c) Me.Cols(c).UserData).ToList()
         _view.BeginModificationSet()
         Try
             For Each source In sources

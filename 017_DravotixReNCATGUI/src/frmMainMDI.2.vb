@@ -48,6 +48,8 @@ Partial Public Class frmMainMDI
         ' Must be created before UpdateMainMenu runs, because that method sets
         ' moAppSetting.Enable.
         moAppSetting = New ApplicationSettings(GlobalSettings.ProductKey, Me, tsFileMRU)
+        ' Mono sizes an auto-sized ToolStripPanel to its first row only, which hides the toolbar.
+        ToolStripPanel.AutoSize = False
         ' Adjust for theme
         C1DockingTabLeft.BackColor = ProfessionalColors.ToolStripGradientBegin
         C1DockingTabPageNavigation.BackColor = ProfessionalColors.ToolStripGradientBegin
@@ -107,6 +109,8 @@ Partial Public Class frmMainMDI
             Exit Sub
         End If
         e.Cancel = Not Me.FileClose()
+        ' Window bounds and the recent files are kept for the next run.
+        If Not e.Cancel Then moAppSetting.SaveSettings()
         MyBase.OnFormClosing(e)
     End Sub
 

@@ -30,6 +30,8 @@ Public MustInherit Class DBProvider
     ''' <summary>Copies the database file to path.</summary>
     Public Sub CreateCopy(path As String)
         IO.File.Copy(FilePath, path, True)
+        ' The copy of a read-only file is the new file Save As writes to.
+        IO.File.SetAttributes(path, IO.File.GetAttributes(path) And Not IO.FileAttributes.ReadOnly)
     End Sub
 
     ''' <summary>Creates the schema table in the database (Access DDL; foreign keys are kept by the program, not the file).</summary>

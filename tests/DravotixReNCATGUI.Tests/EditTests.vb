@@ -64,4 +64,70 @@ Public Class EditTests
         _main.Click("tsFillRight")
         Assert.Equal(7.5, _main.Table("iPowerLines").Rows(0)("Capacity"))
     End Sub
+
+    ''' <summary>Adds a row on a grid and types values into it.</summary>
+    Private Sub AddRow(grid As EntityGrid, table As String, ParamArray values() As Object)
+        grid.Focus()
+        _main.Click("tsEditAddRow")
+        For i = 0 To values.Length - 1 Step 2
+            grid(grid.Row, _main.Col(grid, table, CStr(values(i)))) = values(i + 1)
+        Next
+    End Sub
+
+    Private Function Count(table As String) As Integer
+        Return DbUtilities.ActiveRows(_main.Table(table)).Count()
+    End Function
+
+    <Fact>
+    Public Sub DeleteRowCascadesDuplicateRowGoesLastAndTheContextMenuFiltersBySelection()
+        _main.NewFile()
+        Dim lines = _main.OpenScreen("Power Lines").Grid
+        For Each line In {"L1", "L2", "L3"}
+            AddRow(lines, "iPowerLines", "Name", line)
+        Next
+        Dim l1 = _main.Table("iPowerLines").Rows(0)("ID")
+        AddRow(_main.OpenScreen("Switches").Grid, "iSimpleSwitches", "Name", "S1", "PowerLineID1", l1)
+        Dim upgrades = DirectCast(_main.OpenScreen("Power Line Capacity Upgrades"), frmDoubleEntityGrid)
+        upgrades.LeftGrid.Select(upgrades.LeftGrid.Rows.Fixed, 0)
+        AddRow(upgrades.Grid, "iPowerLineUpgrades")
+        Dim facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
+        AddRow(facilities.Grid, "iFacilities", "Name", "F1", "PowerLineID", l1)
+        ' A new service or category adds its service-mapping rows.
+        AddRow(_main.OpenScreen("Services").Grid, "iFacilityServices", "Name", "Water")
+        facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Schools")
+        Assert.Equal(2, Count("iBenefitMap"))
+
+        ' Deleting a line deletes its upgrades and clears the switch and facility that used it.
+        lines = _main.OpenScreen("Power Lines").Grid
+        lines.Select(lines.Rows.Fixed, 0)
+        _main.Click("tsEditDeleteRow")
+        Assert.Equal({"L2", "L3"}, _main.Names("iPowerLines"))
+        Assert.Equal(0, Count("iPowerLineUpgrades"))
+        Assert.Null(_main.Table("iSimpleSwitches").Rows(0)("PowerLineID1"))
+        Assert.Null(_main.Table("iFacilities").Rows(0)("PowerLineID"))
+
+        ' The copy takes the next sort order, so it shows last.
+        lines.Select(lines.Rows.Fixed, 0)
+        _main.Click("tsEditDuplicateRow")
+        Dim name = _main.Col(lines, "iPowerLines", "Name")
+        Dim shown = Function() Enumerable.Range(lines.Rows.Fixed, lines.Rows.Count - lines.Rows.Fixed).Select(Function(r) CStr(lines(r, name))).ToArray()
+        Assert.Equal({"L2", "L3", "L2"}, shown())
+
+        lines.Select(lines.Rows.Fixed, name)
+        Dim menu = lines.ContextMenuStrip
+        menu.Items("tscFilterSelection").PerformClick()
+        Assert.Equal({"L2", "L2"}, shown())
+        menu.Items("tscRemoveFilter").PerformClick()
+        Assert.Equal({"L2", "L3", "L2"}, shown())
+
+        ' Deleting a category deletes its facilities and service-mapping rows.
+        facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        facilities.LeftGrid.Focus()
+        facilities.LeftGrid.Select(facilities.LeftGrid.Rows.Fixed, 0)
+        _main.Click("tsEditDeleteRow")
+        Assert.Equal(0, Count("iFacilities"))
+        Assert.Equal(1, Count("iBenefitMap"))
+    End Sub
 End Class

@@ -90,4 +90,48 @@ Public Class FileTests
         Assert.Equal("Old Line", _main.Table("iPowerLines").Rows(0)("Name"))
         Assert.Contains("upgraded.rencat", _main.Form.Text)
     End Sub
+
+    <Fact>
+    Public Sub SaveAndCloseWithTheOfferToSaveKeepEditsAndRecentFilesOutliveTheWindow()
+        _main.NewFile()
+        Dim grid = _main.OpenScreen("Power Lines").Grid
+        AddRow(grid, "iPowerLines", "Name", "A")
+        Dim file = Path.Combine(_main.Dir, "saved.rencat")
+        _main.Modal(Sub() _main.Click("tsFileSaveAs"), file, DialogResult.Yes)
+        AddRow(grid, "iPowerLines", "Name", "B")
+        Assert.Empty(_main.Modal(Sub() _main.Click("tsFileSave")))
+        Assert.False(_main.Model.IsDirty)
+        AddRow(grid, "iPowerLines", "Name", "C")
+        Assert.Equal({Message.FileDirty}, _main.Modal(Sub() _main.Click("tsFileClose"), DialogResult.Yes))
+        Assert.Empty(_main.Form.MdiChildren)
+
+        ' A file dropped on the window opens; a read-only one warns and saves only as a new file.
+        IO.File.SetAttributes(file, FileAttributes.ReadOnly)
+        Assert.Equal(2, _main.Drop(_main.Form, file, DialogResult.OK, DialogResult.OK).Count)
+        Assert.Equal({"A", "B", "C"}, _main.Names("iPowerLines"))
+        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "D")
+        Dim copy = Path.Combine(_main.Dir, "copy.rencat")
+        Assert.Equal({String.Format(Message.FileSaveReadOnly, file)}, _main.Modal(Sub() _main.Click("tsFileSave"), DialogResult.Yes, copy))
+        Assert.Contains("copy.rencat - ReNCAT", _main.Form.Text)
+        Assert.False(New FileInfo(copy).IsReadOnly)
+
+        ' Recent files are kept between runs: one window opens the file and closes, the next lists it.
+        Dim windows = {New frmMainMDI(), New frmMainMDI()}
+        Try
+            windows(0).Show()
+            _main.Drop(windows(0), copy)
+            _main.Modal(AddressOf windows(0).Close)
+            windows(1).Show()
+            Dim mru = MainWindow.Member(Of ToolStripMenuItem)(windows(1), "tsFileMRU")
+            Dim recent = mru.GetCurrentParent().Items.OfType(Of ToolStripMenuItem)().Single(Function(i) CStr(i.Tag) = "MRU" AndAlso i.ToolTipText = copy)
+            Assert.Empty(_main.Modal(AddressOf recent.PerformClick))
+            Dim model = MainWindow.Member(Of RencatDbModel)(windows(1), "moDataModel")
+            Assert.Equal({"A", "B", "C", "D"}, DbUtilities.ActiveRows(model.DataSet.Tables("iPowerLines")).Select(Function(r) CStr(r("Name"))))
+            _main.Modal(AddressOf windows(1).Close)
+        Finally
+            UI.Utilities.TopLevelForm = _main.Form
+            UI.Utilities.DataModel = _main.Model
+            ApplicationState.ResultsProvider = _main.Model.ResultsStateProvider
+        End Try
+    End Sub
 End Class

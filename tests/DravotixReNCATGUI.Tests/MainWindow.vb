@@ -66,6 +66,18 @@ Public Class MainWindow
         Return Enumerable.Range(0, grid.Cols.Count).First(Function(c) Object.Equals(grid.Cols(c).UserData, index))
     End Function
 
+    ''' <summary>Drops a file on a main window as the shell does, answering the messages it shows.</summary>
+    Public Function Drop(target As frmMainMDI, file As String, ParamArray answers() As Object) As List(Of String)
+        Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+        Dim onDrop = GetType(Control).GetMethod("OnDragDrop", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Return Modal(Sub() onDrop.Invoke(target, {e}), answers)
+    End Function
+
+    ''' <summary>The names of a table's active rows, in table order.</summary>
+    Public Function Names(table As String) As String()
+        Return DbUtilities.ActiveRows(Me.Table(table)).Select(Function(r) CStr(r("Name"))).ToArray()
+    End Function
+
     ''' <summary>File > New, answering No to the offer to save a changed project.</summary>
     Public Sub NewFile()
         Modal(Sub() Click("tsFileNew"), DialogResult.No)

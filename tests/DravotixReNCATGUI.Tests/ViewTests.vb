@@ -1,0 +1,59 @@
+''' <summary>Issue 11: a wrong value typed in a cell, the super-user keys, View, Windows and Help.</summary>
+<Collection("Main window")>
+Public Class ViewTests
+    Private ReadOnly _main As MainWindow
+
+    Public Sub New(main As MainWindow)
+        _main = main
+    End Sub
+
+    <Fact>
+    Public Sub WrongTypeIsReportedAndTheKeysViewWindowsAndAboutWork()
+        _main.NewFile()
+        Dim grid = _main.OpenScreen("Power Lines").Grid
+        _main.Click("tsEditAddRow")
+        Dim capacity = _main.Col(grid, "iPowerLines", "Capacity")
+        Assert.Equal({"Input string was not in a correct format."}, _main.Modal(Sub() grid(grid.Row, capacity) = "abc", DialogResult.OK))
+        Assert.Null(_main.Table("iPowerLines").Rows(0)("Capacity"))
+        Assert.Null(grid(grid.Row, capacity))
+
+        ' Up Up Down Down Left Right Left Right on the navigation menu toggles super-user mode.
+        Dim nav = MainWindow.Member(Of Control)(_main.Form, "fgNavInput")
+        Dim keyUp = GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        For Each key In {Keys.Up, Keys.Up, Keys.Down, Keys.Down, Keys.Left, Keys.Right, Keys.Left, Keys.Right}
+            keyUp.Invoke(nav, {New KeyEventArgs(key)})
+        Next
+        Assert.True(ApplicationState.IsInSuperUserMode)
+
+        ' The toolbar shows below the menu, inside its panel, and hides again.
+        Dim toolbar = MainWindow.Member(Of ToolStrip)(_main.Form, "ToolMain")
+        Assert.True(toolbar.Visible)
+        Assert.True(toolbar.Bottom <= toolbar.Parent.Height, $"{toolbar.Bounds} in {toolbar.Parent.Bounds}")
+        _main.Click("tsToolbar")
+        Assert.False(toolbar.Visible)
+        _main.Click("tsToolbar")
+        _main.Click("tsStatusBar")
+        Assert.False(MainWindow.Member(Of Control)(_main.Form, "StatusMain").Visible)
+        _main.Click("tsStatusBar")
+        _main.Click("tsViewErrors")
+        Assert.True(_main.Form.tbPageError.TabVisible)
+        _main.Click("tsbViewAutoSizeColumn")
+        Assert.True(grid.Cols(_main.Col(grid, "iPowerLines", "Name")).Width > 0)
+
+        Dim switches = _main.OpenScreen("Switches")
+        _main.Click("tsWindowsTileVertically")
+        _main.Click("tsWindowsNext")
+        Assert.NotSame(switches, _main.Form.ActiveMdiChild)
+        _main.Click("tsWindowPrevious")
+        Assert.Same(switches, _main.Form.ActiveMdiChild)
+        _main.Click("tsWindowsCloseAll")
+        Assert.DoesNotContain(_main.Form.MdiChildren, Function(f) f.Visible)
+
+        Dim about As String = Nothing
+        _main.Modal(Sub() _main.Click("tsHelpAbout"), New Action(Of Form)(Sub(f)
+                                                                              about = f.Controls("lbHeading").Text
+                                                                              f.Close()
+                                                                          End Sub))
+        Assert.StartsWith("ReNCAT" & vbCrLf & "Version 2.2.3", about)
+    End Sub
+End Class
