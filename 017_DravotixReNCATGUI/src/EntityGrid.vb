@@ -41,12 +41,25 @@ Public Class EntityGrid
         Set(value As IEntityView)
             _view = value
             _gridFilters.Clear()
-            If _contextMenu IsNot Nothing Then _contextMenu.Dispose()
-            _contextMenu = If(value Is Nothing, Nothing, New ContextMenuBuilder(Me))
-            Me.ContextMenuStrip = If(_contextMenu Is Nothing, Nothing, _contextMenu.TargetContextMenu)
+            If IsHandleCreated Then AttachContextMenu()
             LoadView()
         End Set
     End Property
+
+    ''' <summary>
+    ''' The view's own operations may be added after the grid is made, so the context menu is built
+    ''' once the grid is shown.
+    ''' </summary>
+    Protected Overrides Sub OnHandleCreated(e As EventArgs)
+        MyBase.OnHandleCreated(e)
+        AttachContextMenu()
+    End Sub
+
+    Private Sub AttachContextMenu()
+        If _contextMenu IsNot Nothing Then _contextMenu.Dispose()
+        _contextMenu = If(_view Is Nothing, Nothing, New ContextMenuBuilder(Me))
+        Me.ContextMenuStrip = If(_contextMenu Is Nothing, Nothing, _contextMenu.TargetContextMenu)
+    End Sub
 
 #Region "Loading"
 

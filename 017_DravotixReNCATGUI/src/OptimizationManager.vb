@@ -216,7 +216,9 @@ Public Class OptimizationManager
         _startTime = Now
         RunState = eRunState.Running
 
-        Dim model = Await DBDataSetModelBuilder.BuildModelAsync(dataSet)
+        ' A warm start adds to the kept results, which hold the model their designs were built on.
+        Dim model = results.Model
+        If Not results.HasResults Then model = Await DBDataSetModelBuilder.BuildModelAsync(dataSet)
         Dim solution = Await RunJegaOptimizationAsync(model, dataSet, progress, cancel)
 
         ' A Nothing solution returns False and leaves results unchanged.
