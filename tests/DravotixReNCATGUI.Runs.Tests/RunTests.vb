@@ -63,6 +63,12 @@ Public Class RunTests
                     Assert.NotEmpty(burdens)
                     CheckResultScreens(g, burdens)
 
+                    ' A warm run keeps these designs and adds its own, on the same model.
+                    Await g.RunOptimization("tsProjectWarmRun")
+                    Gui.Press(Application.OpenForms.OfType(Of frmOptimizationExecution)().Single().btnClose)
+                    Assert.Equal(burdens, DesignBurdens(g).Take(burdens.Length))
+                    burdens = DesignBurdens(g)
+
                     g.FileName = file
                     g.Field(Of SaveFileDialog)("FileSaveAsDlg").InitialDirectory = Path.GetTempPath()
                     g.Click("tsFileSaveAs")
