@@ -289,7 +289,7 @@ namespace Dravotix.ANOMLE.HighsSolver
             switch (domain)
             {
                 case DecisionDomain.Binary:
-                // Binary maps to integer. Its 0 to 1 range has to come from the bounds passed in.
+                // Binary maps to integer. Its 0 to 1 range comes from the clamp in AddDecisionVariable.
                 case DecisionDomain.Integer:
                     return HighsIntegrality.kInteger;
                 default:

@@ -294,10 +294,6 @@ Public Class AxisCollection
         Return _pcc.OnInsertAxis(_guts.Count)
     End Function
 
-    Public Function Insert(index As Integer) As Axis
-        Return _pcc.OnInsertAxis(index)
-    End Function
-
     Public Function Remove(index As Integer) As Axis
         Return _pcc.OnRemoveAxis(index)
     End Function

@@ -82,7 +82,7 @@ Public Class OptimizationManager
 
     Public ReadOnly Property EvaluationCount As Integer
         Get
-            ' Only valid during a run: _jega is Nothing before the first run and is cleared when
+            ' 0 outside a run: _jega is Nothing before the first run and is cleared when
             ' optimization completes.
             Return If(_jega?.EvaluationCount, 0)
         End Get
@@ -199,7 +199,7 @@ Public Class OptimizationManager
             RaiseEvent OptimizationComplete(Me, sucess)
         End If
         ' When the event was posted, subscribers run after this line, so they find _jega cleared
-        ' and EvaluationCount unusable.
+        ' and EvaluationCount at 0.
         _jega = Nothing
 
     End Sub

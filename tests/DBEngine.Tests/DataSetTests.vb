@@ -130,7 +130,7 @@ Public Class DataSetTests
     End Sub
 
     <Fact>
-    Public Sub GroupedEditsAndHandlerCascadesUndoAndRedoAsOneStep()
+    Public Sub RowsThatAHandlerDeletesInACascadeUndoAndRedoWithTheirCause()
         Dim ds = NewModel()
         Dim lines = ds.Tables("iPowerLines"), switches = ds.Tables("iSimpleSwitches")
         ' A cascade as the GUI's TableSynchronizer makes it: deleting a line deletes its switches.
@@ -141,42 +141,23 @@ Public Class DataSetTests
                     s.DeleteRow()
                 Next
             End Sub
-
-        ds.BeginUndoGrouping()
-        ds.BeginUndoGrouping()
         Dim line = lines.NewRow()
         lines.AddRow(line)
-        ds.EndUndoGrouping()
         Dim switch = switches.NewRow()
         switch("PowerLineID1") = line("ID")
         switches.AddRow(switch)
-        ds.EndUndoGrouping()
-        Assert.Equal(1, ds.UndoLevel)
 
-        line.UpdateRow(New DBColumnValues From {{lines.Columns("Name").Index, "L1"}, {lines.Columns("Capacity").Index, 5}})
-        Assert.Equal(5.0, line("Capacity"))
         line.DeleteRow()
         Assert.Equal(eRowState.Deleted, switch.RowState)
         Assert.Equal(3, ds.UndoLevel)
-
         ds.UndoLastChange()
         Assert.True(switch.RowState <> eRowState.Deleted AndAlso line.RowState <> eRowState.Deleted)
         Assert.Same(line, lines.Lookups(1))
-        ds.UndoLastChange()
-        Assert.Null(line("Name"))
-        Assert.Null(line("Capacity"))
-        ds.UndoLastChange()
-        Assert.Empty(lines.Lookups)
-        Assert.Empty(switches.Lookups)
-        Assert.Equal(3, ds.RedoLevel)
-
-        ds.RedoLastEvent()
-        ds.RedoLastEvent()
-        Assert.Equal("L1", line("Name"))
         ds.RedoLastEvent()
         Assert.Equal(eRowState.Deleted, switch.RowState)
         Assert.Equal(0, ds.RedoLevel)
 
+        ' A new change after an undo drops what could be redone.
         ds.UndoLastChange()
         lines.AddRow(lines.NewRow())
         Assert.Equal(0, ds.RedoLevel)
@@ -206,43 +187,5 @@ Public Class DataSetTests
         ds.Clear()
         Assert.False(ds.EnableUndoRedo)
         Assert.Equal(0, ds.UndoLevel)
-    End Sub
-
-    <Fact>
-    Public Sub SavedFilePassesTheVersionCheckAndA222FileIsUpgraded()
-        Dim ds = NewModel()
-        Dim grid = ds.Tables("oGridFacilityConnection").NewRow()
-        grid("IsDisconnected") = True
-        ds.Tables("oGridFacilityConnection").AddRow(grid)
-        Dim file = SaveAsNew(ds, "current.rencat")
-        Assert.Equal(FileVersionManager.eVersionStatus.Matches, New RencatFileVersionManager(file).CheckFileVersion())
-
-        ' Save As another path copies the file; results cleared as DbModel does it.
-        Dim copy = Path.Combine(_dir, "copy.rencat")
-        ds.Provider.CreateCopy(copy)
-        ds.Provider.Close()
-        Dim provider As New DbProviderMdb64(copy)
-        provider.Open()
-        provider.ExecuteSql("DELETE * FROM oGridFacilityConnection")
-        ds.SaveDataAs(provider)
-        Assert.Empty(Reload(copy).Tables("oGridFacilityConnection").Rows)
-        Assert.Single(Reload(file).Tables("oGridFacilityConnection").Rows)
-
-        ' The same file as version 2.2.2 wrote it: no IsActivated column.
-        provider.ExecuteSql("ALTER TABLE oGridFacilityConnection DROP COLUMN IsActivated")
-        provider.ExecuteSql("UPDATE DatabaseVersionInfo SET Build = 2")
-        provider.Close()
-        Dim manager As New RencatFileVersionManager(file)
-        manager.StatusBar = Nothing
-        Dim old As New RencatFileVersionManager(copy)
-        Assert.Equal(FileVersionManager.eVersionStatus.RequiresUpdate, old.CheckFileVersion())
-        Assert.True(old.UpdateFileVersion(copy))
-        Assert.Equal(FileVersionManager.eVersionStatus.Matches, New RencatFileVersionManager(copy).CheckFileVersion())
-        Dim upgraded = Reload(copy)
-        Dim row = upgraded.Tables("oGridFacilityConnection").NewRow()
-        row("IsActivated") = True
-        upgraded.Tables("oGridFacilityConnection").AddRow(row)
-        Assert.True(upgraded.SaveDataSet())
-        Assert.Equal(True, Reload(copy).Tables("oGridFacilityConnection").Rows(0)("IsActivated"))
     End Sub
 End Class

@@ -1,4 +1,3 @@
-Imports System.Drawing
 Imports Dravotix.MADS.ApplicationUtils.FlagSets
 Imports Dravotix.MADS.ApplicationUtils.Visualization.Coloring
 

@@ -15,22 +15,41 @@ Friend Class Gui
     End Sub
 
     ' One message loop for all tests: Mono's WinForms stays bound to the first thread that uses it.
-    Private Shared ReadOnly _ui As Control = StartUiThread()
+    ' It ends with the tests (MessageLoop); a display that can't be opened fails the tests.
+    Private Shared _ui As Control
+    Private Shared _loop As Thread
 
-    Private Shared Function StartUiThread() As Control
+    Private Shared Sub StartUiThread()
         Dim ready As New ManualResetEventSlim()
-        Dim ui As Control = Nothing
-        Dim t As New Thread(Sub()
-                                ui = New Control()
-                                ui.CreateControl()
-                                ready.Set()
-                                Application.Run()
-                            End Sub) With {.IsBackground = True}
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
+        Dim failure As ExceptionDispatchInfo = Nothing
+        _loop = New Thread(Sub()
+                               Try
+                                   _ui = New Control()
+                                   _ui.CreateControl()
+                               Catch ex As Exception
+                                   failure = ExceptionDispatchInfo.Capture(ex)
+                                   Return
+                               Finally
+                                   ready.Set()
+                               End Try
+                               Application.Run()
+                           End Sub) With {.IsBackground = True}
+        _loop.SetApartmentState(ApartmentState.STA)
+        _loop.Start()
         ready.Wait()
-        Return ui
-    End Function
+        failure?.Throw()
+    End Sub
+
+    Public Class MessageLoop
+        Implements IDisposable
+        Public Sub New()
+            StartUiThread()
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _ui.Invoke(New Action(AddressOf Application.ExitThread))
+            _loop.Join()
+        End Sub
+    End Class
 
     Public Shared Sub Run(script As Func(Of Gui, Task))
         Dim failure As ExceptionDispatchInfo = Nothing
@@ -52,6 +71,7 @@ Friend Class Gui
                         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
                             f.Dispose()
                         Next
+                        If g.FileName IsNot Nothing Then IO.File.Delete(g.FileName)
                         done.Set()
                     End Sub
                 g.Main.Show()
@@ -60,6 +80,7 @@ Friend Class Gui
         failure?.Throw()
     End Sub
 
+    ''' <summary>The name typed into file dialogs; the file is deleted when the script ends.</summary>
     Public FileName As String
     Private ReadOnly _answered As New HashSet(Of Form)
 

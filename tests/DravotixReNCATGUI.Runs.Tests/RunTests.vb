@@ -3,6 +3,7 @@ Imports ChartFX.WinForms
 Imports Dravotix.ReNCAT.GUI
 
 Public Class RunTests
+    Implements IClassFixture(Of Gui.MessageLoop)
 
     Private Shared Function DesignBurdens(g As Gui) As Double()
         Return g.Model.Results.AllDesigns.Select(Function(d) d.Burden).ToArray()

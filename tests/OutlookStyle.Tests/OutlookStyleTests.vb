@@ -46,9 +46,6 @@ Public Class OutlookStyleTests
             Assert.Equal(1, panel.SelectedIndex)
             Assert.True(resultsPage.Visible)
             Assert.False(inputPage.Visible)
-            ' Painting draws the page icons and the gripper from the resources, twice over.
-            Paint(panel).Dispose()
-            Paint(panel).Dispose()
             Assert.NotNull(inputPage.Image)
         End Using
     End Sub

@@ -210,7 +210,7 @@ Namespace Screens
                 ElseIf TypeOf ckey Is GeneratorOption Then
                     ' Adds up the purchase counts for this option across all subgrids. For
                     ' example, 2 units in one subgrid and 1 in another give 3. Options are matched
-                    ' by reference.
+                    ' by value (their = operator).
                     Dim countNewGensThisGO As Integer = design.MultiGrid.BaseGrid.SubGrids.SelectMany(Function(subg) subg.NewlyAddedGenerators, Function(subg, purchase) New With {.subg = subg, .purchase = purchase}).
                     Where(Function(c) c.purchase.Item1 = CType(ckey, GeneratorOption)).Select(Function(c) c.purchase.Item2).Sum()
 
