@@ -201,10 +201,11 @@ namespace JEGA.FrontEnd.Managed
         }
 
         /// <summary>
-        /// The metric tracker: posts the front's metrics and tells whether they changed by less than
-        /// method.jega.percent_change over the last method.jega.num_generations generations.
-        /// Expanse: area of the front's bounding box; density: front designs per unit of expanse;
-        /// depth: share of the older front dominated by the current one; pareto_metric: front size.
+        /// The metric tracker: tells whether the front changed by less than method.jega.percent_change
+        /// over the last method.jega.num_generations generations, and posts what it compares, as fractions
+        /// (0 until that many generations have passed). Expanse and density: relative change of the area
+        /// of the front's bounding box and of the front designs per unit of that area; depth: share of
+        /// the older front dominated by the current one; percent_change and pareto_metric: the largest.
         /// </summary>
         private bool Track()
         {
@@ -219,13 +220,15 @@ namespace JEGA.FrontEnd.Managed
             double Change(double now, double before) => before == 0 ? (now == 0 ? 0 : 1) : Math.Abs(now - before) / Math.Abs(before);
 
             var depth = old == null || old.Count == 0 ? 0 : (double)old.Count(o => front.Any(d => Pareto.Dominates(d, o))) / old.Count;
-            var change = old == null ? 1 : Math.Max(depth, Math.Max(Change(Expanse(front), Expanse(old)), Change(Density(front), Density(old))));
-            MMessageBoard.Post("density", Density(front));
+            var expanse = old == null ? 0 : Change(Expanse(front), Expanse(old));
+            var density = old == null ? 0 : Change(Density(front), Density(old));
+            var change = Math.Max(depth, Math.Max(expanse, density));
+            MMessageBoard.Post("density", density);
             MMessageBoard.Post("depth", depth);
-            MMessageBoard.Post("expanse", Expanse(front));
-            MMessageBoard.Post("percent_change", old == null ? 0 : change);
-            MMessageBoard.Post("pareto_metric", front.Count);
-            return change < _db.Get("method.jega.percent_change", 0.1);
+            MMessageBoard.Post("expanse", expanse);
+            MMessageBoard.Post("percent_change", change);
+            MMessageBoard.Post("pareto_metric", change);
+            return (old == null ? 1 : change) < _db.Get("method.jega.percent_change", 0.1);
         }
 
         public void Dispose() { }

@@ -155,6 +155,10 @@ Public Class OptimizationManagerTests
 
         Assert.Equal({"started", "model", "post", "complete True"}, run.Events)
         Assert.Equal(Enumerable.Range(1, reporter.Reports.Count), reporter.Reports.Select(Function(r) r.GenerationCount))
+        ' More generations than the tracked span: the metrics are fractions on the progress chart's 0 to 500 % scale.
+        Assert.True(reporter.Reports.Count > New Options().TrackedGenerations)
+        Assert.All(reporter.Reports, Sub(r) Assert.All({r.Density, r.Depth, r.Expanse, r.PercentChange, r.ParetoMetric}, Sub(v) Assert.InRange(v, 0, 5)))
+        Assert.Contains(reporter.Reports, Function(r) r.PercentChange > 0)
 
         ' Every design of the model, by 014's evaluator, keyed by cost.
         Dim facilities = model.Domain.AllFacilities.ToList()
