@@ -644,6 +644,9 @@ namespace C1.Win.C1FlexGrid
             return base.IsInputKey(keyData);
         }
 
+        /// <summary>Typed characters go to the cell, not to the form's menu and toolbar mnemonics.</summary>
+        protected override bool IsInputChar(char charCode) => !char.IsControl(charCode) || base.IsInputChar(charCode);
+
         protected override void OnKeyDown(KeyEventArgs e)
         {
             base.OnKeyDown(e);
@@ -737,7 +740,7 @@ namespace C1.Win.C1FlexGrid
             {
                 var cb = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
                 var items = new List<MapItem>();
-                if (map != null) foreach (DictionaryEntry de in map) items.Add(new MapItem { Key = de.Key, Text = de.Value });
+                if (map != null) for (IDictionaryEnumerator en = map.GetEnumerator(); en.MoveNext();) items.Add(new MapItem { Key = en.Key, Text = en.Value });
                 else foreach (string item in list.Split('|')) if (item.Length > 0) items.Add(new MapItem { Key = item, Text = item });
                 foreach (MapItem item in items)
                 {

@@ -65,6 +65,48 @@ Public Class EditTests
         Assert.Equal(7.5, _main.Table("iPowerLines").Rows(0)("Capacity"))
     End Sub
 
+    ''' <summary>A key message as Mono's message loop handles it: shortcuts and mnemonics first, then the control.</summary>
+    Private Shared Sub Send(target As Control, msg As Integer, code As Integer)
+        Dim m = System.Windows.Forms.Message.Create(target.Handle, msg, New IntPtr(code), IntPtr.Zero)
+        If target.PreProcessControlMessage(m) <> PreProcessControlState.MessageProcessed Then
+            GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, {m})
+        End If
+        Application.DoEvents()
+    End Sub
+
+    Private Const WM_KEYDOWN = &H100, WM_CHAR = &H102
+
+    <Fact>
+    Public Sub LettersTypedIntoACellGoToTheCellAndRunNoMenuItem()
+        _main.NewFile()
+        Dim grid = _main.OpenScreen("Power Lines").Grid
+        _main.Click("tsEditAddRow")
+        grid.Select(grid.Row, _main.Col(grid, "iPowerLines", "Name"))
+        Dim shown = _main.Modal(Sub()
+                                    For Each ch In "Line1" ' l: He&lp, i, n: &New, e: &Edit
+                                        Send(If(grid.Editor, grid), WM_KEYDOWN, AscW(Char.ToUpper(ch)))
+                                        Send(If(grid.Editor, grid), WM_CHAR, AscW(ch))
+                                    Next
+                                    Send(grid.Editor, WM_KEYDOWN, Keys.Return)
+                                End Sub)
+        Assert.Empty(shown)
+        Assert.Equal({"Line1"}, Names())
+    End Sub
+
+    <Fact>
+    Public Sub ADropDownCellListingAnotherTablesRowsSetsTheRowsID()
+        _main.NewFile()
+        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "L1")
+        Dim grid = _main.OpenScreen("Switches").Grid
+        AddRow(grid, "iSimpleSwitches", "Name", "S1")
+        grid.Select(grid.Row, _main.Col(grid, "iSimpleSwitches", "PowerLineID1"))
+        Send(grid, WM_KEYDOWN, Keys.F2)
+        Dim list = DirectCast(grid.Editor, ComboBox)
+        list.SelectedIndex = list.FindStringExact("L1")
+        Send(list, WM_KEYDOWN, Keys.Return)
+        Assert.Equal(_main.Table("iPowerLines").Rows(0)("ID"), _main.Table("iSimpleSwitches").Rows(0)("PowerLineID1"))
+    End Sub
+
     ''' <summary>Adds a row on a grid and types values into it.</summary>
     Private Sub AddRow(grid As EntityGrid, table As String, ParamArray values() As Object)
         grid.Focus()
