@@ -107,7 +107,15 @@ namespace C1.Win.C1Command
                 _tabVisible = value;
                 if (!value)
                 {
-                    if (Parent is C1DockingTab owner) { _owner = owner; owner.TabPages.Remove(this); }
+                    if (Parent is C1DockingTab owner)
+                    {
+                        _owner = owner;
+                        // Mono's TabControl reads its selected page while the focus leaves a removed selected page,
+                        // so a neighbour (or none) is selected first.
+                        int at = owner.TabPages.IndexOf(this);
+                        if (owner.SelectedIndex == at) owner.SelectedIndex = owner.TabCount == 1 ? -1 : at == 0 ? 1 : at - 1;
+                        owner.TabPages.Remove(this);
+                    }
                 }
                 else if (Parent == null && _owner != null) _owner.TabPages.Add(this);
                 TabVisibleChanged?.Invoke(this, EventArgs.Empty);

@@ -35,8 +35,11 @@ Public Class ViewTests
         _main.Click("tsStatusBar")
         Assert.False(MainWindow.Member(Of Control)(_main.Form, "StatusMain").Visible)
         _main.Click("tsStatusBar")
-        _main.Click("tsViewErrors")
-        Assert.True(_main.Form.tbPageError.TabVisible)
+        ' The Errors and Warnings pane hides and shows again, twice.
+        For Each visible In {True, False, True, False, True}
+            _main.Click("tsViewErrors")
+            Assert.Equal(visible, _main.Form.tbPageError.TabVisible)
+        Next
         _main.Click("tsbViewAutoSizeColumn")
         Assert.True(grid.Cols(_main.Col(grid, "iPowerLines", "Name")).Width > 0)
 
