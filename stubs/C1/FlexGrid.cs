@@ -230,11 +230,15 @@ namespace C1.Win.C1FlexGrid
         #region Layout
         internal void LayoutChanged() { _layoutDirty = true; Invalidate(); }
 
-        internal void RowsChanged()
+        /// <summary>After a change of rows or columns; <paramref name="countSet"/> when Rows.Count was set.</summary>
+        internal void RowsChanged(bool countSet = false)
         {
             if (Rows == null || Cols == null) return;
             if (_sel.r1 >= 0 && (Math.Max(_sel.r1, _sel.r2) >= Rows.Count || Math.Max(_sel.c1, _sel.c2) >= Cols.Count))
                 SetSelection(-1, -1, -1, -1);
+            // Like the real grid, a grid given data rows without a cursor starts on its first data row.
+            if (countSet && _sel.r1 < 0 && Rows.Count > Rows.Fixed && Cols.Count > Cols.Fixed)
+                SetSelection(Rows.Fixed, Cols.Fixed, Rows.Fixed, Cols.Fixed);
             LayoutChanged();
         }
 

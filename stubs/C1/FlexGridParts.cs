@@ -284,7 +284,7 @@ namespace C1.Win.C1FlexGrid
                 if (value < _rows.Count) _rows.RemoveRange(value, _rows.Count - value);
                 while (_rows.Count < value) _rows.Add(new Row(_grid) { Index = _rows.Count });
                 if (_fixed > value) _fixed = value;
-                _grid.RowsChanged();
+                _grid.RowsChanged(true);
             }
         }
         private int _fixed = 1;
@@ -294,8 +294,9 @@ namespace C1.Win.C1FlexGrid
             set
             {
                 if (value < 0) throw new ArgumentOutOfRangeException(nameof(value));
+                _fixed = value;
                 if (value > _rows.Count) Count = value;
-                _fixed = value; _grid.LayoutChanged();
+                _grid.LayoutChanged();
             }
         }
         private int _defaultSize = 17;

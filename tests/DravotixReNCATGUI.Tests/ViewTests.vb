@@ -59,4 +59,23 @@ Public Class ViewTests
                                                                           End Sub))
         Assert.StartsWith("ReNCAT" & vbCrLf & "Version 2.2.3", about)
     End Sub
+
+    <Fact>
+    Public Sub ATwoGridScreenOpensWithTheRightGridFilteredToTheFirstLeftRow()
+        _main.NewFile()
+        Dim screen = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        For Each category In {"A", "B"}
+            screen.LeftGrid.Focus()
+            _main.Click("tsEditAddRow")
+            screen.LeftGrid(screen.LeftGrid.Row, _main.Col(screen.LeftGrid, "iFacilityCategories", "Name")) = category
+            screen.Grid.Focus()
+            _main.Click("tsEditAddRow")
+            screen.Grid(screen.Grid.Row, _main.Col(screen.Grid, "iFacilities", "Name")) = "F" & category
+        Next
+        screen.Close()
+        _main.OpenScreen("Power Lines")
+        Dim right = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid).Grid
+        Dim name = _main.Col(right, "iFacilities", "Name")
+        Assert.Equal({"FA"}, Enumerable.Range(right.Rows.Fixed, right.Rows.Count - right.Rows.Fixed).Select(Function(r) CStr(right(r, name))))
+    End Sub
 End Class
