@@ -107,6 +107,23 @@ Public Class EditTests
         Assert.Equal(_main.Table("iPowerLines").Rows(0)("ID"), _main.Table("iSimpleSwitches").Rows(0)("PowerLineID1"))
     End Sub
 
+    <Fact>
+    Public Sub UndoOfAServiceMappingFillShowsTheOldValue()
+        _main.NewFile()
+        Dim facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
+        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Schools")
+        AddRow(_main.OpenScreen("Services").Grid, "iFacilityServices", "Name", "Water")
+        Dim grid = _main.OpenScreen("Service Mapping").Grid
+        Dim top = grid.Rows.Fixed, water = grid.Cols.Count - 1
+        grid(top, water) = CShort(3)
+        grid.Select(top, water, top + 1, water, False)
+        _main.Click("tsFillDown")
+        Assert.Equal(CShort(3), grid(top + 1, water))
+        _main.Click("tsEditUndo")
+        Assert.Equal(CShort(0), grid(top + 1, water))
+    End Sub
+
     ''' <summary>Adds a row on a grid and types values into it.</summary>
     Private Sub AddRow(grid As EntityGrid, table As String, ParamArray values() As Object)
         grid.Focus()

@@ -173,6 +173,11 @@ Namespace DBEntityUI
       End Select
     End Sub
 
+    'When a value row is modified, report its cell
+    Private Sub OnValueTableModified(ByVal sender As Object, ByVal e As DBEngine.DBRowUpdateEventArgs) Handles _valueTable.RowUpdated
+      If e.Action = DBEngine.eRowAction.Modified Then OnCellModified(e.Row(_rowColumn.Index), e.Row(_colColumn.Index))
+    End Sub
+
     Private WithEvents _rowTable As DBTable
     Private WithEvents _colTable As DBTable
     Private WithEvents _valueTable As DBTable
