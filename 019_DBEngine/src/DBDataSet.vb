@@ -204,6 +204,10 @@ Public Class DBDataSet
                             table.Detach(entry.Row)
                             table.OnRowUpdated(entry.Row, eRowAction.Delete)
                         Else
+                            ' The row comes back with the values the step gives it later (its sort order), so it shows where they put it.
+                            For Each later In entries.SkipWhile(Function(x) x IsNot entry).Where(Function(x) x.Row Is entry.Row AndAlso x.Action = eRowAction.Update)
+                                table.ApplyValues(entry.Row, If(undo, later.OldValues, later.NewValues))
+                            Next
                             table.Attach(entry.Row, table.Rows.Count)
                             table.OnRowUpdated(entry.Row, eRowAction.Insert)
                         End If

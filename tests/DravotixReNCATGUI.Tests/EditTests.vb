@@ -56,6 +56,9 @@ Public Class EditTests
 
         _main.Click("tsEditInsert")
         Assert.Equal({"A", "B"}, Names().Skip(5))
+        ' Undone and redone, the inserted rows show last again, as their sort order puts them.
+        _main.Click("tsEditUndo") : _main.Click("tsEditRedo")
+        Assert.Equal({"A", "B"}, Enumerable.Range(grid.Rows.Count - 2, 2).Select(Function(r) CStr(grid(r, name))))
 
         ' Fill Right copies the first selected column over the next ones of the row.
         Dim load = _main.Col(grid, "iPowerLines", "NonCriticalLoad")
