@@ -91,6 +91,11 @@ Public Class DBRow
         Return column.Index
     End Function
 
+    ''' <summary>The row's Name, as the program's messages name a row; the type name in a table without one.</summary>
+    Public Overrides Function ToString() As String
+        Return If(Table.Columns.ContainsName("Name"), CStr(Me("Name")), MyBase.ToString())
+    End Function
+
     Public Sub DeleteRow()
         Table.DeleteRow(Me)
     End Sub

@@ -66,6 +66,7 @@ Public Class FileTests
         Dim errors = _main.Form.fgError
         Assert.Equal(2, errors.Rows.Count)
         Assert.Equal("Facility must be associated with a power line", errors(1, 3))
+        Assert.Equal("Hospitals:General", errors(1, 2))
         Assert.True(_main.Form.tbPageError.TabVisible)
     End Sub
 
