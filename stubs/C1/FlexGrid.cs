@@ -230,11 +230,15 @@ namespace C1.Win.C1FlexGrid
         #region Layout
         internal void LayoutChanged() { _layoutDirty = true; Invalidate(); }
 
-        internal void RowsChanged()
+        /// <summary>After a change of rows or columns; <paramref name="countSet"/> when Rows.Count was set.</summary>
+        internal void RowsChanged(bool countSet = false)
         {
             if (Rows == null || Cols == null) return;
             if (_sel.r1 >= 0 && (Math.Max(_sel.r1, _sel.r2) >= Rows.Count || Math.Max(_sel.c1, _sel.c2) >= Cols.Count))
                 SetSelection(-1, -1, -1, -1);
+            // Like the real grid, a grid given data rows without a cursor starts on its first data row.
+            if (countSet && _sel.r1 < 0 && Rows.Count > Rows.Fixed && Cols.Count > Cols.Fixed)
+                SetSelection(Rows.Fixed, Cols.Fixed, Rows.Fixed, Cols.Fixed);
             LayoutChanged();
         }
 
@@ -644,6 +648,9 @@ namespace C1.Win.C1FlexGrid
             return base.IsInputKey(keyData);
         }
 
+        /// <summary>Typed characters go to the cell, not to the form's menu and toolbar mnemonics.</summary>
+        protected override bool IsInputChar(char charCode) => !char.IsControl(charCode) || base.IsInputChar(charCode);
+
         protected override void OnKeyDown(KeyEventArgs e)
         {
             base.OnKeyDown(e);
@@ -737,7 +744,7 @@ namespace C1.Win.C1FlexGrid
             {
                 var cb = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
                 var items = new List<MapItem>();
-                if (map != null) foreach (DictionaryEntry de in map) items.Add(new MapItem { Key = de.Key, Text = de.Value });
+                if (map != null) for (IDictionaryEnumerator en = map.GetEnumerator(); en.MoveNext();) items.Add(new MapItem { Key = en.Key, Text = en.Value });
                 else foreach (string item in list.Split('|')) if (item.Length > 0) items.Add(new MapItem { Key = item, Text = item });
                 foreach (MapItem item in items)
                 {

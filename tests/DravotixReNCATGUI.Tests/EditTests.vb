@@ -56,6 +56,9 @@ Public Class EditTests
 
         _main.Click("tsEditInsert")
         Assert.Equal({"A", "B"}, Names().Skip(5))
+        ' Undone and redone, the inserted rows show last again, as their sort order puts them.
+        _main.Click("tsEditUndo") : _main.Click("tsEditRedo")
+        Assert.Equal({"A", "B"}, Enumerable.Range(grid.Rows.Count - 2, 2).Select(Function(r) CStr(grid(r, name))))
 
         ' Fill Right copies the first selected column over the next ones of the row.
         Dim load = _main.Col(grid, "iPowerLines", "NonCriticalLoad")
@@ -63,6 +66,65 @@ Public Class EditTests
         grid.Select(top, load, top, _main.Col(grid, "iPowerLines", "Capacity"), False)
         _main.Click("tsFillRight")
         Assert.Equal(7.5, _main.Table("iPowerLines").Rows(0)("Capacity"))
+    End Sub
+
+    ''' <summary>A key message as Mono's message loop handles it: shortcuts and mnemonics first, then the control.</summary>
+    Private Shared Sub Send(target As Control, msg As Integer, code As Integer)
+        Dim m = System.Windows.Forms.Message.Create(target.Handle, msg, New IntPtr(code), IntPtr.Zero)
+        If target.PreProcessControlMessage(m) <> PreProcessControlState.MessageProcessed Then
+            GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, {m})
+        End If
+        Application.DoEvents()
+    End Sub
+
+    Private Const WM_KEYDOWN = &H100, WM_CHAR = &H102
+
+    <Fact>
+    Public Sub LettersTypedIntoACellGoToTheCellAndRunNoMenuItem()
+        _main.NewFile()
+        Dim grid = _main.OpenScreen("Power Lines").Grid
+        _main.Click("tsEditAddRow")
+        grid.Select(grid.Row, _main.Col(grid, "iPowerLines", "Name"))
+        Dim shown = _main.Modal(Sub()
+                                    For Each ch In "Line1" ' l: He&lp, i, n: &New, e: &Edit
+                                        Send(If(grid.Editor, grid), WM_KEYDOWN, AscW(Char.ToUpper(ch)))
+                                        Send(If(grid.Editor, grid), WM_CHAR, AscW(ch))
+                                    Next
+                                    Send(grid.Editor, WM_KEYDOWN, Keys.Return)
+                                End Sub)
+        Assert.Empty(shown)
+        Assert.Equal({"Line1"}, Names())
+    End Sub
+
+    <Fact>
+    Public Sub ADropDownCellListingAnotherTablesRowsSetsTheRowsID()
+        _main.NewFile()
+        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "L1")
+        Dim grid = _main.OpenScreen("Switches").Grid
+        AddRow(grid, "iSimpleSwitches", "Name", "S1")
+        grid.Select(grid.Row, _main.Col(grid, "iSimpleSwitches", "PowerLineID1"))
+        Send(grid, WM_KEYDOWN, Keys.F2)
+        Dim list = DirectCast(grid.Editor, ComboBox)
+        list.SelectedIndex = list.FindStringExact("L1")
+        Send(list, WM_KEYDOWN, Keys.Return)
+        Assert.Equal(_main.Table("iPowerLines").Rows(0)("ID"), _main.Table("iSimpleSwitches").Rows(0)("PowerLineID1"))
+    End Sub
+
+    <Fact>
+    Public Sub UndoOfAServiceMappingFillShowsTheOldValue()
+        _main.NewFile()
+        Dim facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
+        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Schools")
+        AddRow(_main.OpenScreen("Services").Grid, "iFacilityServices", "Name", "Water")
+        Dim grid = _main.OpenScreen("Service Mapping").Grid
+        Dim top = grid.Rows.Fixed, water = grid.Cols.Count - 1
+        grid(top, water) = CShort(3)
+        grid.Select(top, water, top + 1, water, False)
+        _main.Click("tsFillDown")
+        Assert.Equal(CShort(3), grid(top + 1, water))
+        _main.Click("tsEditUndo")
+        Assert.Equal(CShort(0), grid(top + 1, water))
     End Sub
 
     ''' <summary>Adds a row on a grid and types values into it.</summary>

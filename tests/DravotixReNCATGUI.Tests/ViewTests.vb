@@ -35,8 +35,11 @@ Public Class ViewTests
         _main.Click("tsStatusBar")
         Assert.False(MainWindow.Member(Of Control)(_main.Form, "StatusMain").Visible)
         _main.Click("tsStatusBar")
-        _main.Click("tsViewErrors")
-        Assert.True(_main.Form.tbPageError.TabVisible)
+        ' The Errors and Warnings pane hides and shows again, twice.
+        For Each visible In {True, False, True, False, True}
+            _main.Click("tsViewErrors")
+            Assert.Equal(visible, _main.Form.tbPageError.TabVisible)
+        Next
         _main.Click("tsbViewAutoSizeColumn")
         Assert.True(grid.Cols(_main.Col(grid, "iPowerLines", "Name")).Width > 0)
 
@@ -55,5 +58,24 @@ Public Class ViewTests
                                                                               f.Close()
                                                                           End Sub))
         Assert.StartsWith("ReNCAT" & vbCrLf & "Version 2.2.3", about)
+    End Sub
+
+    <Fact>
+    Public Sub ATwoGridScreenOpensWithTheRightGridFilteredToTheFirstLeftRow()
+        _main.NewFile()
+        Dim screen = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
+        For Each category In {"A", "B"}
+            screen.LeftGrid.Focus()
+            _main.Click("tsEditAddRow")
+            screen.LeftGrid(screen.LeftGrid.Row, _main.Col(screen.LeftGrid, "iFacilityCategories", "Name")) = category
+            screen.Grid.Focus()
+            _main.Click("tsEditAddRow")
+            screen.Grid(screen.Grid.Row, _main.Col(screen.Grid, "iFacilities", "Name")) = "F" & category
+        Next
+        screen.Close()
+        _main.OpenScreen("Power Lines")
+        Dim right = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid).Grid
+        Dim name = _main.Col(right, "iFacilities", "Name")
+        Assert.Equal({"FA"}, Enumerable.Range(right.Rows.Fixed, right.Rows.Count - right.Rows.Fixed).Select(Function(r) CStr(right(r, name))))
     End Sub
 End Class
