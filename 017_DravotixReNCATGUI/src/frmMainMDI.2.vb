@@ -158,6 +158,13 @@ Partial Public Class frmMainMDI
         MenuMain.Refresh()
     End Sub
 
+    Private Sub OnMdiChildGotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        ' Mono does not raise MdiChildActivate when a click activates a child, nor the child's
+        ' Activated when the focus returns to one of its controls, but it gives the child the
+        ' focus. Where MdiChildActivate has already made the child moActiveMDIForm, nothing is left.
+        If sender IsNot moActiveMDIForm Then OnMdiChildActivate(e)
+    End Sub
+
     Private Sub OnActiveFormStateChanged(ByVal sender As IOperationTarget) Handles moActiveMDIForm.OperationStateChanged
         UpdateChildMenuState()
     End Sub

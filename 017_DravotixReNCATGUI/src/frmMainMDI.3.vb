@@ -602,6 +602,7 @@ Partial Public Class frmMainMDI
       Cursor = Cursors.WaitCursor
       ' MdiParent is set before Show so the form opens inside this window rather than as a
       ' separate top-level window.
+      If form.MdiParent IsNot Me Then AddHandler form.GotFocus, AddressOf OnMdiChildGotFocus
       form.MdiParent = Me
       form.WindowState = FormWindowState.Maximized
       form.Show()

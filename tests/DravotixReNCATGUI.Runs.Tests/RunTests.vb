@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports ChartFX.WinForms
 Imports Dravotix.ReNCAT.GUI
 
@@ -80,6 +81,37 @@ Public Class RunTests
                     Assert.Equal(burdens, DesignBurdens(g))
                     CheckResultScreens(g, burdens)
 
+                End Function)
+    End Sub
+
+    <Fact>
+    Public Sub AChildWindowActivatedByAClickTakesOverTheEditMenuAndTheNavigation()
+        Gui.Run(Async Function(g)
+                    g.NewSmallProject()
+                    Await g.RunOptimization()
+                    Gui.Press(Application.OpenForms.OfType(Of frmOptimizationExecution)().Single().btnClose)
+                    Dim pareto = g.OpenResultScreen("Pareto")
+                    Dim nav = g.Field(Of NavigationMenu)("fgNavInput")
+                    nav.Row = Enumerable.Range(0, nav.Rows.Count).First(Function(r) CStr(nav(r, 0)) = "Power Lines")
+                    Dim lines = g.Main.ActiveMdiChild
+                    Assert.True(g.Field(Of ToolStripItem)("tsEditAddRow").Enabled)
+
+                    ' What a click on a child's title bar or into it runs in Mono.
+                    Dim client = g.Main.Controls.OfType(Of MdiClient)().Single()
+                    Dim click = Sub(f As Form) GetType(MdiClient).GetMethod("ActivateChild", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(client, {f})
+                    click(pareto)
+                    Assert.Same(pareto, g.Main.ActiveMdiChild)
+                    For Each item In {"tsEditPaste", "tsEditDelete", "tsEditAddRow", "tsbEditPaste"}
+                        Assert.False(g.Field(Of ToolStripItem)(item).Enabled, item)
+                    Next
+                    Dim results = g.Field(Of NavigationMenu)("fgNavResults")
+                    Assert.Equal("Pareto", CStr(results(results.Row, 0)))
+                    Assert.Equal(1, g.Field(Of OutlookStyle.OutlookPanel)("OutlookPanel1").SelectedIndex)
+
+                    ' Back to the input screen, whose grid had the focus: Mono raises no Activated then.
+                    click(lines)
+                    Assert.True(g.Field(Of ToolStripItem)("tsEditAddRow").Enabled)
+                    Assert.Equal("Power Lines", CStr(nav(nav.Row, 0)))
                 End Function)
     End Sub
 
