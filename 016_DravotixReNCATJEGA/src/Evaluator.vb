@@ -27,7 +27,7 @@ Friend Class Evaluator
     End Property
 
     Public Function Evaluate(design As MDesign, injections As List(Of MDesign)) As Boolean Implements MEvaluationFunctor.Evaluate
-        Dim result = _evaluator.Evaluate(New DesignDataProvider(design, _problem))
+        Dim result = _evaluator.Evaluate(New SolutionDataProvider(design, _problem))
         design.SetObjective(0, CDbl(result.Cost))
         design.SetObjective(1, result.Burden)
         Interlocked.Increment(_evaluatedCount)
@@ -48,24 +48,4 @@ Friend Class Evaluator
     Public Sub Dispose() Implements IDisposable.Dispose
         _evaluator.Dispose()
     End Sub
-
-    ''' <summary>
-    ''' As SolutionDataProvider, for a design under evaluation: a variable of exactly 1 is in service.
-    ''' </summary>
-    Private Class DesignDataProvider
-        Implements ICandidateDataProvider
-
-        Private ReadOnly _design As MDesign
-        Private ReadOnly _map As RencatJegaProblem
-
-        Public Sub New(design As MDesign, map As RencatJegaProblem)
-            _design = design
-            _map = map
-        End Sub
-
-        Public Function IsFacilityInService(facility As Facility) As Boolean Implements ICandidateDataProvider.IsFacilityInService
-            Dim idx = _map.GetFacilityVariableIndex(facility)
-            Return idx >= 0 AndAlso _design.GetVariable(CULng(idx)) = 1
-        End Function
-    End Class
 End Class

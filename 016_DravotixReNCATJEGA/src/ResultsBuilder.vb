@@ -68,11 +68,17 @@ End Class
 Friend Class SolutionDataProvider
     Implements ICandidateDataProvider
 
-    Private ReadOnly _solution As MSolution
+    Private ReadOnly _getVariable As Func(Of ULong, Double)
     Private ReadOnly _map As RencatJegaProblem
 
     Public Sub New(solution As MSolution, map As RencatJegaProblem)
-        _solution = solution
+        _getVariable = AddressOf solution.GetVariable
+        _map = map
+    End Sub
+
+    ''' <summary>For a design that JEGA is evaluating.</summary>
+    Public Sub New(design As MDesign, map As RencatJegaProblem)
+        _getVariable = AddressOf design.GetVariable
         _map = map
     End Sub
 
@@ -80,7 +86,7 @@ Friend Class SolutionDataProvider
         Dim idx = _map.GetFacilityVariableIndex(facility)
         ' AndAlso skips CULng on a negative index, so an unmapped facility is out of service.
         ' Only a variable value of exactly 1 counts as in service.
-        Return idx >= 0 AndAlso _solution.GetVariable(CULng(idx)) = 1
+        Return idx >= 0 AndAlso _getVariable(CULng(idx)) = 1
     End Function
 
 End Class
