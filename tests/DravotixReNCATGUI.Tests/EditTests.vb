@@ -99,9 +99,9 @@ Public Class EditTests
     <Fact>
     Public Sub ADropDownCellListingAnotherTablesRowsSetsTheRowsID()
         _main.NewFile()
-        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "L1")
+        _main.AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "L1")
         Dim grid = _main.OpenScreen("Switches").Grid
-        AddRow(grid, "iSimpleSwitches", "Name", "S1")
+        _main.AddRow(grid, "iSimpleSwitches", "Name", "S1")
         grid.Select(grid.Row, _main.Col(grid, "iSimpleSwitches", "PowerLineID1"))
         Send(grid, WM_KEYDOWN, Keys.F2)
         Dim list = DirectCast(grid.Editor, ComboBox)
@@ -114,9 +114,9 @@ Public Class EditTests
     Public Sub UndoOfAServiceMappingFillShowsTheOldValue()
         _main.NewFile()
         Dim facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
-        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
-        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Schools")
-        AddRow(_main.OpenScreen("Services").Grid, "iFacilityServices", "Name", "Water")
+        _main.AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
+        _main.AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Schools")
+        _main.AddRow(_main.OpenScreen("Services").Grid, "iFacilityServices", "Name", "Water")
         Dim grid = _main.OpenScreen("Service Mapping").Grid
         Dim top = grid.Rows.Fixed, water = grid.Cols.Count - 1
         grid(top, water) = CShort(3)
@@ -125,15 +125,6 @@ Public Class EditTests
         Assert.Equal(CShort(3), grid(top + 1, water))
         _main.Click("tsEditUndo")
         Assert.Equal(CShort(0), grid(top + 1, water))
-    End Sub
-
-    ''' <summary>Adds a row on a grid and types values into it.</summary>
-    Private Sub AddRow(grid As EntityGrid, table As String, ParamArray values() As Object)
-        grid.Focus()
-        _main.Click("tsEditAddRow")
-        For i = 0 To values.Length - 1 Step 2
-            grid(grid.Row, _main.Col(grid, table, CStr(values(i)))) = values(i + 1)
-        Next
     End Sub
 
     Private Function Count(table As String) As Integer
@@ -145,20 +136,20 @@ Public Class EditTests
         _main.NewFile()
         Dim lines = _main.OpenScreen("Power Lines").Grid
         For Each line In {"L1", "L2", "L3"}
-            AddRow(lines, "iPowerLines", "Name", line)
+            _main.AddRow(lines, "iPowerLines", "Name", line)
         Next
         Dim l1 = _main.Table("iPowerLines").Rows(0)("ID")
-        AddRow(_main.OpenScreen("Switches").Grid, "iSimpleSwitches", "Name", "S1", "PowerLineID1", l1)
+        _main.AddRow(_main.OpenScreen("Switches").Grid, "iSimpleSwitches", "Name", "S1", "PowerLineID1", l1)
         Dim upgrades = DirectCast(_main.OpenScreen("Power Line Capacity Upgrades"), frmDoubleEntityGrid)
         upgrades.LeftGrid.Select(upgrades.LeftGrid.Rows.Fixed, 0)
-        AddRow(upgrades.Grid, "iPowerLineUpgrades")
+        _main.AddRow(upgrades.Grid, "iPowerLineUpgrades")
         Dim facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
-        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
-        AddRow(facilities.Grid, "iFacilities", "Name", "F1", "PowerLineID", l1)
+        _main.AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
+        _main.AddRow(facilities.Grid, "iFacilities", "Name", "F1", "PowerLineID", l1)
         ' A new service or category adds its service-mapping rows.
-        AddRow(_main.OpenScreen("Services").Grid, "iFacilityServices", "Name", "Water")
+        _main.AddRow(_main.OpenScreen("Services").Grid, "iFacilityServices", "Name", "Water")
         facilities = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
-        AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Schools")
+        _main.AddRow(facilities.LeftGrid, "iFacilityCategories", "Name", "Schools")
         Assert.Equal(2, Count("iBenefitMap"))
 
         ' Deleting a line deletes its upgrades and clears the switch and facility that used it.

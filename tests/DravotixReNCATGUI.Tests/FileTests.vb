@@ -9,19 +9,11 @@ Public Class FileTests
         _main = main
     End Sub
 
-    ''' <summary>Adds a row on the active screen's grid and types values into it.</summary>
-    Private Sub AddRow(grid As EntityGrid, table As String, ParamArray values() As Object)
-        _main.Click("tsEditAddRow")
-        For i = 0 To values.Length - 1 Step 2
-            grid(grid.Row, _main.Col(grid, table, CStr(values(i)))) = values(i + 1)
-        Next
-    End Sub
-
     <Fact>
     Public Sub NewProjectFilledSavedClosedAndOpenedAgainKeepsItsData()
         _main.NewFile()
-        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Line A")
-        AddRow(_main.OpenScreen("Population Blocks").Grid, "iPopulationBlocks", "Name", "Block 1")
+        _main.AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Line A")
+        _main.AddRow(_main.OpenScreen("Population Blocks").Grid, "iPopulationBlocks", "Name", "Block 1")
         Dim file = Path.Combine(_main.Dir, "project.rencat")
 
         Dim shown = _main.Modal(Sub() _main.Click("tsFileSaveAs"), file, DialogResult.Yes)
@@ -45,7 +37,7 @@ Public Class FileTests
     <Fact>
     Public Sub ExportWritesTheEnteredDataAsJson()
         _main.NewFile()
-        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Export Line")
+        _main.AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Export Line")
         Dim file = IO.Path.Combine(_main.Dir, "export.json")
         Dim shown = _main.Modal(Sub() _main.Click("tsFileExport"), file, DialogResult.OK)
         Assert.Equal({"Export Complete"}, shown)
@@ -56,10 +48,8 @@ Public Class FileTests
     Public Sub RunDiagnosticsListsAFacilityWithoutAPowerLine()
         _main.NewFile()
         Dim screen = DirectCast(_main.OpenScreen("Facilities"), frmDoubleEntityGrid)
-        screen.LeftGrid.Focus()
-        AddRow(screen.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
-        screen.Grid.Focus()
-        AddRow(screen.Grid, "iFacilities", "Name", "General")
+        _main.AddRow(screen.LeftGrid, "iFacilityCategories", "Name", "Hospitals")
+        _main.AddRow(screen.Grid, "iFacilities", "Name", "General")
         Dim shown = _main.Modal(Sub() _main.Click("tsProjectRunDiagnostics"), DialogResult.OK)
 
         Assert.Equal({"1 warning was found."}, shown)
@@ -73,7 +63,7 @@ Public Class FileTests
     <Fact>
     Public Sub AnOlderFileIsUpgradedOnOpen()
         _main.NewFile()
-        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Old Line")
+        _main.AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "Old Line")
         Dim file = IO.Path.Combine(_main.Dir, "old.rencat")
         _main.Modal(Sub() _main.Click("tsFileSaveAs"), file, DialogResult.Yes)
         _main.Click("tsFileClose")
@@ -96,13 +86,13 @@ Public Class FileTests
     Public Sub SaveAndCloseWithTheOfferToSaveKeepEditsAndRecentFilesOutliveTheWindow()
         _main.NewFile()
         Dim grid = _main.OpenScreen("Power Lines").Grid
-        AddRow(grid, "iPowerLines", "Name", "A")
+        _main.AddRow(grid, "iPowerLines", "Name", "A")
         Dim file = Path.Combine(_main.Dir, "saved.rencat")
         _main.Modal(Sub() _main.Click("tsFileSaveAs"), file, DialogResult.Yes)
-        AddRow(grid, "iPowerLines", "Name", "B")
+        _main.AddRow(grid, "iPowerLines", "Name", "B")
         Assert.Empty(_main.Modal(Sub() _main.Click("tsFileSave")))
         Assert.False(_main.Model.IsDirty)
-        AddRow(grid, "iPowerLines", "Name", "C")
+        _main.AddRow(grid, "iPowerLines", "Name", "C")
         Assert.Equal({Message.FileDirty}, _main.Modal(Sub() _main.Click("tsFileClose"), DialogResult.Yes))
         Assert.Empty(_main.Form.MdiChildren)
 
@@ -110,7 +100,7 @@ Public Class FileTests
         IO.File.SetAttributes(file, FileAttributes.ReadOnly)
         Assert.Equal(2, _main.Drop(_main.Form, file, DialogResult.OK, DialogResult.OK).Count)
         Assert.Equal({"A", "B", "C"}, _main.Names("iPowerLines"))
-        AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "D")
+        _main.AddRow(_main.OpenScreen("Power Lines").Grid, "iPowerLines", "Name", "D")
         Dim copy = Path.Combine(_main.Dir, "copy.rencat")
         Assert.Equal({String.Format(Message.FileSaveReadOnly, file)}, _main.Modal(Sub() _main.Click("tsFileSave"), DialogResult.Yes, copy))
         Assert.Contains("copy.rencat - ReNCAT", _main.Form.Text)

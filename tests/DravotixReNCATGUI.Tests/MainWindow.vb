@@ -66,6 +66,15 @@ Public Class MainWindow
         Return Enumerable.Range(0, grid.Cols.Count).First(Function(c) Object.Equals(grid.Cols(c).UserData, index))
     End Function
 
+    ''' <summary>Adds a row on a grid and types values into it.</summary>
+    Public Sub AddRow(grid As EntityGrid, table As String, ParamArray values() As Object)
+        grid.Focus()
+        Click("tsEditAddRow")
+        For i = 0 To values.Length - 1 Step 2
+            grid(grid.Row, Col(grid, table, CStr(values(i)))) = values(i + 1)
+        Next
+    End Sub
+
     ''' <summary>Drops a file on a main window as the shell does, answering the messages it shows.</summary>
     Public Function Drop(target As frmMainMDI, file As String, ParamArray answers() As Object) As List(Of String)
         Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
