@@ -257,8 +257,8 @@ namespace Dravotix.ANOMLE.HighsSolver
                 var solutionInfo = _h.getInfo();
                 double objectiveValue = solutionInfo.ObjectiveValue + _objectiveNumericTerm;
                 // HiGHS reports a relative gap. Whether the bound lies above or below the
-                // objective depends on the sense and on the objective's sign.
-                int lowerBoundRelDir = (objectiveValue > 0) == (_objectiveSense == OptimizationSense.Maximize) ? 1 : -1;
+                // objective depends on the sense and on the sign of HiGHS's own objective, the one the gap scales.
+                int lowerBoundRelDir = (solutionInfo.ObjectiveValue > 0) == (_objectiveSense == OptimizationSense.Maximize) ? 1 : -1;
                 // For example, when minimizing with a HiGHS objective of 100, no constant term and
                 // a gap of 0.05, the bound is 0.95 * 100 = 95.
                 double finalBestBound = (1 + solutionInfo.MipGap * lowerBoundRelDir) * solutionInfo.ObjectiveValue + _objectiveNumericTerm;

@@ -10,13 +10,13 @@ public class HighsSolverTests
 {
     // Builds the model, sends it through SolverPopulator (every start is the "no value"
     // Double.MaxValue), solves it with HiGHS and reads the values back.
-    static SolverResult Solve(Model model, out Dictionary<DecisionVariable, double> values)
+    static SolverResult Solve(Model model, out Dictionary<DecisionVariable, double> values, double targetGap = 0.0)
     {
         using (var solver = new Dravotix.ANOMLE.HighsSolver.HighsSolver())
         {
             Assert.True(solver.InitializeOptimizationSeries(TextWriter.Null));
             var map = SolverPopulator.PopulateSolver(model, solver);
-            solver.InitializeRun(new PhaseControlParameters { TargetGap = 0.0, TimeLimitSeconds = 60, NumOfCores = 1 });
+            solver.InitializeRun(new PhaseControlParameters { TargetGap = targetGap, TimeLimitSeconds = 60, NumOfCores = 1 });
             var result = solver.Solve();
             values = new Dictionary<DecisionVariable, double>();
             ResultsExtractor.SaveResultsToMap(solver, (Dictionary<DecisionVariable, int>)map, values);
@@ -73,5 +73,29 @@ public class HighsSolverTests
         Assert.True(result.HasResults);
         Assert.Equal(1.0, result.FinalObjectiveValue, 5);
         Assert.Equal(1.0, values[b], 5);
+    }
+
+    [Fact]
+    public void BoundOfARunStoppedAtTheTargetGapLiesBelowAMinimumWhoseConstantTermFlipsItsSign()
+    {
+        // A knapsack cover whose bound HiGHS leaves a few percent short when 5 % is enough.
+        // Its own objective is positive; the constant term makes the whole one negative.
+        var model = new Model();
+        var costs = new[] { 23, 41, 17, 58, 36, 29, 47, 12, 54, 33 };
+        var weights = new[] { 31, 19, 44, 27, 52, 16, 38, 49, 22, 35 };
+        var x = costs.Select((_, i) => model.AddVar("x" + i, DecisionDomain.Binary, 0, 1)).ToArray();
+        LinearExpression cost = costs[0] * x[0], weight = weights[0] * x[0];
+        for (int i = 1; i < x.Length; i++)
+        {
+            cost = cost + costs[i] * x[i];
+            weight = weight + weights[i] * x[i];
+        }
+        model.AddConstraint(weight >= 150.5);
+        model.SetObjective(OptimizationSense.Minimize, cost - 100000);
+
+        var result = Solve(model, out _, 0.05);
+
+        Assert.True(result.FinalObjectiveValue < 0);
+        Assert.True(result.FinalBestBound < result.FinalObjectiveValue, $"bound {result.FinalBestBound}, objective {result.FinalObjectiveValue}");
     }
 }
