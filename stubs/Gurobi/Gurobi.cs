@@ -1,5 +1,5 @@
 // Stand-in for the Gurobi .NET library (assembly gurobi95.netstandard20): only the types and members
-// that 004 GurobiBridge and 008 GurobiSolver call. No licence can be found on this machine, so
+// that Dravotix.BELVITRA.GurobiBridge and Dravotix.ANOMLE.GurobiSolver call. No licence can be found on this machine, so
 // new GRBEnv() always throws GRBException; without an environment no model can be built.
 using System;
 

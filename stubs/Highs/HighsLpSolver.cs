@@ -1,4 +1,4 @@
-// Stand-in for the managed HiGHS binding (namespace Highs): only the members that 002 HighsSolver
+// Stand-in for the managed HiGHS binding (namespace Highs): only the members that Dravotix.ANOMLE.HighsSolver
 // calls, each a thin P/Invoke of the HiGHS C API in the real native library libhighs.
 using System;
 using System.Runtime.InteropServices;

@@ -1,6 +1,6 @@
 // Stand-in for the JEGA genetic-algorithm engine's managed front end (JEGA.FrontEnd.Managed), written for
 // this project: the problem/algorithm configuration, parameter database, design and evaluation-callback
-// types that part 016 uses.
+// types that Dravotix.ReNCAT.JEGA uses.
 using System;
 using System.Collections.Generic;
 

@@ -160,7 +160,7 @@ Public Class OptimizationManagerTests
         Assert.All(reporter.Reports, Sub(r) Assert.All({r.Density, r.Depth, r.Expanse, r.PercentChange, r.ParetoMetric}, Sub(v) Assert.InRange(v, 0, 5)))
         Assert.Contains(reporter.Reports, Function(r) r.PercentChange > 0)
 
-        ' Every design of the model, by 014's evaluator, keyed by cost.
+        ' Every design of the model, by Dravotix.ReNCAT's evaluator, keyed by cost.
         Dim facilities = model.Domain.AllFacilities.ToList()
         Dim byCost As New Dictionary(Of Decimal, EvaluationResult)
         Using evaluator As New Evaluator(model, model.AssessmentModel.EvaluationBurdenCalculator)
