@@ -1,4 +1,4 @@
-''' <summary>Issue 11: the Edit jobs on an input screen, through the main window's menu.</summary>
+''' <summary>The Edit jobs on an input screen, through the main window's menu.</summary>
 <Collection("Main window")>
 Public Class EditTests
     Private ReadOnly _main As MainWindow

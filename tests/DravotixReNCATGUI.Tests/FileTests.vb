@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Issue 11: the File jobs on project files, through the main window's handlers.</summary>
+''' <summary>The File jobs on project files, through the main window's handlers.</summary>
 <Collection("Main window")>
 Public Class FileTests
     Private ReadOnly _main As MainWindow

@@ -1,4 +1,4 @@
-''' <summary>Issue 10: the main window starts, File > New shows every input screen.</summary>
+''' <summary>The main window starts, File > New shows every input screen.</summary>
 <Collection("Main window")>
 Public Class StartTests
     Private ReadOnly _main As MainWindow

@@ -1,4 +1,4 @@
-''' <summary>Issue 11: a wrong value typed in a cell, the super-user keys, View, Windows and Help.</summary>
+''' <summary>A wrong value typed in a cell, the super-user keys, View, Windows and Help.</summary>
 <Collection("Main window")>
 Public Class ViewTests
     Private ReadOnly _main As MainWindow
