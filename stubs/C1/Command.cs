@@ -148,9 +148,9 @@ namespace C1.Win.C1Command
                 SystemColors.InactiveCaptionText, TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
             if (Owner.CanCloseTabs)
             {
-                Rectangle x = CloseBox;
-                e.Graphics.DrawLine(SystemPens.InactiveCaptionText, x.Left + 3, x.Top + 3, x.Right - 3, x.Bottom - 3);
-                e.Graphics.DrawLine(SystemPens.InactiveCaptionText, x.Left + 3, x.Bottom - 3, x.Right - 3, x.Top + 3);
+                Rectangle box = CloseBox;
+                e.Graphics.DrawLine(SystemPens.InactiveCaptionText, box.Left + 3, box.Top + 3, box.Right - 3, box.Bottom - 3);
+                e.Graphics.DrawLine(SystemPens.InactiveCaptionText, box.Left + 3, box.Bottom - 3, box.Right - 3, box.Top + 3);
             }
         }
 

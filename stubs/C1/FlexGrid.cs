@@ -431,10 +431,10 @@ namespace C1.Win.C1FlexGrid
                     {
                         int r = kv.Value;
                         CellStyle style = ResolveStyle(r, c, false);
-                        float text = g.MeasureString(GetDataDisplay(r, c), style.Font ?? Font).Width;
+                        float textWidth = g.MeasureString(GetDataDisplay(r, c), style.Font ?? Font).Width;
                         Image img = null;
                         Rows[r].Images?.TryGetValue(c, out img);
-                        width = Math.Max(width, (int)Math.Ceiling(text) + ContentIndent(r, c) + (img?.Width + 2 ?? 0) + 6);
+                        width = Math.Max(width, (int)Math.Ceiling(textWidth) + ContentIndent(r, c) + (img?.Width + 2 ?? 0) + 6);
                     }
                     Cols[c].Width = width + extraSpace;
                 }
@@ -759,8 +759,7 @@ namespace C1.Win.C1FlexGrid
                 tb.SelectionStart = tb.Text.Length;
                 editor = tb;
             }
-            CellStyle editStyle = ResolveStyle(r, c, false);
-            editor.Font = editStyle.Font ?? Font;
+            editor.Font = ResolveStyle(r, c, false).Font ?? Font;
             editor.Bounds = rect;
             editor.KeyDown += OnEditorKeyDown;
             editor.Leave += (s, e) => FinishEditing(true);
