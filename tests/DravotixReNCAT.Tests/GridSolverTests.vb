@@ -145,7 +145,6 @@ Public Class GridSolverTests
     Public Sub SolveForGridGivesHandWorkedDesign()
         Dim result = SolveForGrid(New Provider(), "F1")
         Dim d = result.Item1.Domain, grid = result.Item2.BaseGrid
-        Dim line = Function(n As String) d.PowerLines.Single(Function(L) L.Name = n)
         Assert.Equal(60D, grid.TotalCost)
         Assert.True(grid.IsSwitchClosed(d.Switches.Single()))
         Dim subgrid = grid.SubGrids.Single()

@@ -132,8 +132,7 @@ Public Class OptimizationManagerTests
         SynchronizationContext.SetSynchronizationContext(Nothing)
         Dim task = manager.RunOptimizationAsync(provider, New Options, reporter, cancel)
         SynchronizationContext.SetSynchronizationContext(context)
-        Dim result = task.Result
-        Return (events, result.GetSolutions(model.AssessmentModel.Threats).ToList())
+        Return (events, task.Result.GetSolutions(model.AssessmentModel.Threats).ToList())
     End Function
 
     Private Class ModelOnce

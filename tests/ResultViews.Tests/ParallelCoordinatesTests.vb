@@ -6,9 +6,9 @@ Public Class ParallelCoordinatesTests
     Private Shared Function OnLine(v As ParetoViews, i As Integer, a As Integer, t As Double) As Point
         Dim pcc = v.PCC
         Dim offset = pcc.Controls(1).Left + pcc.Controls(1).Controls(0).Left
-        Dim values = {TestResults.Cost, TestResults.Burden, TestResults.Size}
+        Dim responses = {TestResults.Cost, TestResults.Burden, TestResults.Size}
         Dim x0 = pcc.AxisXPosition(a) + offset, x1 = pcc.AxisXPosition(a + 1) + offset
-        Dim y0 = pcc.AxisYPosition(a, values(a).Values(i)), y1 = pcc.AxisYPosition(a + 1, values(a + 1).Values(i))
+        Dim y0 = pcc.AxisYPosition(a, responses(a).Values(i)), y1 = pcc.AxisYPosition(a + 1, responses(a + 1).Values(i))
         Return New Point(CInt(x0 + t * (x1 - x0)), CInt(y0 + t * (y1 - y0)))
     End Function
 
