@@ -105,7 +105,7 @@ Public Class StepFunction(Of TKey, TValue)
         End If
 
         'Determine and record the value the step function takes after the endtime
-        Dim startValue As TValue = ValueAt(endTime)
+        Dim valueAtEnd As TValue = ValueAt(endTime)
 
         'Make sure there is a step point for the value range and record a starting point for 
         'insertion
@@ -113,7 +113,7 @@ Public Class StepFunction(Of TKey, TValue)
 
         'Remove any step points throughout the range
         Dim keyComparer = Comparer(Of TKey).Default
-        ' startValue was read before StartRange and the removals change the function. StartRange
+        ' valueAtEnd was read before StartRange and the removals change the function. StartRange
         ' returns the index of the step that holds valueDuringRange, or the last step before
         ' startTime (-1 if none), so removal begins just after it.
         Dim nextStep As Integer = startStep + 1
@@ -128,14 +128,14 @@ Public Class StepFunction(Of TKey, TValue)
         ' A step already at endTime holds the original later value; it becomes redundant only if
         ' that equals valueDuringRange.
         If _stepPoints.Count > nextStep AndAlso keyComparer.Compare(_stepPoints.Keys(nextStep), endTime) = 0 Then
-            If valueComparer.Equals(startValue, valueDuringRange) Then
+            If valueComparer.Equals(valueAtEnd, valueDuringRange) Then
                 _stepPoints.RemoveAt(nextStep)
             End If
         Else
             ' With no step at endTime, the original value must be reinstated there, unless it
             ' already matches the range value.
-            If Not valueComparer.Equals(startValue, valueDuringRange) Then
-                _stepPoints(endTime) = startValue
+            If Not valueComparer.Equals(valueAtEnd, valueDuringRange) Then
+                _stepPoints(endTime) = valueAtEnd
             End If
         End If
 
@@ -288,7 +288,7 @@ Public Class StepFunction(Of TKey, TValue)
         Dim position = _stepPoints.Keys.BinarySearch(deltaTime)
 
         'The value of the function just before deltaTime
-        Dim msgAfter = _initialValue
+        Dim valueBefore = _initialValue
 
         'The value of the function at deltaTime, or just before that time
         Dim sourceContent As TValue
@@ -299,23 +299,23 @@ Public Class StepFunction(Of TKey, TValue)
             'We are directly modifying an existing step map point
             'First we find the source and destination content, setting the initial position of the step function to update first either one later
             oldIndex = position - 1
-            ' msgAfter is the value just before deltaTime; if the changed step would equal it, the
+            ' valueBefore is the value just before deltaTime; if the changed step would equal it, the
             ' step is removed.
-            msgAfter = If(oldIndex >= 0, _stepPoints.Values(oldIndex), _initialValue)
+            valueBefore = If(oldIndex >= 0, _stepPoints.Values(oldIndex), _initialValue)
             sourceContent = _stepPoints.Values(position)
         Else
             'We are adding a brand new step. The set the initial position to the position of the first point after the 
             'the new step (which is a binary search in this case) 
             oldIndex = (Not position) - 1
-            msgAfter = If(oldIndex >= 0, _stepPoints.Values(oldIndex), _initialValue)
+            valueBefore = If(oldIndex >= 0, _stepPoints.Values(oldIndex), _initialValue)
 
             'There is no step point here yet, so the content is the value just before the new step
-            sourceContent = msgAfter
+            sourceContent = valueBefore
         End If
 
         'We now change the value at that point
         Dim destinationContent = NumericOperator.Add(sourceContent, delta)
-        If object.Equals(destinationContent, msgAfter) Then
+        If object.Equals(destinationContent, valueBefore) Then
             ' After the removal, position already indexes the next step.
             _stepPoints.RemoveAt(position)
         Else

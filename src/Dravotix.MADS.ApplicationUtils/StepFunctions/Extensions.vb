@@ -124,13 +124,13 @@ Public Module Extensions
         Public ReadOnly Property StepPoints As IReadOnlyList(Of TKey) Implements IReadOnlyStepFunction(Of TKey, TValue).StepPoints
             Get
                 Dim comparer = Collections.Generic.Comparer(Of TKey).Default
-                Dim nilValue = EqualityComparer(Of TValue).Default
+                Dim valueComparer = EqualityComparer(Of TValue).Default
 
                 Dim newSteps As New List(Of TKey)
 
                 ' The view is default outside the domain, so start needs a step only when the
                 ' parent is non-default there.
-                If Not nilValue.Equals(_parent.ValueAt(_start), Nothing) Then
+                If Not valueComparer.Equals(_parent.ValueAt(_start), Nothing) Then
                     newSteps.Add(_start)
                 End If
                 ' Strict bounds: start is handled above, and points at or after end fall outside
@@ -140,7 +140,7 @@ Public Module Extensions
                 If newSteps.Count > 0 Then
                     ' Adds a closing step at end only when the value before it is non-default.
                     ' When no steps were collected, the view stays default everywhere.
-                    If Not nilValue.Equals(_parent.ValueAt(newSteps(newSteps.Count - 1)), Nothing) Then
+                    If Not valueComparer.Equals(_parent.ValueAt(newSteps(newSteps.Count - 1)), Nothing) Then
                         newSteps.Add(_end)
                     End If
                 End If
@@ -238,7 +238,7 @@ Public Module Extensions
             Dim failStartTime = net.StepPoints(firstNegativePoint)
             ' This is the shifted need's value where net availability first drops below zero. It
             ' is compared below against later availability values.
-            Dim deficit = offsetNeed(failStartTime)
+            Dim needAtFailure = offsetNeed(failStartTime)
 
 
             Dim failEndTime = -1
@@ -247,24 +247,24 @@ Public Module Extensions
             For i = 0 To availabilitySchedule.StepPoints.Count - 1
                 Dim sp = availabilitySchedule.StepPoints(i)
                 Dim sv = availabilitySchedule.StepValues(i)
-                If sp > failStartTime AndAlso NumericOperator.GreaterThanOrEqual(sv, deficit) Then
+                If sp > failStartTime AndAlso NumericOperator.GreaterThanOrEqual(sv, needAtFailure) Then
                     failEndTime = sp
                     Exit For
                 End If
             Next
             ' No later availability step covers the need, so a larger offset cannot help.
             If failEndTime = -1 Then Exit While
-            Dim MinimumPeripheralDropDuration = 0
+            Dim lastNeedStepBeforeFailure = 0
             ' Finds the latest need step at or before the failure start. The early exit relies on
             ' StepPoints being ascending.
             For Each sp In offsetNeed.StepPoints
                 If sp > failStartTime Then Exit For
-                MinimumPeripheralDropDuration = sp
+                lastNeedStepBeforeFailure = sp
             Next
             ' Moves that need step onto failEndTime. Example: a step at 30 (already shifted) and a
             ' failure ending at 50 raise the offset by 20. The increase is positive because
             ' failEndTime is greater than failStartTime, which is at least that step.
-            minOffset += (failEndTime - MinimumPeripheralDropDuration)
+            minOffset += (failEndTime - lastNeedStepBeforeFailure)
         End While
         ' Offsets past maxOffset are not tried.
         Return Integer.MaxValue
