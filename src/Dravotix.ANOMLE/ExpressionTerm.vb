@@ -37,21 +37,18 @@ Public MustInherit Class ExpressionTerm
         Return New LinearExpression(term) - num
     End Operator
     Public Shared Operator +(ByVal num As Double, ByVal term As ExpressionTerm) As LinearExpression
-        Dim expr As New LinearExpression(term)
-        Return num + expr
+        Return num + New LinearExpression(term)
     End Operator
     Public Shared Operator -(ByVal num As Double, ByVal term As ExpressionTerm) As LinearExpression
-        Dim expr As New LinearExpression(term)
         ' e.g. 5 - (2x + 1): the copy is negated to -2x - 1, then 5 is added, giving -2x + 4.
-        Return num - expr
+        Return num - New LinearExpression(term)
     End Operator
     '                               TERM   *  NUM
     Public Shared Operator *(ByVal term As ExpressionTerm, ByVal num As Double) As LinearExpression
         Return New LinearExpression(term) * num
     End Operator
     Public Shared Operator *(ByVal num As Double, ByVal term As ExpressionTerm) As LinearExpression
-        Dim expr As New LinearExpression(term)
-        Return num * expr
+        Return num * New LinearExpression(term)
     End Operator
     '                               TERM   /  NUM
     Public Shared Operator /(ByVal term As ExpressionTerm, ByVal num As Double) As LinearExpression

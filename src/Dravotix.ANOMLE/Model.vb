@@ -279,8 +279,7 @@ Public Class Model
 
   Public Sub AddConstraints(expressions As IEnumerable(Of ConstraintExpression))
     For Each expr As ConstraintExpression In expressions
-      Dim newConstraint As Constraint = New Constraint(expr)
-      _myConstraints.Add(newConstraint)
+      _myConstraints.Add(New Constraint(expr))
     Next
   End Sub
 
@@ -341,8 +340,7 @@ Public Class Model
 
   Public Sub AddRemoveableConstraints(expressions As IEnumerable(Of ConstraintExpression))
     For Each expr As ConstraintExpression In expressions
-      Dim newConstraint As Constraint = New Constraint(expr)
-      _myRemoveableConstraints.Add(newConstraint)
+      _myRemoveableConstraints.Add(New Constraint(expr))
     Next
   End Sub
 
@@ -392,43 +390,43 @@ Public Class Model
     Dim numSpecies As Integer = (New Integer() {1, 3, 5}).Sum()
 
     ' Variables
-    Dim preserveBySpeciesAtSite As IndexedSet(Of Integer, DecisionVariable)
+    Dim siteIsActive As IndexedSet(Of Integer, DecisionVariable)
 
-    Dim siteIsActive() As Integer = {1, 3}
+    Dim sites() As Integer = {1, 3}
 
-    Dim constrainProductToSites() As Integer
+    Dim products() As Integer
 
     ' Variables
-    preserveBySpeciesAtSite = AddVars(Of Integer)("siteIsActive", DecisionDomain.Binary, siteIsActive)
+    siteIsActive = AddVars(Of Integer)("siteIsActive", DecisionDomain.Binary, sites)
 
     ' Constraints
-    preserveBySpeciesAtSite.Sum()
-    preserveBySpeciesAtSite.Sum()
-    Call (From site In preserveBySpeciesAtSite Select 1 - CType(site, ExpressionTerm)).Sum()
-    preserveBySpeciesAtSite.Sum(Function(site As ExpressionTerm) (1 - site))
+    siteIsActive.Sum()
+    siteIsActive.Sum()
+    Call (From site In siteIsActive Select 1 - CType(site, ExpressionTerm)).Sum()
+    siteIsActive.Sum(Function(site As ExpressionTerm) (1 - site))
 
     ' Mix linq with non-linq
-    Call (From i In siteIsActive Select 1 - CType(preserveBySpeciesAtSite(i), ExpressionTerm)).Sum()
+    Call (From i In sites Select 1 - CType(siteIsActive(i), ExpressionTerm)).Sum()
 
-    constrainProductToSites = {2, 4}
+    products = {2, 4}
     ' The index here is every (s, p) pair from sites {1, 3} and products {2, 4}, which gives four
     ' binary variables.
-    Dim preserveBySpeciesAtSiteFromSite = AddVars("ProductIsAtSite", DecisionDomain.Binary, siteIsActive.SelectMany(Function(s) (constrainProductToSites), Function(s, p) (New With {s, p})))
+    Dim productIsAtSite = AddVars("ProductIsAtSite", DecisionDomain.Binary, sites.SelectMany(Function(s) (products), Function(s, p) (New With {s, p})))
 
     ' AddConstraints
-    For Each p In constrainProductToSites
+    For Each p In products
       ' For each product, the variables over all sites must sum to 1, so exactly one site is
       ' chosen.
-      AddConstraint(siteIsActive.Sum(Function(s) preserveBySpeciesAtSiteFromSite(s, p)) = 1)
+      AddConstraint(sites.Sum(Function(s) productIsAtSite(s, p)) = 1)
     Next
 
     ' AddConstraints
-    AddConstraints(constrainProductToSites, Function(p) (siteIsActive.Sum(Function(s) preserveBySpeciesAtSiteFromSite(s, p)) = 1))
+    AddConstraints(products, Function(p) (sites.Sum(Function(s) productIsAtSite(s, p)) = 1))
 
-    Dim iteratorCons As IEnumerable(Of ConstraintExpression) = constrainProductToSites.Select(Function(p) (siteIsActive.Sum(Function(s) preserveBySpeciesAtSiteFromSite(s, p)) = 1))
+    Dim iteratorCons As IEnumerable(Of ConstraintExpression) = products.Select(Function(p) (sites.Sum(Function(s) productIsAtSite(s, p)) = 1))
     AddConstraints(iteratorCons)
 
-    AddConstraints(constrainProductToSites.Select(Function(p) (siteIsActive.Select(Function(s) preserveBySpeciesAtSiteFromSite(s, p)).Sum() = 1)))
+    AddConstraints(products.Select(Function(p) (sites.Select(Function(s) productIsAtSite(s, p)).Sum() = 1)))
   End Sub
 
   '
