@@ -74,8 +74,7 @@ Public Class CbcSolver
     ''' <param name="right">The right-hand side of the constraint.</param>
     Public Sub AddConstraint(left As ILinearExpression, sense As ComparisonSense, right As ILinearExpression) _
         Implements ISolver.AddConstraint
-        Dim c = New ConstraintData(left, sense, right)
-        _constraints.Add(c)
+        _constraints.Add(New ConstraintData(left, sense, right))
     End Sub
 
     ''' <summary>
@@ -105,8 +104,7 @@ Public Class CbcSolver
     ''' <param name="right">The right-hand side of the constraint.</param>
     Public Sub AddRemoveableConstraint(left As ILinearExpression, sense As ComparisonSense,
                                        right As ILinearExpression) Implements ISolver.AddRemoveableConstraint
-        Dim c = New ConstraintData(left, sense, right)
-        _removeableConstraints.Add(c)
+        _removeableConstraints.Add(New ConstraintData(left, sense, right))
     End Sub
 
     ''' <summary>
@@ -234,7 +232,7 @@ Public Class CbcSolver
             Return New SolverResult() With {.TerminationStatus = RunTerminationStatus.SolverSetupError}
         End If
 
-        Dim r = ParseOutput(cbcOutput.ToString())
+        Dim r = ParseOutput(cbcOutput)
         ' HasResults follows the most recent parse, and ClearModel resets it.
         _hasResults = r.HasResults
         Return r
@@ -480,9 +478,9 @@ Public Class CbcSolver
 
             ' This should be the last informational line, followed by the variable values
             status = m.Groups(1).Value
-            Dim v2 = Double.Parse(m.Groups(2).Value) + _objective.NumericTerm
-            result.FinalObjectiveValue = v2
-            result.FinalBestBound = v2
+            Dim objectiveValue = Double.Parse(m.Groups(2).Value) + _objective.NumericTerm
+            result.FinalObjectiveValue = objectiveValue
+            result.FinalBestBound = objectiveValue
             result.FinalGap = 0
             Exit While
         End While

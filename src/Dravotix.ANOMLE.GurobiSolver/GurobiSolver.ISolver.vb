@@ -170,9 +170,8 @@ Partial Public Class GurobiSolver : Implements ISolver
         Try
             Dim resultVar = _varList(resultVarIndex)
             Dim powerVar = _varList(powerVarIndex)
-            Dim options_str = options
             ' This adds the constraint resultVar = powerVar ^ power.
-            _gModel.AddGenConstrPow(powerVar, resultVar, power, String.Empty, options_str)
+            _gModel.AddGenConstrPow(powerVar, resultVar, power, String.Empty, options)
             _constraintCount += 1
         Catch e As Exception
             _callback.OutputStream.WriteLine("Exception: " & e.Message)

@@ -85,8 +85,7 @@ Partial Public Class GurobiSolver
                 Case GRB.Callback.MESSAGE
                     'We have a new progress log from the solver
                     If OutputStream IsNot Nothing Then
-                        Dim message = GetStringInfo(GRB.Callback.MSG_STRING)
-                        OutputStream.Write(message)
+                        OutputStream.Write(GetStringInfo(GRB.Callback.MSG_STRING))
                     End If
             End Select
         End Sub

@@ -116,12 +116,12 @@ namespace Dravotix.ANOMLE.HighsSolver
                     combinedVarCoeffs.Add(kvp.Key, -kvp.Value);
                 }
             }
-            double w = right.NumericTerm - left.NumericTerm;
+            double rhsConstant = right.NumericTerm - left.NumericTerm;
 
             // Only Equal gets a finite upper bound. Every other sense, after the swap, becomes a
             // row with no upper limit.
-            _h.addRow(w, 
-                (sense == ComparisonSense.Equal) ? w : double.PositiveInfinity,
+            _h.addRow(rhsConstant, 
+                (sense == ComparisonSense.Equal) ? rhsConstant : double.PositiveInfinity,
                 combinedVarCoeffs.Keys.ToArray(),
                 combinedVarCoeffs.Values.ToArray());
         }

@@ -24,14 +24,14 @@ Public Class GurobiAssemblyResolver : Implements IDisposable
         ' Nothing, so the runtime fails as usual.
         If args.Name.StartsWith(_buildTimePrefix) Then
             '' our references have changed.  find the new gurobi library
-            Dim gbh As String = Environment.GetEnvironmentVariable("GUROBI_HOME")
+            Dim gurobiHome As String = Environment.GetEnvironmentVariable("GUROBI_HOME")
 
             '' first, check $GUROBI_HOME/lib
-            Dim fn As String = Path.Combine(gbh, "lib")
+            Dim libFolder As String = Path.Combine(gurobiHome, "lib")
             ' A missing folder or a failed load is swallowed so the second location is still
             ' tried.
             Try
-                For Each sfn As String In Directory.GetFiles(fn, "gurobi*.netstandard20.dll")
+                For Each sfn As String In Directory.GetFiles(libFolder, "gurobi*.netstandard20.dll")
                     '; not sure if we need Assembly .Load or .LoadFile to load it
                     rv = Assembly.LoadFile(sfn)
                     ' The first match wins. If several versions are present, the pick follows
@@ -41,10 +41,10 @@ Public Class GurobiAssemblyResolver : Implements IDisposable
             Catch ex As Exception
             End Try
 
-            '' second, check gbh directly.
+            '' second, check gurobiHome directly.
             '; $GUROBI_HOME/gurobi<ver>.netstandard20.dll
             Try
-                For Each sfn As String In Directory.GetFiles(gbh, "gurobi*.netstandard20.dll")
+                For Each sfn As String In Directory.GetFiles(gurobiHome, "gurobi*.netstandard20.dll")
                     '; not sure if we need Assembly .Load or .LoadFile to load it
                     rv = Assembly.LoadFile(sfn)
                     Return rv
