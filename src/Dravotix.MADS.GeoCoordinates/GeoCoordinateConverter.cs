@@ -17,13 +17,12 @@ namespace Dravotix.MADS.GeoCoordinates
             // Formula for Feet Per Degree Latitude was obtained from here:
             // http://www.csgnetwork.com/degreelenllavcalc.html
             double latRadians = DegreesToRadians(atDegreesLatitude);
-            double result =
+            return
                 (111132.92 +
                  -559.82 * Math.Cos((2 * latRadians)) +
                  1.175 * Math.Cos((4 * latRadians)) +
                  -0.0023 * Math.Cos((6 * latRadians))) *
                 FeetPerMeter;
-            return result;
         }
 
         /// <summary>
@@ -35,12 +34,11 @@ namespace Dravotix.MADS.GeoCoordinates
             // Formula for Feet Per Degree Longitude was obtained from here:
             // http://www.csgnetwork.com/degreelenllavcalc.html
             double latRadians = DegreesToRadians(atDegreesLatitude);
-            double result =
+            return
                 (111412.84 * Math.Cos(latRadians) +
                  -93.5 * Math.Cos((3 * latRadians)) +
                  0.118 * Math.Cos((5 * latRadians))) *
                 FeetPerMeter;
-            return result;
         }
 
         public const double FeetPerMeter = 3.2808399;
