@@ -80,9 +80,9 @@ Partial Public Class ParallelCoordinateControl
     ResetLineIndices(index + 1)
     OnInsertLine.WantVisible = wantVisible
 
-    ' While _bools(10) is set, axes are not told about the new line and the status label is not
+    ' While _bools(Bools.LoadingData) is set, axes are not told about the new line and the status label is not
     ' reset.
-    If Not _bools(10) Then
+    If Not _bools(Bools.LoadingData) Then
       'axis cache
       ResetStatusLabelContents()
       For Each ac In Me._axes
@@ -115,7 +115,7 @@ Partial Public Class ParallelCoordinateControl
     ' Also removes the line from the selection and the point cache, so a removed line leaves no
     ' entry in the visible, selected or cached sets.
     Me.OnMakeLineInvisible(OnRemoveLine)
-    If Not _bools(10) Then
+    If Not _bools(Bools.LoadingData) Then
       'axis cache
       ResetStatusLabelContents()
       For Each ac In Me._axes
@@ -243,9 +243,9 @@ Partial Public Class ParallelCoordinateControl
     End If
 
     l.Vertices.SimpleSetVertex(vertIndex, value)
-    ' While _bools(10) is set, the value is stored but the axis cache, point cache and
+    ' While _bools(Bools.LoadingData) is set, the value is stored but the axis cache, point cache and
     ' AfterChangeVertex are skipped.
-    If _bools(10) Then Return
+    If _bools(Bools.LoadingData) Then Return
 
     'axis cache
     _axes(vertIndex).OnVertexChanged(l)
@@ -307,20 +307,20 @@ Partial Public Class ParallelCoordinateControl
 #Region "filtering"
 
   Friend Sub OnBeginFilter()
-    Me._bools(1) = True
+    Me._bools(Bools.AxisSliding) = True
   End Sub
 
   Friend Function OnEndFilter(Optional ByVal ax As Axis = Nothing, Optional ByVal filterOp As FilterOperation = FilterOperation.Unspecified) As Boolean 'If rtf (and not isinbatch) add/remove lines  raise event and reset vis indecies.
-    Me._bools(1) = False
-    ' Returns without raising AfterFilter or changing visibility when _bools(7) is off or the
+    Me._bools(Bools.AxisSliding) = False
+    ' Returns without raising AfterFilter or changing visibility when _bools(Bools.Filter) is off or the
     ' operation is NoChange.
-    If Not Me._bools(7) OrElse filterOp = FilterOperation.NoChange Then Return False  'false if no changeToLineVis
+    If Not Me._bools(Bools.Filter) OrElse filterOp = FilterOperation.NoChange Then Return False  'false if no changeToLineVis
 
     Dim lineVisChanged As Boolean = False
     Dim lineSelChanged As Boolean = False
     ' For these two operations only hidden lines are examined and lines are only ever added,
     ' never removed.
-    Dim moupOrMoum As Boolean = (filterOp = FilterOperation.TopButtonUp OrElse filterOp = FilterOperation.BottomButtonDown)
+    Dim filterWidened As Boolean = (filterOp = FilterOperation.TopButtonUp OrElse filterOp = FilterOperation.BottomButtonDown)
 
     'If One or more axes range changed, a top changed, or a bottom changed update all lines
     If filterOp = FilterOperation.Unspecified Then
@@ -352,7 +352,7 @@ Partial Public Class ParallelCoordinateControl
         End If
       Next l
       'If a bottom or top count changed travese all viswanted lines and remove if also out of range
-    ElseIf Not moupOrMoum Then
+    ElseIf Not filterWidened Then
       Dim c As Integer = 0
 
       ' Iterates backward because lines are removed from _visLines inside the loop; a forward
@@ -425,11 +425,11 @@ Partial Public Class ParallelCoordinateControl
   End Function
 
   Friend Sub OnTopChanged(ByVal ax As Axis, Optional ByVal filterOp As FilterOperation = FilterOperation.Unspecified)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
-    ' The filter is applied at once when _bools(2) is set or no OnBeginFilter batch is open.
+    ' The filter is applied at once when _bools(Bools.RealTimeFilter) is set or no OnBeginFilter batch is open.
     ' Inside a batch only the grid cell is refreshed.
-    If Me._bools(2) OrElse Not Me._bools(1) Then Me.OnEndFilter(ax, filterOp)
+    If Me._bools(Bools.RealTimeFilter) OrElse Not Me._bools(Bools.AxisSliding) Then Me.OnEndFilter(ax, filterOp)
     Dim ind As Integer = ax.Index
     ' The grid may have fewer columns than there are axes; the guard avoids an out-of-range
     ' column.
@@ -437,17 +437,17 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Friend Sub OnBottomChanged(ByVal ax As Axis, Optional ByVal filterOp As FilterOperation = FilterOperation.Unspecified)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
-    If Me._bools(2) OrElse Not Me._bools(1) Then Me.OnEndFilter(ax, filterOp)
+    If Me._bools(Bools.RealTimeFilter) OrElse Not Me._bools(Bools.AxisSliding) Then Me.OnEndFilter(ax, filterOp)
     Dim ind As Integer = ax.Index
     If ind < Me.gridLower.Columns.Count Then Me.ResetLowerGridValue(FilterRow.Bottom, ind)
   End Sub
 
   Friend Sub OnBottomTopChanged(ByVal ax As Axis)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
-    If Me._bools(2) OrElse Not Me._bools(1) Then Me.OnEndFilter(ax)
+    If Me._bools(Bools.RealTimeFilter) OrElse Not Me._bools(Bools.AxisSliding) Then Me.OnEndFilter(ax)
     Dim ind As Integer = ax.Index
     If ind < Me.gridLower.Columns.Count Then
       Me.ResetLowerGridValue(FilterRow.Bottom, ind)
@@ -457,7 +457,7 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Friend Sub OnMaxChanged(ByVal ax As Axis)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     ' A bound change moves every point vertically, so the whole cache is rebuilt, but line
     ' visibility is not re-filtered here.
@@ -468,7 +468,7 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Friend Sub OnMinChanged(ByVal ax As Axis)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Me.RebuildPointCache()
     Me.RebuildLines()
@@ -477,9 +477,9 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Friend Sub OnMinMaxChanged(ByVal ax As Axis, Optional ByVal filterOp As FilterOperation = FilterOperation.Unspecified)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
-    If Me._bools(2) OrElse Not Me._bools(1) Then Me.OnEndFilter(ax, filterOp)
+    If Me._bools(Bools.RealTimeFilter) OrElse Not Me._bools(Bools.AxisSliding) Then Me.OnEndFilter(ax, filterOp)
     Dim ind As Integer = ax.Index
     If ind < Me.gridLower.Columns.Count Then
       Me.ResetLowerGridValue(FilterRow.Min, ind)
@@ -501,7 +501,7 @@ Partial Public Class ParallelCoordinateControl
 #Region "dataMap"
 
   Friend Sub OnDataMapChanged(ByVal ax As Axis)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Me.ResetUpperGridValue(FilterRow.Top, ax.Index)
     Me.ResetLowerGridValue(FilterRow.Bottom, ax.Index)
@@ -529,8 +529,8 @@ Partial Public Class ParallelCoordinateControl
       Me.tsItemConstant.Image = Me.CreateSolidIcon(Me._constColor)
       Me.tsItemGradient.Image = Me.CreateGradientIcon((Me._gradColor1), (Me._gradColor2))
       ' Must be set before axis graphics and caches are built; every cache method returns early
-      ' while _bools(6) is False.
-      Me._bools(6) = True
+      ' while _bools(Bools.Loaded) is False.
+      Me._bools(Bools.Loaded) = True
 
       Me.SuspendLayout()
       ' The Resize handler is detached while axis graphics are inserted and restored in Finally,
@@ -572,10 +572,10 @@ Partial Public Class ParallelCoordinateControl
 
   Protected Property FiringSelectionEvents() As Boolean
     Get
-      Return Me._bools(16)
+      Return Me._bools(Bools.FireSelectionEvents)
     End Get
     Set(ByVal value As Boolean)
-      Me._bools(16) = value
+      Me._bools(Bools.FireSelectionEvents) = value
     End Set
   End Property
 
@@ -715,7 +715,7 @@ Partial Public Class ParallelCoordinateControl
 #Region "Rebuild"
 
   Protected Sub RebuildAxisXLocCache()
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Me._axisXLocCache = New Dictionary(Of Axis, Integer)(Me._axes.Count)
     For Each a As Axis In Me._axes
@@ -724,13 +724,13 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Protected Sub RemoveCachedAxisXLoc(ByVal ax As Axis)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Me._axisXLocCache.Remove(ax)
   End Sub
 
   Protected Sub InsertCachedAxisXLoc(ByVal ax As Axis)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     ' _axisConts is indexed by ax.Index, so controls must be in the same order as axes.
     Dim ac As AxisControl = Me._axisConts(ax.Index)
@@ -738,15 +738,15 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Protected Sub AmmendCachedAxisXLoc(ByVal ax As Axis)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Dim ac As AxisControl = Me._axisConts(ax.Index)
     Me._axisXLocCache(ax) = Me.ToAxisX(ac, ac.StemLocationX)
   End Sub
 
   Protected Sub RebuildPointCache()
-    ' Also skipped while _bools(10) is set.
-    If Not Me._bools(6) OrElse Me._bools(10) Then Return
+    ' Also skipped while _bools(Bools.LoadingData) is set.
+    If Not Me._bools(Bools.Loaded) OrElse Me._bools(Bools.LoadingData) Then Return
     Me._pointCache.Clear()
     For Each l As Line In Me._visLines
       Me.InsertCachedPoint(l)
@@ -754,7 +754,7 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Protected Sub AmmendPointCache()
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
     For Each l As Line In Me._visLines
       Dim pnts As Point() = Me._pointCache(l)
       ' Returns from the whole method, not just this line, at the first line whose point count
@@ -770,13 +770,13 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Protected Sub RemoveCachedPoint(ByVal forLine As Line)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Me._pointCache.Remove(forLine)
   End Sub
 
   Protected Sub InsertCachedPoint(ByVal l As Line)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Dim pnts As Point() = New Point(Me._axes.Count - 1) {}
     ' The array is stored before it is filled; the cache holds the same array, so the values
@@ -791,7 +791,7 @@ Partial Public Class ParallelCoordinateControl
   End Sub
 
   Protected Sub AmmendCachedPoint(ByVal l As Line, ByVal vertInd As Integer)
-    If Not Me._bools(6) Then Return
+    If Not Me._bools(Bools.Loaded) Then Return
 
     Dim ac As AxisControl = Me._axisConts(vertInd)
     Me._pointCache(l)(vertInd) = New Point(Me._axisXLocCache(Me._axes(vertInd)), Me.ToAxisY(ac, ac.PositionToPixel(l.Vertices(vertInd))))

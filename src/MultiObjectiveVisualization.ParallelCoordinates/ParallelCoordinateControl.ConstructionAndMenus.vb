@@ -112,8 +112,8 @@ Partial Public Class ParallelCoordinateControl
 
         ' Only a change in height recomputes the point cache. A width-only resize just restores
         ' Redraw and repaints.
-        Dim redraw As Boolean = Me.panMain.ClientSize.Height <> Me._beginSize.Height
-        If redraw Then
+        Dim heightChanged As Boolean = Me.panMain.ClientSize.Height <> Me._beginSize.Height
+        If heightChanged Then
             Me.AmmendPointCache()
         End If
         Me(Bools.Redraw) = Me._bools(Bools.PreviousRedraw)
@@ -161,8 +161,8 @@ Partial Public Class ParallelCoordinateControl
         Me._pBrush = New SolidBrush(System.Drawing.Color.White)
         Me._lImage = Nothing
         Me._lostFocPt = Nothing
-        Me._sfCt = 0
-        Me._sSelFCt = 0
+        Me._suspendFilteringCount = 0
+        Me._suspendSelectionEventsCount = 0
         Me._secondaryColor = Color.White
         Me._posDel = AddressOf Me.ResetAutoScrollPosition
         Me._dragSelecting = False
@@ -301,18 +301,18 @@ Partial Public Class ParallelCoordinateControl
             Dim col As Integer = e.ColumnIndex
             Dim myAxis As Axis = Me._axes(col)
             Try
-                If e.RowIndex = 0 Then
+                If e.RowIndex = FilterRow.Max Then
                     myAxis.UpperBound = mappedNum
-                    Me.ResetUpperGridValue(1, myAxis.Index)
-                ElseIf e.RowIndex = 1 Then
+                    Me.ResetUpperGridValue(FilterRow.Top, myAxis.Index)
+                ElseIf e.RowIndex = FilterRow.Top Then
                     myAxis.Top = mappedNum
-                    Me.ResetUpperGridValue(0, myAxis.Index)
+                    Me.ResetUpperGridValue(FilterRow.Max, myAxis.Index)
                 End If
             Catch ex As Exception
                 MsgBox(ex.Message)
                 'reset to earlier value
-                Me.ResetUpperGridValue(0, myAxis.Index)
-                Me.ResetUpperGridValue(1, myAxis.Index)
+                Me.ResetUpperGridValue(FilterRow.Max, myAxis.Index)
+                Me.ResetUpperGridValue(FilterRow.Top, myAxis.Index)
             End Try
         End If
     End Sub
@@ -327,18 +327,18 @@ Partial Public Class ParallelCoordinateControl
             Dim col As Integer = e.ColumnIndex
             Dim myAxis As Axis = Me._axes(col)
             Try
-                If e.RowIndex = 0 Then
+                If e.RowIndex = FilterRow.Bottom Then
                     myAxis.Bottom = mappedNum
-                    Me.ResetLowerGridValue(1, myAxis.Index)
-                ElseIf e.RowIndex = 1 Then
+                    Me.ResetLowerGridValue(FilterRow.Min, myAxis.Index)
+                ElseIf e.RowIndex = FilterRow.Min Then
                     myAxis.LowerBound = mappedNum
-                    Me.ResetLowerGridValue(0, myAxis.Index)
+                    Me.ResetLowerGridValue(FilterRow.Bottom, myAxis.Index)
                 End If
             Catch ex As Exception
                 MsgBox(ex.Message)
                 'reset to earlier value
-                Me.ResetLowerGridValue(0, myAxis.Index)
-                Me.ResetLowerGridValue(1, myAxis.Index)
+                Me.ResetLowerGridValue(FilterRow.Bottom, myAxis.Index)
+                Me.ResetLowerGridValue(FilterRow.Min, myAxis.Index)
             End Try
         End If
     End Sub

@@ -80,7 +80,7 @@ Partial Public Class ParallelCoordinateControl
     <RefreshProperties(RefreshProperties.Repaint), Bindable(True), Category("Appearance"), Description("Whether or not to display the grids showing the top, bottom, max, and min values for each axis on this parallel coordinate control.")> _
     Public Property ShowGrids() As Boolean
         Get
-            Return _bools(13)
+            Return _bools(Bools.ShowGrids)
         End Get
         Set(ByVal value As Boolean)
             ' Grid visibility is applied on every set. The costly reposition and rebuild run only
@@ -89,7 +89,7 @@ Partial Public Class ParallelCoordinateControl
             Me.gridLower.Visible = value
             Me.gridUpper.Visible = value
             If value <> cv Then
-                _bools(13) = value
+                _bools(Bools.ShowGrids) = value
                 Dim initRedraw As Boolean = Me.Redraw
 
                 ' Redraw is held off so that reposition, cache and line rebuild do not each
@@ -113,12 +113,11 @@ Partial Public Class ParallelCoordinateControl
     <RefreshProperties(RefreshProperties.Repaint), Bindable(True), Category("Appearance"), Description("Whether or not to display the central stems for each axis on this parallel coordinate control.")> _
     Public Property ShowStems() As Boolean
         Get
-            Return _bools(12)
+            Return _bools(Bools.ShowStems)
         End Get
         Set(ByVal value As Boolean)
-            Dim cv As Boolean = Me.ShowStems
-            If value <> cv Then
-                _bools(12) = value
+            If value <> Me.ShowStems Then
+                _bools(Bools.ShowStems) = value
                 For Each ax As Axis In _axes
                     ax.ShowStem = value
                 Next
@@ -142,10 +141,10 @@ Partial Public Class ParallelCoordinateControl
     <Category("Behavior"), Description("Whether or not to allow the user to move the sliders at the top and bottom of the axes.")> _
     Public Property SlidersEnabled() As Boolean
         Get
-            Return _bools(8)
+            Return _bools(Bools.SlidersEnabled)
         End Get
         Set(ByVal value As Boolean)
-            _bools(8) = value
+            _bools(Bools.SlidersEnabled) = value
             ' No change check is made, so every axis control refreshes its slider buttons on each
             ' assignment.
             For Each axCont As AxisControl In _axisConts
@@ -248,7 +247,7 @@ Partial Public Class ParallelCoordinateControl
     End Sub
 
     Public Sub BeginLoadingData()
-        Me._bools(10) = True
+        Me._bools(Bools.LoadingData) = True
     End Sub
 
     Public Sub EndLoadingData()
@@ -263,7 +262,7 @@ Partial Public Class ParallelCoordinateControl
         Me.ResumeFiltering(False)
         ' The loading flag must be cleared before the cache rebuild and filter, so that they do
         ' their full work.
-        Me._bools(10) = False
+        Me._bools(Bools.LoadingData) = False
         Me.RebuildPointCache()
         ' If OnEndFilter reports that nothing was rebuilt, the lines are rebuilt explicitly so the
         ' newly loaded data is drawn.
@@ -272,19 +271,19 @@ Partial Public Class ParallelCoordinateControl
     End Sub
 
     Public Sub BeginLoadingAxes()
-        Me._bools(11) = True
+        Me._bools(Bools.LoadingAxes) = True
         Me.tspbGeneral.Visible = True
         Me.tspbGeneral.Style = ProgressBarStyle.Marquee
 
 
         ' completely disallow stuff from being called while
         ' we're modifying the axes.
-        Me._bools(9) = False
-        Me._bools(17) = False
+        Me._bools(Bools.ValidateGrids) = False
+        Me._bools(Bools.ResetColorableDropWidth) = False
 
         ' The same flag gates the paired calls in EndLoadingAxes. If it changed between the two
         ' calls, suspended layouts and messages would not be undone.
-        If Me._bools(6) Then
+        If Me._bools(Bools.Loaded) Then
             Me.panAxes.SuspendLayout()
             Me.panMain.SuspendLayout()
             ' Each handle gets this message with 0 here and with 1 in EndLoadingAxes, so the
@@ -298,7 +297,7 @@ Partial Public Class ParallelCoordinateControl
 
     Public Sub EndLoadingAxes()
 
-        If Me._bools(6) Then
+        If Me._bools(Bools.Loaded) Then
             SendMessage(Me.panMain.Handle, 11, 1, 0)
             SendMessage(Me.panAxes.Handle, 11, 1, 0)
             SendMessage(Me.gridLower.Handle, 11, 1, 0)
@@ -310,29 +309,29 @@ Partial Public Class ParallelCoordinateControl
             'contains; this boosts the width of the
             'DataGridViews back to their expected widths
             'before the layout is resumed:
-            Dim ln As Integer = 0
+            Dim gridWidth As Integer = 0
             If Me.Axes.Count > 0 Then
-                Dim et As Axis
-                et = Me.Axes(Me.Axes.Count - 1)
+                Dim lastAxis As Axis
+                lastAxis = Me.Axes(Me.Axes.Count - 1)
                 ' Indexes the axis controls by the axis index, which relies on both lists keeping
                 ' the same order. With no axes the grids shrink to width 0.
-                ln = Me._axisConts(et.Index).Right
+                gridWidth = Me._axisConts(lastAxis.Index).Right
             End If
-            Me.gridLower.Width = ln
-            Me.gridUpper.Width = ln
+            Me.gridLower.Width = gridWidth
+            Me.gridUpper.Width = gridWidth
 
             Me.panAxes.ResumeLayout(True)
             Me.panMain.ResumeLayout(True)
         End If
         ' Re-enabled only after the layouts resume, so nothing gated by these flags runs against a
         ' half-built layout.
-        Me._bools(17) = True
-        Me._bools(9) = True
+        Me._bools(Bools.ResetColorableDropWidth) = True
+        Me._bools(Bools.ValidateGrids) = True
         AdjustColorAxisDropDownWidth()
 
         Me.tspbGeneral.Visible = False
         Me.tspbGeneral.Style = ProgressBarStyle.Marquee
-        Me._bools(11) = False
+        Me._bools(Bools.LoadingAxes) = False
 
         Me.Invalidate()
     End Sub
@@ -340,35 +339,35 @@ Partial Public Class ParallelCoordinateControl
     Public Sub SuspendFiltering()
         ' Calls nest. Filtering stays off until every SuspendFiltering has been matched by exactly
         ' one ResumeFiltering, bringing the count back to zero.
-        Me._sfCt += 1
-        If Me._sfCt > 0 Then
-            Me._bools(7) = False
+        Me._suspendFilteringCount += 1
+        If Me._suspendFilteringCount > 0 Then
+            Me._bools(Bools.Filter) = False
         End If
     End Sub
 
     Public Sub ResumeFiltering(Optional ByVal executeFilter As Boolean = True)
-        Me._sfCt -= 1
+        Me._suspendFilteringCount -= 1
         ' The filter runs only when the outermost Resume brings the count back to zero, never at
         ' inner levels.
-        If Me._sfCt = 0 Then
-            Me._bools(7) = True
+        If Me._suspendFilteringCount = 0 Then
+            Me._bools(Bools.Filter) = True
             If executeFilter Then Me.OnEndFilter(Nothing, FilterOperation.Unspecified)
         End If
     End Sub
 
     Public Sub SuspendSelectionEvents()
-        Me._sSelFCt += 1
-        If Me._sSelFCt > 0 Then
-            Me._bools(16) = False
+        Me._suspendSelectionEventsCount += 1
+        If Me._suspendSelectionEventsCount > 0 Then
+            Me._bools(Bools.FireSelectionEvents) = False
         End If
     End Sub
 
     Public Sub ResumeSelectionEvents(Optional ByVal executeFire As Boolean = True)
-        Me._sSelFCt -= 1
+        Me._suspendSelectionEventsCount -= 1
         ' With executeFire, SelectionChanged is raised on the last resume whether or not the
         ' selection actually changed while suspended.
-        If Me._sSelFCt = 0 Then
-            Me._bools(16) = True
+        If Me._suspendSelectionEventsCount = 0 Then
+            Me._bools(Bools.FireSelectionEvents) = True
             If executeFire Then
                 RaiseEvent SelectionChanged(Me, EventArgs.Empty)
             End If
@@ -398,11 +397,11 @@ Partial Public Class ParallelCoordinateControl
     <Bindable(True), RefreshProperties(RefreshProperties.Repaint), Category("Appearance"), Description("Whether or not to display the background color as a gradient on this parallel coordinate control."), DisplayName("Gradient Background Color")> _
     Public Property GradientBackgroundColor() As Boolean
         Get
-            Return Me._bools(0)
+            Return Me._bools(Bools.GradBackColor)
         End Get
         Set(ByVal value As Boolean)
             ' No change check is made, so every assignment rebuilds the lines.
-            Me._bools(0) = value
+            Me._bools(Bools.GradBackColor) = value
             Me.ManageColorMenu()
             Me.RebuildLines()
         End Set
@@ -434,10 +433,10 @@ Partial Public Class ParallelCoordinateControl
     <Bindable(True), Category("Behavior"), Description("Whether or not to filter lines in real time as sliders are moved on this parallel coordinate control.")> _
     Public Property RealTimeFilter() As Boolean
         Get
-            Return Me._bools(2)
+            Return Me._bools(Bools.RealTimeFilter)
         End Get
         Set(ByVal value As Boolean)
-            Me._bools(2) = value
+            Me._bools(Bools.RealTimeFilter) = value
             Me.ManageRealTimeFilterBtnToolTipText()
         End Set
     End Property
@@ -445,14 +444,14 @@ Partial Public Class ParallelCoordinateControl
     <Bindable(True), RefreshProperties(RefreshProperties.Repaint), Category("Appearance"), Description("Whether or not to display the status strip along the bottom of this parallel coordinate control.")> _
     Public Property ShowStatusStrip() As Boolean
         Get
-            Return Me._bools(14)
+            Return Me._bools(Bools.ShowStatusStrip)
         End Get
         Set(ByVal value As Boolean)
             ' The strip visibility is always applied, but layout is redone only on a real change.
             ' ShowMenu follows the same pattern.
             Me.stripStatus.Visible = value
             If Me.ShowStatusStrip <> value Then
-                Me._bools(14) = value
+                Me._bools(Bools.ShowStatusStrip) = value
                 Me.RepositionAll()
             End If
         End Set
@@ -461,12 +460,12 @@ Partial Public Class ParallelCoordinateControl
     <Bindable(True), RefreshProperties(RefreshProperties.Repaint), Category("Appearance"), Description("Whether or not to display the main menu along the top of this parallel coordinate control.")> _
     Public Property ShowMenu() As Boolean
         Get
-            Return Me._bools(15)
+            Return Me._bools(Bools.ShowToolbar)
         End Get
         Set(ByVal value As Boolean)
             Me.tsMain.Visible = value
             If Me.ShowMenu <> value Then
-                Me._bools(15) = value
+                Me._bools(Bools.ShowToolbar) = value
                 Me.RepositionAll()
             End If
         End Set
@@ -485,7 +484,7 @@ Partial Public Class ParallelCoordinateControl
             If Me._visLines.Count = 0 Then
                 Me.MaximizeAxisRanges()
             Else
-                Dim initFilteringStatus As Boolean
+                Dim initRedraw As Boolean
                 ' Vertices are indexed by axis position, so every visible line must have at least
                 ' one vertex per axis.
                 Dim minArr(Me._axes.Count - 1) As Double
@@ -505,7 +504,7 @@ Partial Public Class ParallelCoordinateControl
                     Next
                 Next
 
-                initFilteringStatus = Me.Redraw
+                initRedraw = Me.Redraw
                 Me.Redraw = False
                 Me.SuspendFiltering()
                 Try
@@ -521,7 +520,7 @@ Partial Public Class ParallelCoordinateControl
                         ax.SetBottomTop(newLower, newUpper)
                     Next
                 Finally
-                    Me.Redraw = initFilteringStatus
+                    Me.Redraw = initRedraw
                     Me.ResumeFiltering()
                 End Try
             End If
@@ -532,20 +531,19 @@ Partial Public Class ParallelCoordinateControl
         If Me._visLines.Count = 0 Then
             Me.MaximizeAxisRange(ax)
         Else
-            Dim minValue As Double = Double.MinValue
-            Dim maxValue As Double = Double.MaxValue
+            Dim newTop As Double = Double.MinValue
+            Dim newBottom As Double = Double.MaxValue
             Dim n As Integer = ax.Index
 
             For Each tl As Line In Me.VisibleLines
-                maxValue = Math.Min(maxValue, tl.Vertices(n))
-                minValue = Math.Max(minValue, tl.Vertices(n))
+                newBottom = Math.Min(newBottom, tl.Vertices(n))
+                newTop = Math.Max(newTop, tl.Vertices(n))
             Next
-            maxValue = Math.Max(maxValue, ax.LowerBound)
-            minValue = Math.Min(minValue, ax.UpperBound)
-            ' The names are swapped: maxValue now holds the smallest visible vertex and minValue
-            ' the largest, so this passes bottom then top. For example, visible values 2, 7 and 4
-            ' on an axis bounded 0..5 give SetBottomTop(2, 5).
-            ax.SetBottomTop(maxValue, minValue)
+            newBottom = Math.Max(newBottom, ax.LowerBound)
+            newTop = Math.Min(newTop, ax.UpperBound)
+            ' For example, visible values 2, 7 and 4 on an axis bounded 0..5 give
+            ' SetBottomTop(2, 5).
+            ax.SetBottomTop(newBottom, newTop)
         End If
     End Sub
 
@@ -563,7 +561,7 @@ Partial Public Class ParallelCoordinateControl
         If allMax Then
             If Me._visLines.Count < Me._allLines.Count Then Me.OnEndFilter(Nothing, FilterOperation.Unspecified)
         Else
-            Dim initFilteringStatus As Boolean = Me.Redraw
+            Dim initRedraw As Boolean = Me.Redraw
 
             Me.Redraw = False
             Me.SuspendFiltering()
@@ -572,7 +570,7 @@ Partial Public Class ParallelCoordinateControl
                     ax.SetBottomTop(ax.LowerBound, ax.UpperBound)
                 Next
             Finally
-                Me.Redraw = initFilteringStatus
+                Me.Redraw = initRedraw
                 Me.ResumeFiltering()
             End Try
         End If
@@ -591,7 +589,7 @@ Partial Public Class ParallelCoordinateControl
 
     Public Sub ResetAxisBoundsToFilterLocations()
         If Me._axes.Count <> 0 Then
-            Dim initFilteringStatus As Boolean = Me.Redraw
+            Dim initRedraw As Boolean = Me.Redraw
 
             Me.Redraw = False
             Me.SuspendFiltering()
@@ -600,7 +598,7 @@ Partial Public Class ParallelCoordinateControl
                     Me.ResetAxisBoundsToFilterLocations(ax)
                 Next
             Finally
-                Me.Redraw = initFilteringStatus
+                Me.Redraw = initRedraw
                 Me.ResumeFiltering()
             End Try
         End If
@@ -637,21 +635,16 @@ Partial Public Class ParallelCoordinateControl
                 Next
             Next
 
-            Dim initFilteringStatus As Boolean = Me.Redraw
+            Dim initRedraw As Boolean = Me.Redraw
             Me.Redraw = False
             Me.SuspendFiltering()
             Try
                 For Each ax As Axis In _axes
                     Dim n As Integer = ax.Index
-                    Dim newLower As Double
-                    Dim newUpper As Double
-
-                    newLower = minArr(n)
-                    newUpper = maxArr(n)
-                    ax.SetLowerUpper(newLower, newUpper)
+                    ax.SetLowerUpper(minArr(n), maxArr(n))
                 Next
             Finally
-                Me.Redraw = initFilteringStatus
+                Me.Redraw = initRedraw
                 Me.ResumeFiltering()
             End Try
         End If
@@ -682,14 +675,14 @@ Partial Public Class ParallelCoordinateControl
     Public Property Redraw( _
             Optional ByVal invalidateOnTrue As Boolean = True) As Boolean
         Get
-            Return _bools(3)
+            Return _bools(Bools.Redraw)
         End Get
         Set(ByVal value As Boolean)
             ' Only a True assignment with the default argument triggers the status reset and line
             ' rebuild. A False assignment just sets the flag. This is why the save, set False,
             ' restore pattern used throughout causes one rebuild at the end, and only if redraw
             ' was on to begin with.
-            _bools(3) = value
+            _bools(Bools.Redraw) = value
             If invalidateOnTrue Then
                 If value Then
                     ResetStatusLabelContents()
@@ -815,7 +808,7 @@ Partial Public Class ParallelCoordinateControl
             ' suspend all redrawing while it's in worker process, just
             ' because the drawing is going to be so incredibly inefficient
 
-            Me._bools(4) = Me.Redraw()
+            Me._bools(Bools.PreviousRedraw) = Me.Redraw()
             Me.Redraw() = False
             Return True
         End If
@@ -832,7 +825,7 @@ Partial Public Class ParallelCoordinateControl
             ' the state it was in during the most recent window state
             ' change on the parent:
 
-            Me.Redraw() = Me._bools(4)
+            Me.Redraw() = Me._bools(Bools.PreviousRedraw)
             Return True
         End If
         Return False

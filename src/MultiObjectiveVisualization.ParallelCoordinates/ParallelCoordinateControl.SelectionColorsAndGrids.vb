@@ -329,7 +329,7 @@ Partial Public Class ParallelCoordinateControl
     End Function
 
     Private Function SelectAllInBox(ByVal box As Rectangle) As Integer
-        'Will grab all axes that have elements within the drag box holdYear the lines. Seeing what lines cross 
+        'Will grab all axes that have elements within the drag box the lines. Seeing what lines cross 
         'through the box grabbed will have to be done for every execution of Me that 
         'occurs that is between (or bounded by) these two axes.
         Dim idxLoAxis As Integer = -1
@@ -413,8 +413,8 @@ Partial Public Class ParallelCoordinateControl
                 Dim goY1 As Integer = ToGlobalY(axCont1, axCont1.PositionToPixel(ln.Vertices(axCont1.Index)))
                 Dim goY2 As Integer = ToGlobalY(axCont2, axCont2.PositionToPixel(ln.Vertices(axCont2.Index)))
 
-                'See if the coordinates of some part goY1 of the line goY2 intersect with any part
-                'of the goY1 of the box.
+                'See if the coordinates of some part of the line intersect with any part
+                'of the box.
                 If LineIntersectsRect(New Point(goX1, goY1), New Point(goX2, goY2), box) Then
                     If OnSelectLine(ln, False) Then
                         slcCount += 1
@@ -441,7 +441,7 @@ Partial Public Class ParallelCoordinateControl
 
         'source: http://www.faqs.org/faqs/graphics/algorithms-faq/, Subject 1.03
         'This is actually a pretty nice article
-        'the line-segment sikem that are being determined for intersection those with a length of 
+        'the line-segment that are being determined for intersection those with a length of 
         'zero, but it pays to be safe when compared to the cost........after all this is a machine 
         'program and the inputs are floating point numbers
         Dim d As Single = (l2p2.Y - l2p1.Y) * (l1p2.X - l1p1.X) - (l2p2.X - l2p1.X) * (l1p2.Y - l1p1.Y)
@@ -514,18 +514,18 @@ Partial Public Class ParallelCoordinateControl
     End Sub
 
     Private Sub ResetColorSchemeMenuItemChecks()
-        Dim currWhole As ToolStripMenuItem = Nothing
+        Dim currentItem As ToolStripMenuItem = Nothing
 
         Select Case _currScheme
             Case ColorSchemes.Rainbow
-                currWhole = tsItemRainbow
+                currentItem = tsItemRainbow
             Case ColorSchemes.Constant
-                currWhole = tsItemConstant
+                currentItem = tsItemConstant
             Case ColorSchemes.Gradient
-                currWhole = tsItemGradient
+                currentItem = tsItemGradient
         End Select
 
-        ResetColorSchemeMenuItemChecks(currWhole)
+        ResetColorSchemeMenuItemChecks(currentItem)
     End Sub
 
     Private Sub ResetColorSchemeMenuItemChecks(ByVal current As ToolStripMenuItem)
@@ -644,14 +644,14 @@ Partial Public Class ParallelCoordinateControl
 
     Private Sub ResetLowerGridValues()
         For c As Integer = 0 To _axes.Count - 1
-            ResetLowerGridValue(0, c)
-            ResetLowerGridValue(1, c)
+            ResetLowerGridValue(FilterRow.Bottom, c)
+            ResetLowerGridValue(FilterRow.Min, c)
         Next
     End Sub
 
     Private Sub ResetLowerGridValues(ByVal col As Integer)
-        ResetLowerGridValue(0, col)
-        ResetLowerGridValue(1, col)
+        ResetLowerGridValue(FilterRow.Bottom, col)
+        ResetLowerGridValue(FilterRow.Min, col)
     End Sub
 
     ''' <summary>
@@ -660,9 +660,9 @@ Partial Public Class ParallelCoordinateControl
     Private Sub ResetLowerGridValue(ByVal row As Integer, ByVal col As Integer)
         Dim theAxis As Axis = _axes(col)
 
-        If row = 1 Then
+        If row = FilterRow.Min Then
             SetLowerGridValue(row, col, theAxis.InnerString(theAxis.LowerBound))
-        ElseIf row = 0 Then
+        ElseIf row = FilterRow.Bottom Then
             SetLowerGridValue(row, col, theAxis.InnerString(theAxis.Bottom))
         End If
     End Sub
@@ -685,14 +685,14 @@ Partial Public Class ParallelCoordinateControl
 
     Private Sub ResetUpperGridValues()
         For c As Integer = 0 To _axes.Count - 1
-            ResetUpperGridValue(0, c)
-            ResetUpperGridValue(1, c)
+            ResetUpperGridValue(FilterRow.Max, c)
+            ResetUpperGridValue(FilterRow.Top, c)
         Next
     End Sub
 
     Private Sub ResetUpperGridValues(ByVal col As Integer)
-        ResetUpperGridValue(0, col)
-        ResetUpperGridValue(1, col)
+        ResetUpperGridValue(FilterRow.Max, col)
+        ResetUpperGridValue(FilterRow.Top, col)
     End Sub
 
     ''' <summary>
@@ -702,9 +702,9 @@ Partial Public Class ParallelCoordinateControl
     Private Sub ResetUpperGridValue(ByVal row As Integer, ByVal col As Integer)
         Dim theAxis As Axis = _axes(col)
 
-        If row = 0 Then
+        If row = FilterRow.Max Then
             SetUpperGridValue(row, col, theAxis.InnerString(theAxis.UpperBound))
-        ElseIf row = 1 Then
+        ElseIf row = FilterRow.Top Then
             SetUpperGridValue(row, col, theAxis.InnerString(theAxis.Top))
         End If
     End Sub
@@ -847,8 +847,8 @@ Partial Public Class ParallelCoordinateControl
 
         ' DataGridView refuses rows while it has no columns, so RowCount is set only after a
         ' column has been inserted into a grid that started empty.
-        Dim uCC As Boolean = gridUpper.Columns.Count = 0
-        Dim lCC As Boolean = gridLower.Columns.Count = 0
+        Dim upperWasEmpty As Boolean = gridUpper.Columns.Count = 0
+        Dim lowerWasEmpty As Boolean = gridLower.Columns.Count = 0
 
         If gridUpper.Columns.Count < _axes.Count Then
             'Insert which is dependent upon # of axes controls and the count of axes
@@ -856,7 +856,7 @@ Partial Public Class ParallelCoordinateControl
             col2.Width = _axisConts(index).Width - nbrEndCols
             col2.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             gridUpper.Columns.Insert(index, col2)
-            If uCC Then
+            If upperWasEmpty Then
                 gridUpper.RowCount = 2
             End If
         Else
@@ -872,7 +872,7 @@ Partial Public Class ParallelCoordinateControl
             col.Width = _axisConts(index).Width - nbrEndCols
             col.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             gridLower.Columns.Insert(index, col)
-            If lCC Then
+            If lowerWasEmpty Then
                 gridLower.RowCount = 2
             End If
         Else
@@ -1043,7 +1043,7 @@ Partial Public Class ParallelCoordinateControl
         Dim idx As Integer = onAxis.Index
 
         For Each ln As Line In _visLines
-            'Where this line crosses goY the onAxis axis.
+            'Where this line crosses the onAxis axis.
             Dim pos As Integer = ToGlobalY(onAxis, onAxis.PositionToPixel(ln.Vertices(idx)))
 
             ' A line within 1 pixel of y on this axis is toggled. raiseEvents is passed through to
@@ -1103,7 +1103,7 @@ Partial Public Class ParallelCoordinateControl
             ' below.
             If Math.Abs(dst) <= 2 Then
                 'So within 2 pixels Me it was safe to guess that the mouse end button was 
-                'released on that line........a nice guess seeing orEls where the mouse 
+                'released on that line........a nice guess seeing where the mouse 
                 'button would have had to be released at the same position to even be a 
                 'easy target.
                 If _selLines.Contains(ln) Then

@@ -100,17 +100,17 @@ Imports CustomControls
     Private _beginSize As Size
 
     ''' <summary>
-    ''' The BitArray holds one filtering flag for each line of the axis currently being toggled.
+    ''' The BitArray holds the control's state flags, indexed by the Bools enum.
     ''' </summary>
-    Private _bools As BitArray    ' holds filtering booleans for the current axis being toggled
+    Private _bools As BitArray    ' holds the control's state flags, indexed by Bools
     Private _lPen As Pen
     Private _pBrush As SolidBrush
     Private _lImage As Bitmap
 
-    Private _lostFocPt As Object   ' Variables for use in axis dragging
-    Private _sfCt As Integer       ' -Internal focus cycler (1 or 2)
+    Private _lostFocPt As Object   ' scroll position saved on LostFocus, restored on GotFocus
+    Private _suspendFilteringCount As Integer   ' nesting count of SuspendFiltering/ResumeFiltering
 
-    Private _sSelFCt As Integer        ' stores the value of the selected axis
+    Private _suspendSelectionEventsCount As Integer   ' nesting count of SuspendSelectionEvents/ResumeSelectionEvents
     Private _secondaryColor As Color   ' alternative to the usual scroll color (user-defined alpha alternative color)
 
     Private _posDel As ResetAutoScrollPositionDelegate
