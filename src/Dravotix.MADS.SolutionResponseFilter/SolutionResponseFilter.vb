@@ -77,7 +77,7 @@ Public Class SolutionResponseFilter
     Private Sub LoadAxes(responses As IEnumerable(Of IResponse))
         ' Saves the redraw state and turns redrawing off so the axis rebuild paints once when
         ' restored.
-        Dim fire_pcc_events As Boolean = _pcc.Redraw(True)
+        Dim wasRedrawing As Boolean = _pcc.Redraw(True)
         _pcc.Redraw(True) = False
 
         _pcc.BeginLoadingAxes()
@@ -94,31 +94,31 @@ Public Class SolutionResponseFilter
         Next
         _pcc.EndLoadingAxes()
 
-        _pcc.Redraw(fire_pcc_events) = fire_pcc_events
+        _pcc.Redraw(wasRedrawing) = wasRedrawing
     End Sub
 
     Private Sub LoadData()
-        Dim fire_pcc_events As Boolean
+        Dim wasRedrawing As Boolean
 
         _pcc.BeginLoadingData()
         ' Detached while lines are rebuilt, so resetting each line's selection does not push an
         ' empty selection to the shared selection state.
-        RemoveHandler _pcc.SelectionChanged, AddressOf pccLowLevResps_SelectionChanged
+        RemoveHandler _pcc.SelectionChanged, AddressOf _pcc_SelectionChanged
         _pcc.Lines.Clear()
         ' Lines are added in SolutionIndices order, and later lookups use
         ' _pcc.Lines(solutionIndex), so a line's position must match its solution index.
         For Each sample_index In _results.SolutionIndices
             AddSolutionToPCC(sample_index)
         Next
-        AddHandler _pcc.SelectionChanged, AddressOf pccLowLevResps_SelectionChanged
+        AddHandler _pcc.SelectionChanged, AddressOf _pcc_SelectionChanged
 
         ' Filtering stays suspended until the axis ranges are maximized, then is applied once.
         _pcc.SuspendFiltering()
         _pcc.EndLoadingData()
-        fire_pcc_events = _pcc.Redraw(True)
+        wasRedrawing = _pcc.Redraw(True)
         _pcc.Redraw(True) = False
         _pcc.MaximizeAxisRanges()
-        _pcc.Redraw(fire_pcc_events) = fire_pcc_events
+        _pcc.Redraw(wasRedrawing) = wasRedrawing
         _pcc.ResumeFiltering(True)
     End Sub
 
@@ -126,8 +126,7 @@ Public Class SolutionResponseFilter
         LoadData()
     End Sub
     Private Sub AddSolutionToPCC(ByVal solutionIndex As Integer)
-        Dim new_line As Line = _pcc.Lines.Add
-        SetLineDataFromSolution(new_line, solutionIndex)
+        SetLineDataFromSolution(_pcc.Lines.Add, solutionIndex)
     End Sub
 
     Private Sub SetLineDataFromSolution(ByVal line As Line, ByVal solutionIndex As Integer)
@@ -142,8 +141,8 @@ Public Class SolutionResponseFilter
         Next axis
     End Sub
 
-    Private Sub pccLowLevResps_SelectionChanged(sender As Object, e As EventArgs) Handles _pcc.SelectionChanged
-        Dim fire_pcc_events As Boolean = _pcc.Redraw(True)
+    Private Sub _pcc_SelectionChanged(sender As Object, e As EventArgs) Handles _pcc.SelectionChanged
+        Dim wasRedrawing As Boolean = _pcc.Redraw(True)
         _pcc.Redraw(True) = False
         ' Every line is recoloured, not just the changed ones, because the control does not report
         ' which lines changed.
@@ -151,7 +150,7 @@ Public Class SolutionResponseFilter
             Dim line = _pcc.Lines(solutionIndex)
             line.Color = GetLineColor(line)
         Next
-        _pcc.Redraw(fire_pcc_events) = fire_pcc_events
+        _pcc.Redraw(wasRedrawing) = wasRedrawing
 
         ' Publishes the full set of selected lines. OnSelectionStateChanged detaches this handler,
         ' so the resulting flag change does not loop back here.
@@ -170,35 +169,35 @@ Public Class SolutionResponseFilter
         Return _colorProvider.GetSolutionColor(CType(line, AxisLine).Index)
     End Function
 
-    Private Sub OnVisibilityChanged(ByVal sender As IFlagSetReader, ByVal changedSelections As IEnumerable(Of Integer)) Handles _visibilityManager.FlagStatesChanged
-        For Each solutionIndex In changedSelections
+    Private Sub OnVisibilityChanged(ByVal sender As IFlagSetReader, ByVal changedIndices As IEnumerable(Of Integer)) Handles _visibilityManager.FlagStatesChanged
+        For Each solutionIndex In changedIndices
             _pcc.Lines(solutionIndex).Visible(True) = sender.FlagState(solutionIndex)
         Next
     End Sub
 
-    Private Sub OnSelectionStateChanged(ByVal sender As IFlagSetReader, ByVal changedSelections As IEnumerable(Of Integer)) Handles _selectionManager.FlagStatesChanged
-        Dim fire_pcc_events As Boolean = _pcc.Redraw(True)
+    Private Sub OnSelectionStateChanged(ByVal sender As IFlagSetReader, ByVal changedIndices As IEnumerable(Of Integer)) Handles _selectionManager.FlagStatesChanged
+        Dim wasRedrawing As Boolean = _pcc.Redraw(True)
         _pcc.Redraw(True) = False
         ' Detached so that setting line.Selected from shared state does not raise SelectionChanged
         ' and write the same state back.
-        RemoveHandler _pcc.SelectionChanged, AddressOf pccLowLevResps_SelectionChanged
-        For Each index In changedSelections
+        RemoveHandler _pcc.SelectionChanged, AddressOf _pcc_SelectionChanged
+        For Each index In changedIndices
             Dim line As Line = _pcc.Lines(index)
             line.Selected = sender.FlagState(index)
             line.Color = GetLineColor(line)
         Next
-        AddHandler _pcc.SelectionChanged, AddressOf pccLowLevResps_SelectionChanged
-        _pcc.Redraw(True) = fire_pcc_events
+        AddHandler _pcc.SelectionChanged, AddressOf _pcc_SelectionChanged
+        _pcc.Redraw(True) = wasRedrawing
     End Sub
 
     Private Sub OnSolutionColorsChanged(sender As IColorProvider, selections As IEnumerable(Of Integer)) Handles _colorProvider.SolutionColorsChanged
-        Dim fire_pcc_events As Boolean = _pcc.Redraw(True)
+        Dim wasRedrawing As Boolean = _pcc.Redraw(True)
         _pcc.Redraw(True) = False
         For Each solNum In selections
             Dim line As Line = _pcc.Lines(solNum)
             line.Color = GetLineColor(line)
         Next
-        _pcc.Redraw(True) = fire_pcc_events
+        _pcc.Redraw(True) = wasRedrawing
     End Sub
 
     Public Sub SolutionsUpdated(delta_count As Integer)

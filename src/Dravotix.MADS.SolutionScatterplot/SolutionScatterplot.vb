@@ -206,7 +206,7 @@ Public Class SolutionScatterplot
             ' This is the same command as eCustomMenuId.SOLUTION_CONTEXT. It is emptied here and
             ' refilled from _customMenuItems at the end of this method, so this submenu holds only
             ' the custom operations.
-            .Item(29473).SubCommands.Clear()
+            .Item(eCustomMenuId.SOLUTION_CONTEXT).SubCommands.Clear()
 
 
             'Configure the Export dialog to contain only Export to Image:
@@ -307,7 +307,7 @@ Public Class SolutionScatterplot
     End Sub
 
     Private Sub AddMenuItemToContextMenu(op As CustomOperationDescriptor, index As Integer)
-        ' The command ID is the item's position in _customMenuItems. chrtPareto_UserCommand treats
+        ' The command ID is the item's position in _customMenuItems. chrtPlot_UserCommand treats
         ' any ID below the list count as a custom operation, so list positions must not be
         ' reordered or removed.
         Dim cmd As New Command(index)
@@ -364,8 +364,8 @@ Public Class SolutionScatterplot
         'By resetting all values in the X series to be equal, we ensure that when points are selected and repositioned to the second series,
         'they are always in a visually selected state, as they will continue to remain in the same line.
         'The only difference between the two series should be their Y value.
-        x_values(MAIN_SERIES, 0) = 1.0E+108
-        x_values(SELECTION_SERIES, 0) = 1.0E+108
+        x_values(MAIN_SERIES, 0) = Chart.Hidden
+        x_values(SELECTION_SERIES, 0) = Chart.Hidden
 
         ' Fills one X slot per solution in mResults, whether or not it is visible, so hidden
         ' solutions can reappear without reloading.
@@ -384,8 +384,8 @@ Public Class SolutionScatterplot
                 End If
             Else
                 ' A solution with no value for this response is placed at 1.0E+108 in both series.
-                x_values(MAIN_SERIES, i) = 1.0E+108
-                x_values(SELECTION_SERIES, i) = 1.0E+108
+                x_values(MAIN_SERIES, i) = Chart.Hidden
+                x_values(SELECTION_SERIES, i) = Chart.Hidden
             End If
         Next
         ChartUtil.AutoScaleAxis(chrtPlot, _MinVisibleX, _MaxVisibleX, chrtPlot.AxisX)
@@ -402,8 +402,8 @@ Public Class SolutionScatterplot
         'By resetting all values in the X series to be equal, we ensure that when points are selected and repositioned to the second series,
         'they are always in a visually selected state, as they will continue to remain in the same line.
         'The only difference between the two series should be their Y value.
-        y_values(MAIN_SERIES, 0) = 1.0E+108
-        y_values(SELECTION_SERIES, 0) = 1.0E+108
+        y_values(MAIN_SERIES, 0) = Chart.Hidden
+        y_values(SELECTION_SERIES, 0) = Chart.Hidden
 
         For i As Integer = 0 To mResults.SolutionCount - 1
             Dim val As System.Nullable(Of Double) = mResults.GetSolutionResponseValue(i, y_result_desc)
@@ -416,7 +416,7 @@ Public Class SolutionScatterplot
 
                     ' Every visible solution starts in the main series. UpdateMarkerAppearance
                     ' later moves the selected ones into SELECTION_SERIES.
-                    y_values(SELECTION_SERIES, i) = 1.0E+108
+                    y_values(SELECTION_SERIES, i) = Chart.Hidden
                     y_values(MAIN_SERIES, i) = y_value
 
 
@@ -430,9 +430,9 @@ Public Class SolutionScatterplot
 
             Else
 
-                chrtPlot.Points(MAIN_SERIES, i).Tag = 1.0E+108
-                y_values(MAIN_SERIES, i) = 1.0E+108
-                y_values(SELECTION_SERIES, i) = 1.0E+108
+                chrtPlot.Points(MAIN_SERIES, i).Tag = Chart.Hidden
+                y_values(MAIN_SERIES, i) = Chart.Hidden
+                y_values(SELECTION_SERIES, i) = Chart.Hidden
 
             End If
 
@@ -489,8 +489,7 @@ Public Class SolutionScatterplot
 
     Private Sub chrtPlot_GetPointLabel(sender As Object, e As PointLabelEventArgs) Handles chrtPlot.GetPointLabel
         ' The chart point index equals the solution index in mResults, in both series.
-        Dim index As Integer = e.Point
-        e.Text = mResults.GetSolutionCondensedName(index)
+        e.Text = mResults.GetSolutionCondensedName(e.Point)
     End Sub
 
     Private Sub chrtPlot_GetAxisLabel(sender As Object, e As AxisLabelEventArgs) Handles chrtPlot.GetAxisLabel
@@ -502,8 +501,7 @@ Public Class SolutionScatterplot
             If _dragSelecting Then
                 e.Text = String.Empty
             Else
-                Dim index As Integer = e.Point
-                e.Text = mResults.GetSolutionHoverText(index)
+                e.Text = mResults.GetSolutionHoverText(e.Point)
             End If
         End If
     End Sub
@@ -572,8 +570,7 @@ Public Class SolutionScatterplot
                     mSelectionManager.SetFlagState(index, True)
                 Else
 
-                    Dim flag As Boolean = mSelectionManager.GetFlagState(index)
-                    mSelectionManager.SetFlagState(index, Not flag)
+                    mSelectionManager.SetFlagState(index, Not mSelectionManager.GetFlagState(index))
                 End If
             Else
                 'In this case, a rectangle-based multiselection is being built up.
@@ -670,10 +667,10 @@ Public Class SolutionScatterplot
     ''' </summary>
     Private Sub SetMarkerAppearance(solution_index As Integer)
         If Not mVisibilityManager.GetFlagState(solution_index) Then
-            chrtPlot.Data(MAIN_SERIES, solution_index) = 1.0E+108
-            chrtPlot.Data(SELECTION_SERIES, solution_index) = 1.0E+108
+            chrtPlot.Data(MAIN_SERIES, solution_index) = Chart.Hidden
+            chrtPlot.Data(SELECTION_SERIES, solution_index) = Chart.Hidden
         ElseIf mSelectionManager.GetFlagState(solution_index) Then
-            chrtPlot.Data(MAIN_SERIES, solution_index) = 1.0E+108
+            chrtPlot.Data(MAIN_SERIES, solution_index) = Chart.Hidden
             ' Each visible solution is plotted in exactly one series: unselected ones in
             ' MAIN_SERIES, selected ones in SELECTION_SERIES, with 1.0E+108 in the other series.
             ' The real Y value is kept in the main-series point's Tag, so moving a point between
@@ -683,7 +680,7 @@ Public Class SolutionScatterplot
             chrtPlot.Points(SELECTION_SERIES, solution_index).Color = GetSolutionColor(solution_index)
         Else
             chrtPlot.Data(MAIN_SERIES, solution_index) = chrtPlot.Points(MAIN_SERIES, solution_index).Tag
-            chrtPlot.Data(SELECTION_SERIES, solution_index) = 1.0E+108
+            chrtPlot.Data(SELECTION_SERIES, solution_index) = Chart.Hidden
 
             chrtPlot.Points(MAIN_SERIES, solution_index).Color = GetSolutionColor(solution_index)
         End If
@@ -714,7 +711,7 @@ Public Class SolutionScatterplot
         Next
     End Sub
 
-    Private Sub OnVisibleSolutionsChanged(sender As IFlagSetReader, selections As IEnumerable(Of Integer)) Handles mVisibilityManager.FlagStatesChanged
+    Private Sub OnVisibleSolutionsChanged(sender As IFlagSetReader, changedIndices As IEnumerable(Of Integer)) Handles mVisibilityManager.FlagStatesChanged
         'No change needed unless data has been loaded.
         Dim y_values As IDataArray = Me.chrtPlot.Data.Y
         Dim x_values As IDataArray = Me.chrtPlot.Data.X
@@ -722,12 +719,12 @@ Public Class SolutionScatterplot
         If x_values.HasData AndAlso y_values.HasData Then
 
             'First, remove hidden elements.
-            For Each solutionnum As Integer In selections
+            For Each solutionnum As Integer In changedIndices
                 If mVisibilityManager.GetFlagState(solutionnum) Then
                     SetMarkerAppearance(solutionnum)
                 Else
-                    y_values(MAIN_SERIES, solutionnum) = 1.0E+108
-                    y_values(SELECTION_SERIES, solutionnum) = 1.0E+108
+                    y_values(MAIN_SERIES, solutionnum) = Chart.Hidden
+                    y_values(SELECTION_SERIES, solutionnum) = Chart.Hidden
                 End If
             Next
 
@@ -793,7 +790,7 @@ Public Class SolutionScatterplot
         End If
     End Sub
 
-    Private Sub chrtPareto_UserCommand(sender As Object, e As CommandUIEventArgs) Handles chrtPlot.UserCommand
+    Private Sub chrtPlot_UserCommand(sender As Object, e As CommandUIEventArgs) Handles chrtPlot.UserCommand
         ' Custom commands have IDs 0 to Count - 1, as assigned in AddMenuItemToContextMenu.
         ' e.Point is passed on as the solution index.
         If e.CommandId < _customMenuItems.Count Then
