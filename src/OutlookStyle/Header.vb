@@ -32,12 +32,8 @@ Public Class Header
     Public Sub New()
         MyBase.New()
 
-        Me.TextAlign = DirectCast(( _
-         ContentAlignment.MiddleLeft), _
-         ContentAlignment)
-        Me.ImageAlign = DirectCast(( _
-         ContentAlignment.MiddleRight), _
-         ContentAlignment)
+        Me.TextAlign = ContentAlignment.MiddleLeft
+        Me.ImageAlign = ContentAlignment.MiddleRight
 
         Me.Font = New Font("Tahoma", 11.0!, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
         Me.BackColor = Color.FromArgb(89, 135, 214)

@@ -26,12 +26,8 @@ Public Class InfoBar
     Public Sub New()
         MyBase.New()
 
-        Me.TextAlign = DirectCast(( _
-         ContentAlignment.MiddleLeft), _
-         ContentAlignment)
-        Me.ImageAlign = DirectCast(( _
-         ContentAlignment.MiddleRight), _
-         ContentAlignment)
+        Me.TextAlign = ContentAlignment.MiddleLeft
+        Me.ImageAlign = ContentAlignment.MiddleRight
 
         ' Both defaults come from the system and professional colour tables rather than fixed
         ' RGB values.

@@ -297,23 +297,23 @@ Partial Public Class OutlookPanel
 	End Sub
 
 
-	Private Sub OutlookBar_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+	Private Sub OutlookPanel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 		' Resizing only starts when the press lands on the gripper. It ends on MouseUp.
 		mbResizing = rcGripper.Contains(e.X, e.Y)
 	End Sub
 
-	Private Sub OutlookBar_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+	Private Sub OutlookPanel_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
 		mbResizing = False
 	End Sub
 
 
-	Private Sub OutlookBar_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
+	Private Sub OutlookPanel_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
         miHoverButton = -2
         Cursor = Cursors.Default
         Invalidate()
     End Sub
 
-    Private Sub OutlookBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Private Sub OutlookPanel_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         miHoverButton = -2
 
         Dim moButton As NavPage
@@ -387,7 +387,7 @@ Partial Public Class OutlookPanel
         End If
     End Sub
 
-    Private Sub OutlookBar_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
+    Private Sub OutlookPanel_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
 		Dim iPrevious As Integer = miSelectedButton
         Select Case e.Button
             Case MouseButtons.Left
@@ -534,9 +534,9 @@ Partial Public Class OutlookPanel
             Grip_Image = My.Resources.Grip2007
         End If
 
-		Dim arrowRec As New Rectangle(CInt(Me.Width / 2 - CInt(Grip_Image.Width / 2)), CInt(rcGripper.Height / 2) - CInt(Grip_Image.Height / 2) + rcGripper.Y + 1, Grip_Image.Width, Grip_Image.Height)
+		Dim gripRec As New Rectangle(CInt(Me.Width / 2 - CInt(Grip_Image.Width / 2)), CInt(rcGripper.Height / 2) - CInt(Grip_Image.Height / 2) + rcGripper.Y + 1, Grip_Image.Width, Grip_Image.Height)
 
-		graphics.DrawIcon(Grip_Image, arrowRec)
+		graphics.DrawIcon(Grip_Image, gripRec)
 		graphics.DrawLine(psPen, rcGripper.X, rcGripper.Y, Width, rcGripper.Y)
 		Grip_Image.Dispose()
 		psPen.Dispose()
