@@ -432,7 +432,7 @@ Partial Public Class frmMainMDI
    Private Sub msWindowsNext_Click(sender As Object, e As EventArgs) Handles tsWindowsNext.Click, tsbWindowsNext.Click
       Dim oCurr As Form = Me.ActiveMdiChild
       Dim index As Integer = 0
-      Dim found As Boolean = True
+      Dim searching As Boolean = True
       ' Finds the active child's position. If nothing matches, the search starts from index 0.
       For i As Integer = 0 To MdiChildren.Length - 1
          If oCurr.Equals(MdiChildren(i)) Then
@@ -441,7 +441,7 @@ Partial Public Class frmMainMDI
       Next
 
       Dim currIndex As Integer = index
-      While found
+      While searching
          currIndex += 1
          ' Mod wraps past the last child back to the first, e.g. with 4 children, index 3 advances
          ' to 4 Mod 4 = 0. Hidden children are skipped, and if the current child is the only
@@ -449,7 +449,7 @@ Partial Public Class frmMainMDI
          index = currIndex Mod MdiChildren.Length
          If MdiChildren(index).Visible Then
             MdiChildren(index).Activate()
-            found = False
+            searching = False
          End If
       End While
 
@@ -457,7 +457,7 @@ Partial Public Class frmMainMDI
    Private Sub msWindowPrevious_Click(sender As Object, e As EventArgs) Handles tsWindowPrevious.Click, tsbWindowsPrevious.Click
       Dim oCurr As Form = Me.ActiveMdiChild
       Dim index As Integer = 0
-      Dim found As Boolean = True
+      Dim searching As Boolean = True
       For i As Integer = 0 To MdiChildren.Length - 1
          If oCurr.Equals(MdiChildren(i)) Then
             index = i
@@ -465,7 +465,7 @@ Partial Public Class frmMainMDI
       Next
 
       Dim currIndex As Integer = index
-      While found
+      While searching
          currIndex -= 1
          ' Stepping back from index 0 wraps to the last child, so the Mod below always gets a
          ' value already in range.
@@ -475,7 +475,7 @@ Partial Public Class frmMainMDI
          index = currIndex Mod MdiChildren.Length
          If MdiChildren(index).Visible Then
             MdiChildren(index).Activate()
-            found = False
+            searching = False
          End If
       End While
    End Sub
@@ -675,7 +675,7 @@ Partial Public Class frmMainMDI
    Private Sub FileOpen(sFile As String)
       Dim fInfo As FileInfo
       Dim sErr As String
-      Dim iErr As Integer
+      Dim iPos As Integer
 
       Dim oTime = Now.Ticks
       ' Display wait cursor with update display
@@ -798,13 +798,13 @@ Partial Public Class frmMainMDI
       ' Check database properties
       If moDataSet.IsReadOnly Then
          sErr = moDataSet.ErrorMessage
-         iErr = sErr.IndexOf(" Try again")
-         If iErr > 0 Then
-            sErr = sErr.Substring(0, iErr)
+         iPos = sErr.IndexOf(" Try again")
+         If iPos > 0 Then
+            sErr = sErr.Substring(0, iPos)
          End If
          Try
-            iErr = sErr.IndexOf(" ", 80)
-            sErr = sErr.Insert(iErr + 1, vbNewLine)
+            iPos = sErr.IndexOf(" ", 80)
+            sErr = sErr.Insert(iPos + 1, vbNewLine)
          Catch ex As Exception
             'pass
          End Try
@@ -921,7 +921,7 @@ Partial Public Class frmMainMDI
       fgNavResults.CloseAllScreens()
 
       ' Reset outlook view to first item
-      OutlookPanel1.SelectedIndex = 0
+      OutlookPanel1.SelectedIndex = MenuPanelIndex.Input
 
       ' Clear Input Navigation Grid
       fgNavInput.Rows.Count = 0

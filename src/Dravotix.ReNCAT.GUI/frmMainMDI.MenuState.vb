@@ -78,7 +78,7 @@ Partial Public Class frmMainMDI
         sbProgress.Step = 1
         NavPageInput.Caption = "Input Editor"
         NavPageResults.Caption = "Results Explorer"
-        OutlookPanel1.SelectedIndex = 0
+        OutlookPanel1.SelectedIndex = MenuPanelIndex.Input
         C1DockingTabBottom.AutoHiding = True
         C1DockLeft.Hide()
         C1DockBottom.Hide()
@@ -117,12 +117,12 @@ Partial Public Class frmMainMDI
     Protected Overrides Sub OnMdiChildActivate(ByVal e As EventArgs)
         ' Holds the category of the previously active child. It is read before moActiveMDIForm is
         ' replaced below. With no previous child it keeps the enum's default value.
-        Dim eCurrentCategory As eFormCategory
+        Dim ePreviousCategory As eFormCategory
         MyBase.OnMdiChildActivate(e)
         UpdateChildMenuState()
         UpdateMainMenu(False)
         If moActiveMDIForm IsNot Nothing Then
-            eCurrentCategory = moActiveMDIForm.Category
+            ePreviousCategory = moActiveMDIForm.Category
         End If
 
         ' moActiveMDIForm is WithEvents, so this assignment moves the OperationStateChanged
@@ -142,15 +142,15 @@ Partial Public Class frmMainMDI
             '-> For the current MDI child 
             Dim oChildForm As UIForm = DirectCast(ActiveMdiChild, UIForm)
             If fgNavInput.SelectMenuItemOfForm(oChildForm) Then
-                OutlookPanel1.SelectedIndex = 0
+                OutlookPanel1.SelectedIndex = MenuPanelIndex.Input
             ElseIf fgNavResults.SelectMenuItemOfForm(oChildForm) Then
-                OutlookPanel1.SelectedIndex = 1
+                OutlookPanel1.SelectedIndex = MenuPanelIndex.Results
             End If
             mbActivateMDI = False
         Else
             ' Clears the input navigation selection only when the child that was active before
             ' belonged to the Input category.
-            If eCurrentCategory = eFormCategory.Input Then
+            If ePreviousCategory = eFormCategory.Input Then
                 fgNavInput.Row = -1
             End If
             mbFirstChildMDI = True
@@ -292,7 +292,7 @@ Partial Public Class frmMainMDI
         ' InvalidCastException otherwise.
         Dim oForm As UIForm = ActiveMdiChild
         Dim bFormViewStyle As Boolean = False
-        Dim bFormGridView As Boolean = False
+        Dim bChartVisible As Boolean = False
         Dim bCanUpdate As Boolean = ApplicationState.RunState = ApplicationState.eRunState.Editing
 
         ' First, need to make sure editing can't go on if we are in RUN mode
@@ -350,7 +350,7 @@ Partial Public Class frmMainMDI
             ' Result related menu and tool bar button
             '------------------------------
             bFormViewStyle = oForm.Category <> eFormCategory.Input
-            bFormGridView = oForm.ResultViewType <> eResultViewStyle.GridOnly
+            bChartVisible = oForm.ResultViewType <> eResultViewStyle.GridOnly
 
             Select Case oForm.ResultViewType
                 Case eResultViewStyle.BothChartAndGrid
@@ -372,7 +372,7 @@ Partial Public Class frmMainMDI
             tsViewGridOnly.Enabled = tsbViewGridOnly.Enabled
 
             ' Additional criteria for graph setting
-            bFormViewStyle = bFormViewStyle And bFormGridView
+            bFormViewStyle = bFormViewStyle And bChartVisible
             tsbViewChart3D.Enabled = bFormViewStyle
             tsbViewChartClustered.Enabled = bFormViewStyle
             tsbViewStackChart.Enabled = bFormViewStyle And oForm.CanStackChart
@@ -390,11 +390,11 @@ Partial Public Class frmMainMDI
 
             ' In grid-only view the chart options show as unchecked, whatever the form's own
             ' settings are.
-            tsbViewChart3D.Checked = oForm.ShowChart3D And bFormGridView
-            tsbViewStackChart.Checked = oForm.StackSeries And bFormGridView
-            tsbViewChartClustered.Checked = oForm.ShowChartClustered And bFormGridView
-            tsbViewLegend.Checked = oForm.ShowLegend And bFormGridView
-            tsbViewChartToolbar.Checked = oForm.ShowChartToolbar And bFormGridView
+            tsbViewChart3D.Checked = oForm.ShowChart3D And bChartVisible
+            tsbViewStackChart.Checked = oForm.StackSeries And bChartVisible
+            tsbViewChartClustered.Checked = oForm.ShowChartClustered And bChartVisible
+            tsbViewLegend.Checked = oForm.ShowLegend And bChartVisible
+            tsbViewChartToolbar.Checked = oForm.ShowChartToolbar And bChartVisible
             sbRows.Visible = True
         Else
             ' Handle only the case when there are no MDI currently

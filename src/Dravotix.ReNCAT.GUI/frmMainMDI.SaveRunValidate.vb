@@ -65,9 +65,9 @@ Partial Public Class frmMainMDI
 
     sbMain.Text = "Ready"
     Me.Cursor = Cursors.Default
-    ' Ticks are 100 ns units, so dividing by 10000 gives milliseconds. For example, 25,000,000
-    ' ticks shows as 2500.
-    sbTime.Text = String.Format("File Save time: {0}", (Now.Ticks - liTime) / 10000)
+    ' Ticks are 100 ns units, so dividing by TimeSpan.TicksPerMillisecond (10000) gives
+    ' milliseconds. For example, 25,000,000 ticks shows as 2500.
+    sbTime.Text = String.Format("File Save time: {0}", (Now.Ticks - liTime) / TimeSpan.TicksPerMillisecond)
 
     Return True
   End Function
@@ -95,7 +95,7 @@ Partial Public Class frmMainMDI
 
     ' The paths are compared ignoring case. A target that matches the current file takes the plain
     ' SaveFile path instead of SaveFileAs.
-    Dim bDirOnly As Boolean = (msFilePath.ToLower = sNewFile.ToLower)
+    Dim bSameFile As Boolean = (msFilePath.ToLower = sNewFile.ToLower)
     msFilePath = sNewFile
     ' The title is the text after the last backslash, so "C:\a\b.db" gives "b.db". With no
     ' backslash, LastIndexOf returns -1 and the whole string is kept.
@@ -109,7 +109,7 @@ Partial Public Class frmMainMDI
     sbMain.Text = String.Format("Saving '{0}'...", msFilePath)
     Application.DoEvents()
 
-    If bDirOnly Then
+    If bSameFile Then
       moDataModel.SaveFile()
     Else
       moDataModel.SaveFileAs(msFilePath)
@@ -133,7 +133,7 @@ Partial Public Class frmMainMDI
     sbFile.ToolTipText = sNewFile
     sbMain.Text = "Ready"
     Me.Cursor = Cursors.Default
-    sbTime.Text = String.Format("File Save time: {0}", (Now.Ticks - liTime) / 10000)
+    sbTime.Text = String.Format("File Save time: {0}", (Now.Ticks - liTime) / TimeSpan.TicksPerMillisecond)
 
     Return True
   End Function
@@ -274,7 +274,7 @@ Partial Public Class frmMainMDI
     ' The map was just cleared, so this is always True here.
     mbFirstChildMDI = (moNavInputFormRowMap.Count = 0)
     ' Display Simulation Tab
-    OutlookPanel1.SelectedIndex = 1
+    OutlookPanel1.SelectedIndex = MenuPanelIndex.Results
 
     sbMain.Text = "Initializing optimization run..."
     Application.DoEvents()
@@ -349,9 +349,8 @@ Partial Public Class frmMainMDI
       If warningIssues.Count > 0 Then
         Dim warningCountText = If(warningIssues.Count = 1, "is 1 warning", String.Format("are {0} warnings", warningIssues.Count))
 
-        Dim flag As Boolean = MessageBox.Show(Me, String.Format("There {0} in the input. Do you want to run the optimization anyway?", warningCountText), _
-                                              Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Yes
-        Return flag
+        Return MessageBox.Show(Me, String.Format("There {0} in the input. Do you want to run the optimization anyway?", warningCountText), _
+                               Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Yes
       End If
     End If
 

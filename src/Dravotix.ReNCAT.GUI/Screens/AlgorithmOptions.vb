@@ -40,9 +40,7 @@ Namespace Screens
             Dim nichingMethodColumn As DBEntityUI.TableEntityView.DBColumnDef = tableView.GetColumn("NichingMethod")
             nichingMethodColumn.DropDownList = OptionNames.Nichers
 
-            Dim gridForm As New frmSingleEntityGrid(tableView)
-
-            Return gridForm
+            Return New frmSingleEntityGrid(tableView)
         End Function
 
     End Module

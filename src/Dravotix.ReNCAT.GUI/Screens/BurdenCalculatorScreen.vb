@@ -139,8 +139,7 @@ Namespace Screens
             ''' Burden with every switched-off facility's service scaled to 0.
             ''' </summary>
             Private Function CalculateBurden(inclusionSetIndex As Integer) As Double
-                Dim flagProvider As New FacilityStatusProvider(_inclusionFlags(inclusionSetIndex))
-                Return _calculator.CalculateBurden(flagProvider)
+                Return _calculator.CalculateBurden(New FacilityStatusProvider(_inclusionFlags(inclusionSetIndex)))
             End Function
 
             Public Overrides Function AddNewEntity() As Object

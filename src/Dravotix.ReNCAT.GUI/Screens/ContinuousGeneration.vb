@@ -13,9 +13,7 @@ Public Module ContinuousGeneration
         leftView.ExtendFinalColumn = False
         leftView.CanAddRemoveEntities = False
 
-        Dim frm As New frmSingleEntityGrid(leftView)
-
-        Return frm
+        Return New frmSingleEntityGrid(leftView)
     End Function
 
 End Module

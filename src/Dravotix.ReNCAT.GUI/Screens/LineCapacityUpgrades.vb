@@ -6,7 +6,7 @@ Friend Module LineCapacityUpgrades
     ''' </summary>
     Public Function CreateForm(dataSet As DBEngine.DBDataSet) As UIForm
         ' The left grid lists power lines by name only.
-        Dim cats As New DBEntityUI.NameOnlyView(dataSet.Tables("iPowerLines"))
+        Dim linesView As New DBEntityUI.NameOnlyView(dataSet.Tables("iPowerLines"))
 
 
         Dim upgradesView As New DBEntityUI.TableEntityView(dataSet.Tables("iPowerLineUpgrades"))
@@ -14,7 +14,7 @@ Friend Module LineCapacityUpgrades
 
         upgradesView.GetColumn("PowerLineID").Visible = False
 
-        Dim frm As New frmDoubleEntityGrid(cats, upgradesView)
+        Dim frm As New frmDoubleEntityGrid(linesView, upgradesView)
         ' The right grid shows only the upgrade options whose PowerLineID matches the selected
         ' line.
         frm.AddLeftSelectionFilter(upgradesView, upgradesView.GetColumn("PowerLineID").Key)

@@ -8,8 +8,7 @@ Namespace Screens
                 MessageBox.Show("This screen can't be viewed until results have been generated.", "Solution Pareto Chart", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return Nothing
             End If
-            Dim rres As New RencatResults(results)
-            Return New frmParetoChart(rres)
+            Return New frmParetoChart(New RencatResults(results))
         End Function
     End Module
 End Namespace

@@ -8,8 +8,7 @@ Friend Module Services
     ''' </summary>
     Public Function CreateForm(dataSet As DBEngine.DBDataSet) As UIForm
         Dim view As New TableEntityView(dataSet.Tables("iFacilityServices"))
-        Dim form As New frmSingleEntityGrid(view)
-        Return form
+        Return New frmSingleEntityGrid(view)
     End Function
 
 End Module

@@ -2,8 +2,7 @@ Namespace Screens
 Module ThreatLineDamage
     Public Function CreateLineDamageForm(dataSet As DBEngine.DBDataSet) As UIForm
         Dim view = New LineDamageView(dataSet.Tables("iThreatLineDamage"))
-        Dim form As UIForm = New frmSingleEntityGrid(view) With {.Text = "Power Line Damage and Hardening"}
-        Return form
+        Return New frmSingleEntityGrid(view) With {.Text = "Power Line Damage and Hardening"}
     End Function
 
     Private Class LineDamageView
@@ -179,18 +178,18 @@ Module ThreatLineDamage
         Private WithEvents _threatTable As DBEngine.DBTable
 
         Private Sub OnLineTableRowChanged(sender As Object, e As DBEngine.DBRowUpdateEventArgs) Handles _lineTable.RowUpdated
-            Dim new_id As Object = e.Row("ID")
+            Dim lineID As Object = e.Row("ID")
             Select Case e.Action
                 Case DBEngine.eRowAction.Add
-                    OnEntityAdded(new_id)
+                    OnEntityAdded(lineID)
                 Case DBEngine.eRowAction.Remove
-                    OnEntityDeleted(new_id)
+                    OnEntityDeleted(lineID)
                 ' Any field of the line may have changed, so all three fixed columns are
                 ' refreshed.
                 Case DBEngine.eRowAction.Update
-                    OnCellModified(new_id, ColKeys.PowerLine)
-                    OnCellModified(new_id, ColKeys.HardenCost)
-                    OnCellModified(new_id, ColKeys.HardenedPowerSource)
+                    OnCellModified(lineID, ColKeys.PowerLine)
+                    OnCellModified(lineID, ColKeys.HardenCost)
+                    OnCellModified(lineID, ColKeys.HardenedPowerSource)
             End Select
         End Sub
 
@@ -200,19 +199,19 @@ Module ThreatLineDamage
         ''' of rows.
         ''' </summary>
         Private Sub OnThreatTableRowChanged(sender As Object, e As DBEngine.DBRowUpdateEventArgs) Handles _threatTable.RowUpdated
-            Dim new_id As Object = e.Row("ID")
+            Dim profileID As Object = e.Row("ID")
             Select Case e.Action
                 Case DBEngine.eRowAction.Add
                     AddColumnDef(CreateThreatProfileColumn(e.Row))
                 Case DBEngine.eRowAction.Remove
-                    RemoveColumnDef(GetColumn(new_id))
+                    RemoveColumnDef(GetColumn(profileID))
                 Case DBEngine.eRowAction.Update
-                    Dim col As ColumnDefBase = DirectCast(GetColumn(new_id), ColumnDefBase)
+                    Dim col As ColumnDefBase = DirectCast(GetColumn(profileID), ColumnDefBase)
                     ' The caption is only assigned when the profile name actually differs.
                     If CStr(e.Row("Name")) <> col.Caption Then
                         col.Caption = CStr(e.Row("Name"))
                     End If
-                    OnColumnModified(new_id)
+                    OnColumnModified(profileID)
             End Select
         End Sub
     End Class

@@ -19,12 +19,12 @@ Friend Module ThreatProfiles
     ''' profile is a checkbox column.
     ''' </summary>
     Public Function CreateFacilityInclusionForm(dataSet As DBEngine.DBDataSet) As UIForm
-        Dim categoryTable As New NameOnlyView(dataSet.Tables("iFacilityCategories"))
+        Dim categoryView As New NameOnlyView(dataSet.Tables("iFacilityCategories"))
         Dim inclusionView As New SparseInclusionView(dataSet.Tables("iFacilities"),
                                                      dataSet.Tables("iThreatProfiles"),
                                                      dataSet.Tables("iThreatFacilityExclusions"),
                                                      "Facility Included in Threat Profile")
-        Dim categoryForm As New frmDoubleEntityGrid(categoryTable, inclusionView)
+        Dim categoryForm As New frmDoubleEntityGrid(categoryView, inclusionView)
         ' The hidden category column is the filter key, so only facilities in the selected
         ' category appear.
         categoryForm.AddLeftSelectionFilter(inclusionView, inclusionView.FacilityCategoryColumnKey)
@@ -52,15 +52,15 @@ Friend Module ThreatProfiles
 
         Public Sub New(facilityTable As DBEngine.DBTable,
                        profileTable As DBEngine.DBTable,
-                       inclusionTable As DBEngine.DBTable,
+                       exclusionTable As DBEngine.DBTable,
                        caption As String)
             ' The columns must exist before the fields are set, so they are built by a Shared
             ' function from the profile table argument.
             MyBase.New(ColumnsFromProfiles(profileTable))
             _facilityTable = facilityTable
             _profileTable = profileTable
-            ' The third table holds the exclusion rows, whatever the parameter name says.
-            _exclusionTable = inclusionTable
+            ' The third table holds the exclusion rows.
+            _exclusionTable = exclusionTable
             Me.Caption = caption
 
             Me.CanAddRemoveEntities = False
@@ -167,17 +167,17 @@ Friend Module ThreatProfiles
         End Function
 
         Public Overrides Function SetCellValue(r As Object, c As Object, value As Object) As Boolean
-            Dim row As Integer = CInt(r)
-            Dim column As Integer = CInt(c)
+            Dim facilityID As Integer = CInt(r)
+            Dim profileID As Integer = CInt(c)
 
             ' A key of 0 is refused, and nothing is written.
-            If column = 0 Then
+            If profileID = 0 Then
                 Return False
             End If
 
             Dim inclusionValue = CBool(value)
-            Dim exclusionRow = (From row_ In DbUtilities.ActiveRows(_exclusionTable)
-                                Where CInt(row_("FacilityID")) = row AndAlso CInt(row_("ThreatProfileID")) = column).FirstOrDefault
+            Dim exclusionRow = (From row In DbUtilities.ActiveRows(_exclusionTable)
+                                Where CInt(row("FacilityID")) = facilityID AndAlso CInt(row("ThreatProfileID")) = profileID).FirstOrDefault
 
             ' Checking a cell deletes the exclusion row. Unchecking adds one only if none exists,
             ' so repeating either value changes nothing.
@@ -188,8 +188,8 @@ Friend Module ThreatProfiles
             Else
                 If exclusionRow Is Nothing Then
                     Dim newRow = _exclusionTable.NewRow
-                    newRow("FacilityID") = row
-                    newRow("ThreatProfileID") = column
+                    newRow("FacilityID") = facilityID
+                    newRow("ThreatProfileID") = profileID
                     _exclusionTable.AddRow(newRow)
                 End If
             End If
