@@ -102,7 +102,7 @@ Partial Public Class frmMainMDI
    Private Sub tsHelpUserGuide_Click(sender As Object, e As EventArgs) Handles tsHelpUserGuide.Click
       ' The manual is looked up next to the executable and opened through the shell file
       ' association. Process.Start throws if the file is missing or no viewer is registered.
-      System.Diagnostics.Process.Start(Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "ReNCAT 2.2 User Manual.pdf"))
+      System.Diagnostics.Process.Start(Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), GlobalSettings.UserGuideFile))
    End Sub
 
    Private Sub msFileNew_Click(sender As Object, e As EventArgs) _
@@ -658,7 +658,7 @@ Partial Public Class frmMainMDI
          ' Show the top portion of the panel
          C1DockLeft.Show()
 
-         msFileTitle = "New File"
+         msFileTitle = GlobalSettings.DefaultNewFileName
          sbFile.Text = msFileTitle
          Me.Text = msFileTitle & " - " & Application.ProductName
          mbHasFile = True

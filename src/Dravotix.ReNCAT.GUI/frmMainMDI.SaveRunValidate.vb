@@ -75,7 +75,7 @@ Partial Public Class frmMainMDI
   Private Function FileSaveAs() As Boolean
     If mbNewFile Then
       ' The name is joined to InitialDirectory with no separator added.
-      FileSaveAsDlg.FileName = FileSaveAsDlg.InitialDirectory & "New File"
+      FileSaveAsDlg.FileName = FileSaveAsDlg.InitialDirectory & GlobalSettings.DefaultNewFileName
     Else
       FileSaveAsDlg.FileName = msFilePath
     End If
