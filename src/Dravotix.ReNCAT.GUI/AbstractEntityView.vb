@@ -289,11 +289,10 @@ Public MustInherit Class AbstractEntityView : Implements IEntityView
                 Dim numDependencies As Integer = CalculateDependencyCount(rkeys)
                 ' The dialog is skipped when the count is zero or negative. Any answer other
                 ' than No counts as consent.
-                Dim deletionOK = numDependencies <= 0 OrElse
+                Return numDependencies <= 0 OrElse
                                  MessageBox.Show(String.Format(Message.ConfirmDeleteDependentData, numDependencies),
                              "Confirm Deletion",
                              MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.No
-                Return deletionOK
             Else
                 Return True
             End If
@@ -510,9 +509,9 @@ Public MustInherit Class AbstractEntityView : Implements IEntityView
     ''' <summary>
     ''' Subclasses for entities with cell entities (e.g. MultichoiceAssignments) should override this method
     ''' </summary>
-    ''' <param name="rkey"></param>
+    ''' <param name="rkeys"></param>
     ''' <remarks></remarks>
-    Public Overridable Sub DeleteCellEntities(ckey As IReadOnlyCollection(Of Object), rkey As IReadOnlyCollection(Of Object)) Implements IEntityView.DeleteCellEntities
+    Public Overridable Sub DeleteCellEntities(rkeys As IReadOnlyCollection(Of Object), ckeys As IReadOnlyCollection(Of Object)) Implements IEntityView.DeleteCellEntities
     End Sub
 
 

@@ -65,10 +65,10 @@ Partial Class ContextMenuBuilder
         Handles StandardContextMenu.Opening
 
         ' Get the current state of the target
-        Dim priorState As IOperationTargetState = _target.OperationState
+        Dim state As IOperationTargetState = _target.OperationState
 
         ' Update dynamic entries
-        With priorState
+        With state
             ' Captions are rebuilt on every opening so they follow the entity the target currently
             ' reports. For example, EntityName "Task" gives "Add New Task", and EntityNamePlural
             ' "Tasks" gives "Add Multiple Tasks...".

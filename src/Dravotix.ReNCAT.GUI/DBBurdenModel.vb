@@ -80,9 +80,8 @@ Public Class DBBurdenModel
     End Function
 
     Public Function GetServiceLevel(ByVal facilityType As Integer, ByVal serviceType As Integer) As Double Implements Dravotix.ReNCAT.Burden.IBurdenModel(Of Integer).GetServiceLevel
-        ' Rows is cast to List(Of DBRow) so Find can be used. A pair with no row gives Nothing
-        ' from Find, so the call then throws.
-        Return CDbl(CType(_data.Tables("iBenefitMap").Rows, List(Of DBRow)).Find(Function(r) CInt(r("FacilityCategoryID")) = facilityType AndAlso CInt(r("ServiceID")) = serviceType)("BenefitLevel"))
+        ' A pair with no row gives Nothing from Find, so the call then throws.
+        Return CDbl(_data.Tables("iBenefitMap").Rows.Find(Function(r) CInt(r("FacilityCategoryID")) = facilityType AndAlso CInt(r("ServiceID")) = serviceType)("BenefitLevel"))
     End Function
 
     Private Function GetFacilityRow(ByVal facilityID As Integer) As DBRow

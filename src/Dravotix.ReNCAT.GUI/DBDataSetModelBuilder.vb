@@ -662,11 +662,11 @@ Public Class DBDataSetModelBuilder
 				' These rows record which lines have their non-critical load reconnected under
 				' this threat.
 				For Each gridLine In gridVariant.ReconnectedNonCriticalLoads
-					Dim facilitiesRow = DataSet.Tables("oReconnectedNonCritLoads").NewRow
-					facilitiesRow("GridID") = gridRow.PrimaryKey
-					facilitiesRow("ThreatProfileID") = threatID
-					facilitiesRow("LineID") = gridLine.Tag
-					DataSet.Tables("oReconnectedNonCritLoads").AddRow(facilitiesRow)
+					Dim nonCritLoadRow = DataSet.Tables("oReconnectedNonCritLoads").NewRow
+					nonCritLoadRow("GridID") = gridRow.PrimaryKey
+					nonCritLoadRow("ThreatProfileID") = threatID
+					nonCritLoadRow("LineID") = gridLine.Tag
+					DataSet.Tables("oReconnectedNonCritLoads").AddRow(nonCritLoadRow)
 				Next
 
 				For Each subGrid In gridVariant.DisabledSubGrids

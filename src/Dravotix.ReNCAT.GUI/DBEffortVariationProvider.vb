@@ -8,7 +8,7 @@ Public Class DBEffortVariationProvider
     ''' A set, so a category with several FacilityCount rows is visited only once per
     ''' enumeration.
     ''' </summary>
-    Private ReadOnly _varyingFacilities As New HashSet(Of Integer)
+    Private ReadOnly _varyingCategoryIDs As New HashSet(Of Integer)
     Private ReadOnly _facilitiesTable As DBEngine.DBTable
 
     Public Sub New(dataset As DBEngine.DBDataSet)
@@ -16,18 +16,18 @@ Public Class DBEffortVariationProvider
         _facilitiesTable = dataset.tables("iFacilities")
 
         For Each row In DbUtilities.ActiveRows(_variationTable)
-            _varyingFacilities.Add(CInt(row("FacilityCategoryID")))
+            _varyingCategoryIDs.Add(CInt(row("FacilityCategoryID")))
         Next
     End Sub
 
     Public Iterator Function GetEffortVariations(facilityStates As IFacilityStatusProvider(Of Integer)) As IEnumerable(Of IEffortVariationProvider(Of Integer).EffortVariation) Implements IEffortVariationProvider(Of Integer).GetEffortVariations
-        For Each category In _varyingFacilities
+        For Each category In _varyingCategoryIDs
             ' This query is deferred. Only facilities with a nonzero service scaling factor
             ' count toward the category size.
-            Dim countFacilities = DbUtilities.ActiveRows(_facilitiesTable).
+            Dim servedFacilityIDs = DbUtilities.ActiveRows(_facilitiesTable).
                 Where(Function(row) CInt(row("FacilityCategoryID")) = category AndAlso facilityStates.FacilityServiceScalingFactor(CInt(row("ID"))) <> 0).
                 Select(Function(row) CType(row("ID"), Integer))
-            Dim varyingFacilityCount = CInt(countFacilities.Count)
+            Dim varyingFacilityCount = servedFacilityIDs.Count
 
             If varyingFacilityCount = 0 Then
                 Continue For
@@ -46,7 +46,7 @@ Public Class DBEffortVariationProvider
 
             ' The deferred query is re-evaluated here, so the filter and scaling-factor calls
             ' run a second time.
-            For Each facility In countFacilities
+            For Each facility In servedFacilityIDs
                 Yield New IEffortVariationProvider(Of Integer).EffortVariation With {
                     .Facility = facility,
                     .EffortPerFoot = CDbl(variation("EffortPerFootDistance")),

@@ -26,10 +26,10 @@ Public Class DBResultsSetBuilder
 		For Each row In DbUtilities.ActiveRows(_dataSet.Tables("oSolutions"))
 			Dim solutionProvider As New DBSolutionDataProvider(_domain, row, _dataSet, threats)
 
-			Dim newMgr = _builder.BuildMultiGridFromProviderData(solutionProvider)
+			Dim multiGrid = _builder.BuildMultiGridFromProviderData(solutionProvider)
 			' A null Burden makes CDbl throw.
 			Dim burden = CDbl(row("Burden"))
-			Yield New Solution(newMgr, burden)
+			Yield New Solution(multiGrid, burden)
 		Next
 	End Function
 End Class

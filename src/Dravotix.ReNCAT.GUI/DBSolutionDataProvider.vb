@@ -107,16 +107,16 @@ Public Class DBSolutionDataProvider
     For Each sg As DBSubgridData In _solData.Subgrids
       ' The subgrid's first line stands for the whole subgrid. First throws if the subgrid has no
       ' lines.
-      Dim lineID As Integer = CInt(sg.PowerLineIDs.First)
+      Dim lineID As Integer = sg.PowerLineIDs.First
       Dim line As PowerLine = LineFromLineID(lineID)
-      For Each gopt As (IDID As Integer, N As Integer) In sg.GeneratorPurchases
-        Dim genRow As DBRow = table.Lookups(gopt.IDID)
+      For Each purchase In sg.GeneratorPurchases
+        Dim genRow As DBRow = table.Lookups(purchase.GeneratorID)
         ' The unit cost is held as Double and the total is converted back to Decimal. For example,
         ' 1500 × 3 units yields 4500.
         Dim cost# = CDbl(genRow("Cost"))
-        Dim gopp As New GeneratorOption(CStr(genRow("Name")), CDec(cost), CDbl(genRow("Capacity")), genRow("ID"))
+        Dim generatorOption As New GeneratorOption(CStr(genRow("Name")), CDec(cost), CDbl(genRow("Capacity")), genRow("ID"))
 
-        Yield (line, gopp, gopt.N, CDec(cost * gopt.N))
+        Yield (line, generatorOption, purchase.Quantity, CDec(cost * purchase.Quantity))
       Next
     Next
   End Function

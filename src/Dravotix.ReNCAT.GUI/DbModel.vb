@@ -83,7 +83,7 @@ Public MustInherit Class DbModel
 	End Function
 
 	Private Sub LoadSchema()
-		Dim schemaPath = IO.Path.Combine(My.Application.Info.DirectoryPath, "ReNCAT Specific\Schema.xml")
+		Dim schemaPath = IO.Path.Combine(My.Application.Info.DirectoryPath, GlobalSettings.SchemaFile)
 		_dataSet.LoadSchema(schemaPath)
 	End Sub
 
@@ -170,16 +170,12 @@ Public MustInherit Class DbModel
 	End Sub
 
 	Private Sub SetVersionInformation()
-		Const databaseMajorVersion As Integer = 2
-		Const databaseMinorVersion As Integer = 2
-		Const buildNumber As Integer = 3
-
 		Dim info = EnsureOneRow(_dataSet.Tables("DatabaseVersionInfo"))
 
 		DbUtilities.Update(info, "CreatorName", Application.ProductName)
-		DbUtilities.Update(info, "DatabaseMajorVersion", CType(databaseMajorVersion, Int16))
-		DbUtilities.Update(info, "DatabaseMinorVersion", CType(databaseMinorVersion, Int16))
-		DbUtilities.Update(info, "Build", CType(buildNumber, Int16))
+		DbUtilities.Update(info, "DatabaseMajorVersion", GlobalSettings.CurrentDBMajorVersion)
+		DbUtilities.Update(info, "DatabaseMinorVersion", GlobalSettings.CurrentDbMinorVersion)
+		DbUtilities.Update(info, "Build", GlobalSettings.CurrentDbBuild)
 
 		Dim version = Split(Application.ProductVersion, ".")
 		DbUtilities.Update(info, "CreatorMajorVersion", Integer.Parse(version(0)))

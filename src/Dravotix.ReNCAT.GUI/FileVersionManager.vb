@@ -290,7 +290,7 @@ Public MustInherit Class FileVersionManager
             Return eVersionStatus.InvalidVersion
         Else
             'Checks the version number of the database
-            Dim lCurrentVersion As Long = GetVersionNumber(2, 2, 3)
+            Dim lCurrentVersion As Long = GetVersionNumber(GlobalSettings.CurrentDBMajorVersion, GlobalSettings.CurrentDbMinorVersion, GlobalSettings.CurrentDbBuild)
             _lFileVersion = GetVersionNumber(iDBVersMajor, iDBVersMinor, iDBVersBuild)
 
             ' The newer-release check comes before the too-early check, so any file above the
@@ -343,9 +343,9 @@ Public MustInherit Class FileVersionManager
             ' coming from a newer release.
             ExecuteSQL(dbConnection, _
                         String.Format("UPDATE DatabaseVersionInfo SET DatabaseMajorVersion={0}, DatabaseMinorVersion = {1},  Build ={2}", _
-                                      2S, _
-                                      2S, _
-                                      3S))
+                                      GlobalSettings.CurrentDBMajorVersion, _
+                                      GlobalSettings.CurrentDbMinorVersion, _
+                                      GlobalSettings.CurrentDbBuild))
             Dim sApplicationVersion() As String = Split(Application.ProductVersion, ".")
             ExecuteSQL(dbConnection, _
                         String.Format("UPDATE DatabaseVersionInfo SET CreatorMajorVersion={0}, CreatorMinorVersion = {1},  PrivateBuild ={2}", _

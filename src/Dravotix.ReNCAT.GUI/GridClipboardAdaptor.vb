@@ -240,40 +240,40 @@ Public Class GridClipboardAdaptor
 		End If
 
 		Dim selection_range As C1.Win.C1FlexGrid.CellRange = fgGrid.Selection
-		Dim nonemptyrows As Integer = 0, nonemptycols As Integer = 0
+		Dim visibleRows As Integer = 0, visibleCols As Integer = 0
 		For r As Integer = selection_range.TopRow To selection_range.BottomRow
-			If fgGrid.Rows(r).Visible Then nonemptyrows += 1
+			If fgGrid.Rows(r).Visible Then visibleRows += 1
 		Next
 		For c As Integer = selection_range.LeftCol To selection_range.RightCol
-			If fgGrid.Cols(c).Visible Then nonemptycols += 1
+			If fgGrid.Cols(c).Visible Then visibleCols += 1
 		Next
-		' cycles_across counts repeats of the clipboard block down the rows. It is set only when
+		' verticalRepeats counts repeats of the clipboard block down the rows. It is set only when
 		' the visible selected rows are an exact multiple of the clipboard rows. With a 1x1
-		' clipboard and a 3x4 selection, cycles_across = 3 and cycles_down = 4, filling all 12
+		' clipboard and a 3x4 selection, verticalRepeats = 3 and horizontalRepeats = 4, filling all 12
 		' cells. Any other shape pastes the block once from the top-left.
-		Dim cycles_across As Integer = 1
-		If nonemptycols = 1 OrElse nonemptycols Mod reader.ColumnCount = 0 Then
-			If nonemptyrows Mod reader.RowCount = 0 Then
-				cycles_across = CInt(Math.Truncate(nonemptyrows \ reader.RowCount))
+		Dim verticalRepeats As Integer = 1
+		If visibleCols = 1 OrElse visibleCols Mod reader.ColumnCount = 0 Then
+			If visibleRows Mod reader.RowCount = 0 Then
+				verticalRepeats = visibleRows \ reader.RowCount
 			End If
 		End If
-		Dim cycles_down As Integer = 1
-		If nonemptyrows = 1 OrElse nonemptyrows Mod reader.RowCount = 0 Then
-			If nonemptycols Mod reader.ColumnCount = 0 Then
-				cycles_down = CInt(Math.Truncate(nonemptycols \ reader.ColumnCount))
+		Dim horizontalRepeats As Integer = 1
+		If visibleRows = 1 OrElse visibleRows Mod reader.RowCount = 0 Then
+			If visibleCols Mod reader.ColumnCount = 0 Then
+				horizontalRepeats = visibleCols \ reader.ColumnCount
 			End If
 		End If
 
 		Dim lastSetRowIndex As Integer = selection_range.TopRow
 		Dim lastSetColIndex As Integer = selection_range.LeftCol
-		For i As Integer = 1 To cycles_down
+		For i As Integer = 1 To horizontalRepeats
 
-			' Each cycles_down pass starts again at the top row, one block to the right of where
+			' Each horizontalRepeats pass starts again at the top row, one block to the right of where
 			' the previous pass ended.
 			lastSetRowIndex = selection_range.TopRow
 			Dim c As Integer = lastSetColIndex
 
-			For j As Integer = 1 To cycles_across
+			For j As Integer = 1 To verticalRepeats
 				For clipboard_i As Integer = 0 To reader.RowCount - 1
 					' skip invisible rows
 					While lastSetRowIndex < fgGrid.Rows.Count AndAlso Not fgGrid.Rows(lastSetRowIndex).Visible

@@ -375,7 +375,7 @@ Public Class NavigationMenu
     ''' A right-click moves the selection to the row under the mouse before the grid handles the
     ''' click.
     ''' </summary>
-    Private Sub fgNavInput_BeforeMouseDown(sender As Object, e As C1.Win.C1FlexGrid.BeforeMouseDownEventArgs) Handles MyBase.BeforeMouseDown
+    Private Sub NavigationMenu_BeforeMouseDown(sender As Object, e As C1.Win.C1FlexGrid.BeforeMouseDownEventArgs) Handles MyBase.BeforeMouseDown
         If e.Button = MouseButtons.Right Then
             SelectMouseCell()
             Dim nRow As Integer = Me.Row
@@ -457,7 +457,7 @@ Public Class NavigationMenu
             MakeRowVisible(index)
             ' Select the form and force a selection change event to be 
             ' generated.
-            Me.Select(index, 0, True)
+            Me.Select(index, NavColumn.Name, True)
             Return True
         Else
             Return False

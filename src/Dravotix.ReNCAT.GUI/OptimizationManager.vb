@@ -219,12 +219,12 @@ Public Class OptimizationManager
         ' A warm start adds to the kept results, which hold the model their designs were built on.
         Dim model = results.Model
         If Not results.HasResults Then model = Await DBDataSetModelBuilder.BuildModelAsync(dataSet)
-        Dim solution = Await RunJegaOptimizationAsync(model, dataSet, progress, cancel)
+        Dim solutionProvider = Await RunJegaOptimizationAsync(model, dataSet, progress, cancel)
 
-        ' A Nothing solution returns False and leaves results unchanged.
-        If solution IsNot Nothing Then
+        ' A Nothing solutionProvider returns False and leaves results unchanged.
+        If solutionProvider IsNot Nothing Then
             ' Storing solutions runs on the thread pool, off the captured context.
-            Await Task.Run(Sub() results.AddSolutions(solution, model))
+            Await Task.Run(Sub() results.AddSolutions(solutionProvider, model))
             Return True
         End If
 

@@ -29,8 +29,7 @@ Public Class SelectionViewFilter
 	End Sub
 	Private Sub OnSrcSelectionChanged(sender As IEntitySelectionSource) Handles _src.SelectionChanged
 		' Only the first selected entity drives the filter, and any others are ignored.
-		Dim src_key As Object = sender.FirstSelectedEntity
-		_targetView.SetValueEqualsFilter(_colKey, _converter(src_key))
+		_targetView.SetValueEqualsFilter(_colKey, _converter(sender.FirstSelectedEntity))
 	End Sub
 	Private Shared Function EchoValue(selection_key As Object) As Object
 		Return selection_key

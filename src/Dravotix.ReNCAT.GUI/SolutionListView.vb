@@ -34,8 +34,7 @@ Public Class SolutionListView
 
     Public Overrides Function GetCellValue(rkey As Object, ckey As Object) As Object
         If rkey IsNot Nothing And CInt(ckey) = NameColumnKey Then
-            Dim r = CInt(rkey)
-            Return String.Format("Solution {0}", r)
+            Return String.Format("Solution {0}", CInt(rkey))
         Else
             Return Nothing
         End If

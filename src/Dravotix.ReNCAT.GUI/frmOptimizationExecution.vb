@@ -35,7 +35,7 @@ Public Class frmOptimizationExecution
     End Sub
 
     Private Sub OnOptimizationStarted(sender As OptimizationManager) Handles _optimization.OptimizationStarted
-        StatusLabel.Text = "Optimization In Progress..."
+        StatusLabel.Text = StatusStrings.InProgress
         ' The interval is 1000 ms, so elapsed time refreshes once a second between reports.
         ClockTimer.Enabled = True
         lblSearchSpace.Text = ""
@@ -67,7 +67,7 @@ Public Class frmOptimizationExecution
     Private Sub OnOptimizationFinished(sender As OptimizationManager, success As Boolean) Handles _optimization.OptimizationComplete
         ClockTimer.Enabled = False
         btnInterrupt.Enabled = False
-        Dim header As String = If(success, "Optimization Complete", "Optimization Failed")
+        Dim header As String = If(success, StatusStrings.Complete, StatusStrings.Failed)
         Dim message As String = If(success, "Optimization completed successfully.", "Optimization finished, but was not successful.")
         StatusLabel.Text = header
         txbOptimizationLog.AppendText(message)
@@ -81,7 +81,7 @@ Public Class frmOptimizationExecution
     End Sub
 
     Private Sub btnInterrupt_Click(sender As Object, e As EventArgs) Handles btnInterrupt.Click
-        StatusLabel.Text = "Interrupting Optimization..."
+        StatusLabel.Text = StatusStrings.AwaitingInterrupt
         btnInterrupt.Enabled = False
         ' Cancellation is cooperative. The form stays open until OptimizationComplete enables
         ' Close, because ControlBox is off.

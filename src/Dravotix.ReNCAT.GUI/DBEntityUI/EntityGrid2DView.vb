@@ -157,8 +157,7 @@ Namespace DBEntityUI
     Private Sub OnColumnTableModified(ByVal sender As Object, ByVal e As DBEngine.DBRowUpdateEventArgs) Handles _colTable.RowUpdated
       Select Case e.Action
         Case DBEngine.eRowAction.Added
-          Dim col = CreateColumnForEntity(e.Row, _valueColumn)
-          AddColumnDef(col)
+          AddColumnDef(CreateColumnForEntity(e.Row, _valueColumn))
         Case DBEngine.eRowAction.Deleted
           RemoveColumnDef(GetColumn(e.Row("ID")))
         Case DBEngine.eRowAction.Modified

@@ -246,15 +246,15 @@ Namespace DBEntityUI
         Case eRowAction.Add, eRowAction.Delete
           ' Rows are being added or deleted, which may affect view membership
           ' Need to check that this table still satisfies the foreign key filters on the view
-          Dim table_id As Integer = CInt(e.Row("ID"))
+          Dim key_value As Integer = CInt(e.Row("ID"))
           ' The same table can back several key columns. Return stops the loop after the first
           ' match, so the view is refreshed at most once per event.
           Dim key_table As DBTable = DirectCast(sender, DBTable)
 
-          For Count = 0 To _keyTables.Count - 1
+          For key_index = 0 To _keyTables.Count - 1
             ' e.Row("ID") is the key value that a key column in this table would hold.
-            If _keyTables(Count) Is key_table _
-               AndAlso ValuePassesColumnFilter(_keyColumns(Count).Index, table_id) Then
+            If _keyTables(key_index) Is key_table _
+               AndAlso ValuePassesColumnFilter(_keyColumns(key_index).Index, key_value) Then
 
               ' This was found to be an active table, and the participating ID
               ' passes the column criteria

@@ -108,8 +108,7 @@ Public Class InfrastructureModelWriter
         writer.WriteDoubleUnlessNull("load_kW", CType(row("Load"), Double?))
         writer.WriteDoubleUnlessNull("zeroDistanceEffort", CType(row("ZeroDistanceEffort"), Double?))
         writer.WriteDoubleUnlessNull("effortPerFoot", CType(row("EffortPerFootDistance"), Double?))
-        Dim disconnectEligible = CBool(row("CanDisconnect"))
-        writer.WriteBoolean("disconnectEligible", disconnectEligible)
+        writer.WriteBoolean("disconnectEligible", CBool(row("CanDisconnect")))
         writer.WriteDecimalUnlessNull("disconnectCost", CType(row("DisconnectCost"), Decimal?))
         writer.WriteEndObject()
     End Sub

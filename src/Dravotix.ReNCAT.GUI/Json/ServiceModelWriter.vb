@@ -16,13 +16,13 @@ Public Class ServiceModelWriter
         Dim facilityCategoryTable = db.Tables("iFacilityCategories")
         ' Benefit rows at zero or below are dropped. A service whose levels are all zero or below
         ' gets no entry under serviceLevels.
-        Dim serviceRows = DbUtilities.ActiveRows(db.Tables("iBenefitMap")).
+        Dim benefitRowsByService = DbUtilities.ActiveRows(db.Tables("iBenefitMap")).
             Where(Function(row) CDbl(row("BenefitLevel")) > 0).
             GroupBy(Function(row) CInt(row("ServiceID")), Function(ServiceID, Rows) New With {ServiceID, Rows})
 
         writer.WriteStartObject("serviceLevels")
 
-        For Each serviceGroup In serviceRows
+        For Each serviceGroup In benefitRowsByService
             Dim serviceName = CStr(serviceTable.Lookups(serviceGroup.ServiceID)("Name"))
             writer.WriteStartObject(serviceName)
             For Each row In serviceGroup.Rows
