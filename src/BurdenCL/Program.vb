@@ -63,10 +63,7 @@ Module Program
         If scenarios.Count = 1 AndAlso scenarios.First.Item1 = "" Then
             ' Reached only when the sole scenario has an empty name. A single named scenario takes
             ' the Else branch and gets the per-scenario output shape.
-            Dim facilities As IFacilityStatusProvider(Of String) =
-                scenarios.First.Item2
-
-            BurdenWriter.WriteConfigurationBurden(outputStream, model, burdens, facilities)
+            BurdenWriter.WriteConfigurationBurden(outputStream, model, burdens, scenarios.First.Item2)
         Else
             BurdenWriter.WriteConfigurationBurdens(outputStream, model, burdens, scenarios)
         End If

@@ -150,8 +150,7 @@ Public Class BurdenCalculator(Of FacilityT, FacilityCategoryT, PopulationBlockT,
   ''' </summary>
   ''' <returns>The blue-sky burden</returns>
   Public Function CalculateBlueSkyBurden() As Double Implements IBurdenProvider.CalculateBlueSkyBurden
-    Dim facilityStates As New BlueSkyFacilityStatusProvider(Of FacilityT)
-    Return CalculateBurden(facilityStates)
+    Return CalculateBurden(New BlueSkyFacilityStatusProvider(Of FacilityT)())
   End Function
 
   ''' <summary>

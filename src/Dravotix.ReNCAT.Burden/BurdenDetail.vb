@@ -32,9 +32,7 @@ Public Class BurdenDetail(Of PopulationBlockT, ServiceCategoryT)
         ' The map values must be exactly 0 to Count-1, because the indices come from Count and not
         ' from the map. The total is not divided by population or weight.
         For Each block As Integer In Enumerable.Range(0, _blockToIndex.Count)
-            Dim blockServiceBurdenSum As Double = Enumerable.Range(0, _serviceToIndex.Count).Select(Function(s) _blockServiceBurdens(block, s)).Sum()
-
-            sum += blockServiceBurdenSum
+            sum += Enumerable.Range(0, _serviceToIndex.Count).Select(Function(s) _blockServiceBurdens(block, s)).Sum()
         Next
 
         Return sum

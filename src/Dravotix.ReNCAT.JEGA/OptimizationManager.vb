@@ -152,7 +152,7 @@ Public Class OptimizationManager
     Private _activeEvaluator As Evaluator
     Private _evaluatorLock As New Object ' Used as _evaluatorlock using implicit locking...
 
-    Public Function RunOptimizationAsync(modelBuilder As IModelProvider, algorithmOptions As IAlgorithmOptionsProvider, progress As IProgress(Of StatusReport),
+    Public Function RunOptimizationAsync(modelProvider As IModelProvider, algorithmOptions As IAlgorithmOptionsProvider, progress As IProgress(Of StatusReport),
                                          cancel As CancellationToken) As Task(Of ISolutionProvider)
         ' A second call during a run gets an already completed task holding Nothing, and no events
         ' are raised for it.
@@ -169,7 +169,7 @@ Public Class OptimizationManager
 
                                 _startTime = Now
                                 OnOptimizationStarted()
-                                Dim model = modelBuilder.GetModel()
+                                Dim model = modelProvider.GetModel()
                                 OnModelConstructed(model)
 
                                 ' JEGA initialization is process-wide and happens only once, so
@@ -275,8 +275,7 @@ Public Class OptimizationManager
 
         Dim assessor = options.FitnessAssessorName
         If String.IsNullOrEmpty(assessor) Then assessor = "Domination Count"
-        Dim assessorName = OptionNames.FitnessAssessorMap.Item(assessor)
-        cfg.SetFitnessAssessorName(assessorName)
+        cfg.SetFitnessAssessorName(OptionNames.FitnessAssessorMap.Item(assessor))
 
 
         Dim desiredConcurrency = options.ConcurrentEvaluationCount
@@ -336,8 +335,7 @@ Public Class OptimizationManager
 
         Dim Niching = options.NicherName
         If String.IsNullOrEmpty(Niching) Then Niching = "None"
-        Dim NichingMethodName = OptionNames.NichingMethodMap.Item(Niching)
-        cfg.SetNichePressureApplicatorName(NichingMethodName)
+        cfg.SetNichePressureApplicatorName(OptionNames.NichingMethodMap.Item(Niching))
 
         ' notes for radial niching:
         ' Ensure MO

@@ -119,11 +119,11 @@ Namespace Construction
         End Function
 
         Public Function AddServiceCategory(key As KeyT, name As String, weight As Double) As FacilityService
-            Dim valueCategory = Me.Model.Services.AddServiceCategory(name)
-            _servicesByKey.Add(key, valueCategory)
-            valueCategory.Tag = key
-            valueCategory.Weight = weight
-            Return valueCategory
+            Dim serviceCategory = Me.Model.Services.AddServiceCategory(name)
+            _servicesByKey.Add(key, serviceCategory)
+            serviceCategory.Tag = key
+            serviceCategory.Weight = weight
+            Return serviceCategory
         End Function
 
         Public Sub SetBenefitLevel(facilityCategoryKey As KeyT, serviceCategoryKey As KeyT, level As Double)

@@ -160,8 +160,7 @@ Namespace Grid
                 Throw New ArgumentException(
                     "Request to disconnect non-critical load for a line whose non-critical load is not disconnect-eligible.")
             End If
-            Dim index = ModelDomain.GetPowerLineIndex(line)
-            _lineNonCritIsDisconnected(index) = True
+            _lineNonCritIsDisconnected(ModelDomain.GetPowerLineIndex(line)) = True
         End Sub
 
         Public Sub GiveFacilityPower(facility As GridFacility)
@@ -173,13 +172,11 @@ Namespace Grid
         End Sub
 
         Public Sub ActivateGridFacility(facility As GridFacility)
-            Dim index = ModelDomain.GetGlobalFacilityIndex(facility)
-            _facilityActivated(index) = True
+            _facilityActivated(ModelDomain.GetGlobalFacilityIndex(facility)) = True
         End Sub
 
         Public Sub ActivateNonGridFacility(facility As NonGridFacility)
-            Dim index = ModelDomain.GetGlobalFacilityIndex(facility)
-            _facilityInService(index) = True
+            _facilityInService(ModelDomain.GetGlobalFacilityIndex(facility)) = True
         End Sub
 
         ''' <summary>
@@ -202,8 +199,7 @@ Namespace Grid
         End Function
 
         Public Function IsLineNonCriticalLoadDisconnected(line As PowerLine) As Boolean Implements IGridDesign.IsLineNonCriticalLoadDisconnected
-            Dim index = ModelDomain.GetPowerLineIndex(line)
-            Return _lineNonCritIsDisconnected(index)
+            Return _lineNonCritIsDisconnected(ModelDomain.GetPowerLineIndex(line))
         End Function
 
         ''' <summary>
@@ -301,8 +297,7 @@ Namespace Grid
         End Property
 
         Public Function IsFacilityInService(facility As Facility) As Boolean Implements IFacilityServiceContext.IsFacilityInService
-            Dim index = ModelDomain.GetGlobalFacilityIndex(facility)
-            Return _facilityInService(index)
+            Return _facilityInService(ModelDomain.GetGlobalFacilityIndex(facility))
         End Function
 
         Public ReadOnly Property GridFacilities As IEnumerable(Of GridFacility) Implements IGridDesign.GridFacilities
@@ -325,8 +320,7 @@ Namespace Grid
         End Property
 
         Public Function IsFacilityDisconnected(facility As GridFacility) As Boolean Implements IGridDesign.IsFacilityDisconnected
-            Dim index = ModelDomain.GetFacilityIndex(facility)
-            Return _facilityIsDisconnected(index)
+            Return _facilityIsDisconnected(ModelDomain.GetFacilityIndex(facility))
         End Function
 
         ''' <summary>

@@ -25,14 +25,14 @@ Namespace Grid
 
             ' Only facilities with a positive activation cost get an activation flag; zero-cost
             ' facilities add no objective term.
-            Dim keyFacilitiesWithEnabledVar = domain.AllFacilities.Where(Function(f) f.ActivationCost > 0.0D)
+            Dim facilitiesWithActivationCost = domain.AllFacilities.Where(Function(f) f.ActivationCost > 0.0D)
 
             ' The threats sequence is enumerated many times below and variables are looked up by
             ' (item, threat) keys, so it must yield the same threat objects on every pass.
             Dim keyFacilityThreatPairs = domain.AllFacilities.SelectMany(Function(f) threats, Function(f, t) (f, t))
             Dim facilityThreatPairs = domain.GridFacilities.
                 SelectMany(Function(f) threats, Function(f, t) (f, t))
-            Dim facilityThreatPairsAtLine = domain.PowerLines.
+            Dim lineThreatPairs = domain.PowerLines.
                 SelectMany(Function(L) threats, Function(L, t) (L, t))
             Dim switchThreatPairs = domain.Switches.SelectMany(Function(s) threats, Function(s, t) (s, t))
 
@@ -136,14 +136,14 @@ Namespace Grid
             incurFacActivationCost = solver.AddVars(Of Facility)(
                 "incurFacActivationCost",
                 DecisionDomain.Binary,
-                keyFacilitiesWithEnabledVar,
+                facilitiesWithActivationCost,
                 0, Double.MaxValue,
                 Function(f) $"#{f.Name}"
             )
             lineHasPower = solver.AddVars(Of (PowerLine, IThreatProfile))(
                 "lineHasPower",
                 DecisionDomain.Binary,
-                facilityThreatPairsAtLine,
+                lineThreatPairs,
                 0, Double.MaxValue,
                 Function(lt) $"#{lt.Item1.Name}-{lt.Item2.Tag}"
             )
@@ -201,7 +201,7 @@ Namespace Grid
             Dim capacityUpgradeExpressions = From opt In lineUpgrades.GetAllUpgradeOptions
                                              Where opt.Capacity > opt.Line.Capacity_kW
                                              Select CType(lineHasCapacity(opt), ExpressionTerm) * System.Convert.ToDouble(opt.Cost)
-            Dim activationCostExpressions = From f In keyFacilitiesWithEnabledVar
+            Dim activationCostExpressions = From f In facilitiesWithActivationCost
                                             Select CType(incurFacActivationCost(f), ExpressionTerm) * System.Convert.ToDouble(f.ActivationCost)
 
 
@@ -216,18 +216,18 @@ Namespace Grid
 
             ' Purchased generation per line, e.g. two 100 kW units plus one 250 kW unit give 450
             ' kW.
-            Dim FacilityLoadCapacity = domain.PowerLines.ToDictionary(
+            Dim purchasedCapacityByLine = domain.PowerLines.ToDictionary(
                 Function(L) L,
                 Function(L) (From g In OptionsToPurchaseFor(L)
                              Select CType(genPurchases((L, g)), ExpressionTerm) * System.Convert.ToDouble(g.GenerationCapacity)).Sum
             )
             PowerEntranceCapacity = New DefaultValueDictionary(Of (PowerLine, IThreatProfile), LinearExpression)(
-                Function(line) FacilityLoadCapacity(line.Item1))
-            FacilityPowerStatus = facilityThreatPairsAtLine.ToDictionary(
+                Function(line) purchasedCapacityByLine(line.Item1))
+            FacilityPowerStatus = lineThreatPairs.ToDictionary(
                 Function(lt) lt,
                 Function(lt) FacilityHasPower(lt.Item1, lt.Item2))
             Dim FacilityLoad_Lost = New DefaultValueDictionary(Of (PowerLine, IThreatProfile), LinearExpression)(
-                Function(line) 1 - FacilityLoadCapacity(line.Item1))
+                Function(line) 1 - purchasedCapacityByLine(line.Item1))
 
 
             ' A facility can be enabled only when its line has power.
@@ -257,10 +257,10 @@ Namespace Grid
                  Function(f) EastWestAreConnected(f, f.EastWestDistance_m))
 
             ' Activation cost is paid once if the facility is enabled under any threat.
-            solver.AddConstraints(keyFacilitiesWithEnabledVar.SelectMany(Function(f) threats, Function(f, t) (f, t)),
+            solver.AddConstraints(facilitiesWithActivationCost.SelectMany(Function(f) threats, Function(f, t) (f, t)),
                 Function(ft) CType(incurFacActivationCost(ft.f), ExpressionTerm) >= facEnabled(ft))
 
-            solver.AddConstraints(keyFacilitiesWithEnabledVar, Function(f) Facility_IsActivated(f))
+            solver.AddConstraints(facilitiesWithActivationCost, Function(f) Facility_IsActivated(f))
 
             solver.AddConstraints(disconnectEligibleLines.SelectMany(Function(L) threats, Function(L, t) (L, t)),
                              Function(lt) CType(lineDisconnected(lt), ExpressionTerm) <= lineHasPower(lt))
@@ -271,8 +271,8 @@ Namespace Grid
 
             solver.AddConstraints(switchThreatPairs, Function(st) SwitchFlowBound_1(st))
             solver.AddConstraints(switchThreatPairs, Function(st) SwitchFlowBound_2(st))
-            solver.AddConstraints(facilityThreatPairsAtLine, Function(lt) LineBalance_1(lt))
-            solver.AddConstraints(facilityThreatPairsAtLine, Function(lt) LineBalance_2(lt))
+            solver.AddConstraints(lineThreatPairs, Function(lt) LineBalance_1(lt))
+            solver.AddConstraints(lineThreatPairs, Function(lt) LineBalance_2(lt))
 
             ' With the switch closed, power on Line2 forces power on Line1. With it open, the
             ' right side is at most lineHasPower of Line2, so there is no restriction.

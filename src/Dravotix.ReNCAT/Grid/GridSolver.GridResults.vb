@@ -55,8 +55,7 @@ Partial Public Class GridSolver
         ''' True if switch is closed, else false
         ''' </summary>
         Public Function IsSwitchClosed([switch] As SimpleSwitch) As Boolean Implements IGridDataProvider.IsSwitchClosed
-            Dim dvar = _parent.isSwitchClosed([switch])
-            Return _dvarVals(dvar) > 0.5
+            Return _dvarVals(_parent.isSwitchClosed([switch])) > 0.5
         End Function
 
 #Region "IGridDataProvider Subgrid General Handling"
@@ -97,8 +96,8 @@ Partial Public Class GridSolver
                 If value > 0 Then
                     ' This holds the unit cost, so a count of 2 at a cost of 1500 yields a total
                     ' of 3000.
-                    Dim qty As Decimal = pair.Item2.Cost
-                    Yield (pair.Item1, pair.Item2, value, qty * value)
+                    Dim unitCost As Decimal = pair.Item2.Cost
+                    Yield (pair.Item1, pair.Item2, value, unitCost * value)
                 End If
             Next
         End Function

@@ -55,9 +55,7 @@ Partial Public Class GridSolver
         solver.RemoveableConstraintsEnd()
 
         'GO
-        Dim results As SolverResult = solver.Solve()
-
-        Return results
+        Return solver.Solve()
     End Function
 
     Private Function ExtractPartialResults(solver As ISolver, optimizationResults As SolverResult) As GridEvaluationResults
@@ -102,11 +100,7 @@ Partial Public Class GridSolver
 
         Dim res As New FullGridResults(Me, allVals, optimizationResults.FinalObjectiveValue)
 
-        'package up into file
-        Dim gridFile As IMultiGridDesign =
-            _builder.BuildMultiGridFromProviderData(res)
-
-        Return gridFile
+        Return _builder.BuildMultiGridFromProviderData(res)
     End Function
 
 #Region "Disposal"

@@ -8,12 +8,12 @@ Friend Class SubGridFinder
     Public Shared Function FindPoweredSubgrids(grid As Grid) As IReadOnlyCollection(Of SubGrid)
         ' A line is marked here once it is placed in a subgrid, so each powered line ends up in
         ' exactly one subgrid.
-        Dim poweredLines As New HashSet(Of Model.PowerLine)
+        Dim visitedLines As New HashSet(Of Model.PowerLine)
         Dim linesLeftToCheck As New HashSet(Of Model.PowerLine)
 
         ' For all lines with power
         For Each line In grid.LinesWithPower
-            If poweredLines.Add(line) Then
+            If visitedLines.Add(line) Then
 
                 ' Create a new subgrid
                 Dim newSubgrid As New SubGrid(grid)
@@ -33,7 +33,7 @@ Friend Class SubGridFinder
                         ' A line is marked when it is queued, not when it is processed, so it is
                         ' never queued twice. Unpowered neighbours are not followed, which splits
                         ' the grid at them.
-                        If grid.LineHasPower(connectedLine) AndAlso poweredLines.Add(connectedLine) Then
+                        If grid.LineHasPower(connectedLine) AndAlso visitedLines.Add(connectedLine) Then
                             ' Add that line to the ones left to check if it has not been encountered yet
                             linesLeftToCheck.Add(connectedLine)
                         End If

@@ -93,13 +93,13 @@ Namespace Model
             ''First, build a table of the overridden EffortPair values for all Facilities
             ''based on category and count of facilities in that category
 
-            Dim effortOverridesByFacility = _model.Domain.AllFacilities _
+            Dim effortOverridesByCategory = _model.Domain.AllFacilities _
                 .Where(Function(f) _overrides.ContainsKey(f.Category) AndAlso facilityStates.FacilityServiceScalingFactor(f) <> 0) _
                 .GroupBy(Function(f) f.Category, Function(Category, e) New With {.Category = Category, .Count = e.Count}) _
                 .ToDictionary(Function(cc) cc.Category,
                               Function(cc) GetEffortForCount(cc.Category, cc.Count))
 
-            ''At this point, effortOverridesByFacility contains keys for any
+            ''At this point, effortOverridesByCategory contains keys for any
             ''FacilityCategory values which have facilities which have overrides
             ''configured and keyed to our set of IFacilityStateProvider(Of Facility).
             ''At least one instance of the category has a rapairStatus not equal to zero,
@@ -113,7 +113,7 @@ Namespace Model
                 ' A Nothing value means the category's in-service count is above every configured
                 ' threshold. Those facilities keep their default efforts.
                 Dim effort As EffortParameterPair?
-                If effortOverridesByFacility.TryGetValue(f.Category, effort) AndAlso effort.HasValue Then
+                If effortOverridesByCategory.TryGetValue(f.Category, effort) AndAlso effort.HasValue Then
                     Yield New IEffortVariationProvider(Of Facility).EffortVariation With {.Facility = f,
                                                     .ZeroDistanceEffort = effort.Value.ZeroDistanceEffort,
                                                     .EffortPerFoot = effort.Value.EffortPerFoot}

@@ -20,8 +20,7 @@ Namespace Model
             If _upgradesPerLine.ContainsKey(line) Then
                 _upgradesPerLine(line).Add(opt)
             Else
-                Dim newOptions As New List(Of LineUpgradeOption) From {opt}
-                _upgradesPerLine(line) = newOptions
+                _upgradesPerLine(line) = New List(Of LineUpgradeOption) From {opt}
             End If
             Return opt
         End Function

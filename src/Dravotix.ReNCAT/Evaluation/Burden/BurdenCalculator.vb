@@ -40,9 +40,7 @@ Public Class BurdenCalculator
     ''' <returns>Total burden experienced by the area</returns>
     Public Function CalculateBurden(facilityStates As IFacilityServiceContext) As Double Implements IBurdenCalculator.CalculateBurden
         ' A new wrapper is made on every call, so nothing is kept between calls.
-        Dim burdenContextWrapper = New ServiceContextWrapper(facilityStates)
-
-        Return _innerCalculator.CalculateBurden(burdenContextWrapper)
+        Return _innerCalculator.CalculateBurden(New ServiceContextWrapper(facilityStates))
     End Function
 
     Public Function CalculateAggregateBurden(weightedStates As IEnumerable(Of (Double, IFacilityServiceContext))) As Double Implements IBurdenCalculator.CalculateAggregateBurden
@@ -72,10 +70,7 @@ Public Class BurdenCalculator
     ''' <returns>Double value representing the 'burden' of the 'null' facilities on the provided block.</returns>
     ''' <remarks>Null facilities form the Empty set for the purposes of this calculation</remarks>
     Public Function CalculateBlockBurden(facilityStates As IFacilityServiceContext, block As IPopulationBlock) As Double
-        Dim burdenContextWrapper = New ServiceContextWrapper(facilityStates)
-
-
-        Return _innerCalculator.CalculateBlockBurden(burdenContextWrapper, block)
+        Return _innerCalculator.CalculateBlockBurden(New ServiceContextWrapper(facilityStates), block)
     End Function
 
     ''' <summary>
@@ -93,9 +88,7 @@ Public Class BurdenCalculator
             Return 0
         End If
 
-        Dim burdenContextWrapper = New ServiceContextWrapper(facilityStates)
-
-        Return _innerCalculator.CalculateBlockServiceBurden(burdenContextWrapper, block, service)
+        Return _innerCalculator.CalculateBlockServiceBurden(New ServiceContextWrapper(facilityStates), block, service)
     End Function
 
     ''' <summary>
@@ -116,9 +109,7 @@ Public Class BurdenCalculator
     ''' <returns>Total service burden experienced by the area</returns>
     ''' <remarks>Null facilities form the Empty set for the purposes of this calculation</remarks>
     Public Function CalculateServiceBurden(facilityStates As IFacilityServiceContext, service As FacilityService) As Double
-        Dim burdenContextWrapper = New ServiceContextWrapper(facilityStates)
-
-        Return _innerCalculator.CalculateServiceBurden(burdenContextWrapper, service)
+        Return _innerCalculator.CalculateServiceBurden(New ServiceContextWrapper(facilityStates), service)
     End Function
 
     ''' <summary>
@@ -130,9 +121,7 @@ Public Class BurdenCalculator
     ''' </param>
     ''' <returns>Burden detail for the population blocks and services of the area</returns>
     Public Function GetBurdenDetail(facilityStates As IFacilityServiceContext) As BurdenDetail(Of IPopulationBlock, FacilityService)
-        Dim burdenContextWrapper = New ServiceContextWrapper(facilityStates)
-
-        Return _innerCalculator.GetBurdenDetail(burdenContextWrapper)
+        Return _innerCalculator.GetBurdenDetail(New ServiceContextWrapper(facilityStates))
     End Function
 
     Public ReadOnly Property Model As Model.Model
