@@ -84,14 +84,8 @@ public class HighsSolverTests
         var costs = new[] { 23, 41, 17, 58, 36, 29, 47, 12, 54, 33 };
         var weights = new[] { 31, 19, 44, 27, 52, 16, 38, 49, 22, 35 };
         var x = costs.Select((_, i) => model.AddVar("x" + i, DecisionDomain.Binary, 0, 1)).ToArray();
-        LinearExpression cost = costs[0] * x[0], weight = weights[0] * x[0];
-        for (int i = 1; i < x.Length; i++)
-        {
-            cost = cost + costs[i] * x[i];
-            weight = weight + weights[i] * x[i];
-        }
-        model.AddConstraint(weight >= 150.5);
-        model.SetObjective(OptimizationSense.Minimize, cost - 100000);
+        model.AddConstraint(Enumerable.Range(0, x.Length).Sum(i => weights[i] * x[i]) >= 150.5);
+        model.SetObjective(OptimizationSense.Minimize, Enumerable.Range(0, x.Length).Sum(i => costs[i] * x[i]) - 100000);
 
         var result = Solve(model, out _, 0.05);
 
