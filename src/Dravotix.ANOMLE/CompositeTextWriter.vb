@@ -38,6 +38,11 @@ Public Class CompositeTextWriter
 			child.WriteLine(value)
 		Next
 	End Sub
+	Public Overrides Sub Flush()
+		For Each child As System.IO.TextWriter In mChildren
+			child.Flush()
+		Next
+	End Sub
 	Protected Overrides Sub Dispose(ByVal disposing As Boolean)
 		If disposing Then
 			For Each child As System.IO.TextWriter In mChildren
