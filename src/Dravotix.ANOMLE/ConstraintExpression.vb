@@ -51,10 +51,11 @@ Public Class ConstraintExpression
     ' If the comparison senses are not equivalent or flipped, there is no equivalence
     If (Me.Sense = ComparisonSense.Equal) = (Not expr.Sense = ComparisonSense.Equal) Then Return False
 
-    ' Matching senses compare each side with the same side. Two inequalities of different sense
-    ' compare crossed, so x <= y matches y >= x.
+    ' Matching senses compare each side with the same side; two equalities may also compare crossed.
+    ' Two inequalities of different sense compare crossed, so x <= y matches y >= x.
     If Me.Sense = expr.Sense Then
-      Return Me.LeftExpression.IsEquivalent(expr.LeftExpression) AndAlso Me.RightExpression.IsEquivalent(expr.RightExpression)
+      Return (Me.LeftExpression.IsEquivalent(expr.LeftExpression) AndAlso Me.RightExpression.IsEquivalent(expr.RightExpression)) _
+        OrElse (Me.Sense = ComparisonSense.Equal AndAlso Me.LeftExpression.IsEquivalent(expr.RightExpression) AndAlso Me.RightExpression.IsEquivalent(expr.LeftExpression))
     Else
       Return Me.LeftExpression.IsEquivalent(expr.RightExpression) AndAlso Me.RightExpression.IsEquivalent(expr.LeftExpression)
     End If
