@@ -62,7 +62,10 @@ Public Module ConversionHelper
     End Function
 
     Private Function TryConvert(target_type As Type, ByRef arg As Object) As Boolean
-        ' arg must not be Nothing. GetType on it would throw.
+        ' Nothing is passed through as is; GetType on it would throw.
+        If arg Is Nothing Then
+            Return True
+        End If
         If target_type.IsAssignableFrom(arg.GetType()) Then
             Return True ' No conversion necesary
         End If
@@ -180,7 +183,8 @@ Public Module ConversionHelper
                 Return New TypeConstructor(type, best_ctor)
             End If
 
-            Dim props = type.GetProperties()
+            Dim props = type.GetProperties().Where(
+                Function(p) p.CanWrite AndAlso p.GetIndexParameters().Length = 0).ToArray()
             If props.Length > 0 Then
                 Return New TypeConstructor(type, props)
             End If
