@@ -10,6 +10,7 @@ Public Class GapStatsMonitor
     Dim _latestGap As Double
     Dim _latestSolverGap As Double
     Dim _gapStatsFile As StreamWriter
+    Private ReadOnly _gapFileLock As New Object()
     Dim mPhaseStartTime As Date = Nothing
 
 #Region "Properties"
@@ -159,34 +160,38 @@ Public Class GapStatsMonitor
 
     Private Sub WriteToGapStatsFile()
         ' Rows are written only after the file is open and RunStarting has set the start time.
-        If _gapStatsFile IsNot Nothing AndAlso
-            mPhaseStartTime <> Nothing Then
+        SyncLock _gapFileLock
+            If _gapStatsFile IsNot Nothing AndAlso
+                mPhaseStartTime <> Nothing Then
 
-            Dim secondsSinceStart As Long
-            ' Integer division truncates, e.g. 2.9 s elapsed is logged as 2.
-            secondsSinceStart = (Date.Now - mPhaseStartTime).Ticks \ TimeSpan.TicksPerSecond
+                Dim secondsSinceStart As Long
+                ' Integer division truncates, e.g. 2.9 s elapsed is logged as 2.
+                secondsSinceStart = (Date.Now - mPhaseStartTime).Ticks \ TimeSpan.TicksPerSecond
 
-            Dim vMem = Process.GetCurrentProcess().VirtualMemorySize64
-            Dim ws = Process.GetCurrentProcess().WorkingSet64
+                Dim vMem = Process.GetCurrentProcess().VirtualMemorySize64
+                Dim ws = Process.GetCurrentProcess().WorkingSet64
 
-            With _gapStatsFile
-                ' Columns are elapsed seconds, the reported gap and the solver gap to seven
-                ' decimals, then the two scaled memory figures.
-                .WriteLine("{0:d}, {1:f7}, {2:f7}, {3}, {4}",
-                       secondsSinceStart,
-                       _latestGap,
-                       _latestSolverGap,
-                       vMem * 9.31322574615478515625E-10,
-                       ws * 9.31322574615478515625E-10)
-            End With
-        End If
+                With _gapStatsFile
+                    ' Columns are elapsed seconds, the reported gap and the solver gap to seven
+                    ' decimals, then the two scaled memory figures.
+                    .WriteLine("{0:d}, {1:f7}, {2:f7}, {3}, {4}",
+                           secondsSinceStart,
+                           _latestGap,
+                           _latestSolverGap,
+                           vMem * 9.31322574615478515625E-10,
+                           ws * 9.31322574615478515625E-10)
+                End With
+            End If
+        End SyncLock
     End Sub
 
     Private Sub CloseGapStatFile()
-        If _gapStatsFile IsNot Nothing Then
-            _gapStatsFile.Close()
-            _gapStatsFile = Nothing
-        End If
+        SyncLock _gapFileLock
+            If _gapStatsFile IsNot Nothing Then
+                _gapStatsFile.Close()
+                _gapStatsFile = Nothing
+            End If
+        End SyncLock
     End Sub
 
     Private Sub OnOptimizerUpdate(sender As IOptimizationStatusReporter,
