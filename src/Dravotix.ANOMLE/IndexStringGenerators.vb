@@ -95,7 +95,7 @@ Public Module IndexStringGenerators
 
       Public Sub New(ByVal type As Type)
         ' Anything real?
-        If type Is GetType(Integer) Then
+        If type Is GetType(Integer) OrElse type Is GetType(UInteger) Then
           _printSelf = True
           Return
         End If
@@ -140,7 +140,7 @@ Public Module IndexStringGenerators
           Dim sb As New StringBuilder()
           For i As Integer = 0 To _props.Length - 1
             Dim val = _props(i).GetValue(obj)
-            Dim toappend As String = If(_propGenerators(i) IsNot Nothing,
+            Dim toappend As String = If(_propGenerators(i) IsNot Nothing AndAlso val IsNot Nothing,
                          _propGenerators(i).MakeIndexString(val),
                          If(val IsNot Nothing, "#" & val.ToString(), ""))
             ' A Nothing member gives an empty piece and adds no "#", so it leaves no trace in
@@ -152,7 +152,7 @@ Public Module IndexStringGenerators
 
           For i As Integer = 0 To _fields.Length - 1
             Dim val = _fields(i).GetValue(obj)
-            Dim toappend As String = If(_fieldGenerators(i) IsNot Nothing,
+            Dim toappend As String = If(_fieldGenerators(i) IsNot Nothing AndAlso val IsNot Nothing,
                          _fieldGenerators(i).MakeIndexString(val),
                          If(val IsNot Nothing, "#" & val.ToString(), ""))
             If Not String.IsNullOrEmpty(toappend) Then
@@ -208,7 +208,7 @@ Public Module IndexStringGenerators
   Public Function Sequential(Of T)(Optional ByVal start As Integer = 0) As Func(Of T, String)
     ' The count keeps the last value below Int32.MaxValue. A start of 0 yields #0 through
     ' #2147483646.
-    Dim cnt As IEnumerator(Of Integer) = Enumerable.Range(start, Int32.MaxValue - start).GetEnumerator()
+    Dim cnt As IEnumerator(Of Integer) = Enumerable.Range(start, CInt(Math.Min(CLng(Int32.MaxValue) - start, CLng(Int32.MaxValue)))).GetEnumerator()
     ' The enumerator is captured, so each call advances one shared counter. Separate Sequential
     ' calls count independently. Once the counter runs out, every call gives "#err".
     Return CType(Function(obj) If(cnt.MoveNext(), String.Format("#{0}", cnt.Current), "#err"), Func(Of T, String))
