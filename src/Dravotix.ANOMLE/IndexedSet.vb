@@ -4,17 +4,17 @@ Option Strict On
 ''' </summary>
 Public Class IndexedSet
     Public Shared Function Create(Of KeyT, T)(index As IEnumerable(Of KeyT)) As IndexedSet(Of KeyT, T)
-        Return New IndexedSet(Of KeyT, T)(index)
+        Return New IndexedSet(Of KeyT, T)(index.Cast(Of Object)())
     End Function
 
 
     Public Shared Function OfDoubles(Of KeyT)(index As IEnumerable(Of KeyT)) As IndexedSet(Of KeyT, Double)
-        Return New IndexedSet(Of KeyT, Double)(index)
+        Return New IndexedSet(Of KeyT, Double)(index.Cast(Of Object)())
     End Function
 
 
     Public Shared Function OfIntegers(Of KeyT)(index As IEnumerable(Of KeyT)) As IndexedSet(Of KeyT, Integer)
-        Return New IndexedSet(Of KeyT, Integer)(index)
+        Return New IndexedSet(Of KeyT, Integer)(index.Cast(Of Object)())
     End Function
 End Class
 
