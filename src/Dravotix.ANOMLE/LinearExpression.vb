@@ -35,6 +35,10 @@ Public Class LinearExpression
     Public Shared Operator +(ByVal expr1 As LinearExpression, ByVal expr2 As LinearExpression) As LinearExpression
         ' Operators modify and return an operand instead of building a new expression. After c = a
         ' + b, c Is a and a now includes b, so reusing a afterwards sees the change.
+        If expr1 Is expr2 Then
+            expr1.ScaleByFactor(2.0)
+            Return expr1
+        End If
         expr1.AddExpression(expr2)
         Return expr1
     End Operator
@@ -62,6 +66,10 @@ Public Class LinearExpression
     '                          EXPR   EXPR
     Public Shared Operator -(ByVal expr1 As LinearExpression, ByVal expr2 As LinearExpression) As LinearExpression
         ' expr2 is negated in place and stays negated: after a - b, b holds -b.
+        If expr1 Is expr2 Then
+            expr1.ScaleByFactor(0.0)
+            Return expr1
+        End If
         expr2.ScaleByFactor(-1.0)
         expr1.AddExpression(expr2)
         Return expr1
