@@ -222,7 +222,7 @@ Public Class Model
     AddVars(into, name, domain, index, Function(a As T1, b As T2) (lower_bound), upper_bound, suffix_generator)
   End Sub
 
-  Public Sub AddVars(Of T1, T2, IndexT)(into As IndexedSet(Of T1, T2, DecisionVariable), name As String, index As IEnumerable(Of IndexT), domain As DecisionDomain,
+  Public Sub AddVars(Of T1, T2, IndexT)(into As IndexedSet(Of T1, T2, DecisionVariable), name As String, domain As DecisionDomain, index As IEnumerable(Of IndexT),
                                        lower_bound As Func(Of T1, T2, Double), Optional upper_bound As Double = Double.MaxValue,
                                        Optional suffix_generator As Func(Of Tuple(Of T1, T2), String) = Nothing)
     AddVars(into, name, domain, index, lower_bound, Function(a As T1, b As T2) (upper_bound), suffix_generator)
