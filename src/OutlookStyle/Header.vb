@@ -194,6 +194,7 @@ Public Class Header
          GradientMode)
 
         pevent.Graphics.FillRectangle(myBrush, rec)
+        myBrush.Dispose()
 
     End Sub
 
