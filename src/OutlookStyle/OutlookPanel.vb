@@ -218,10 +218,10 @@ Partial Public Class OutlookPanel
     <Category("Outlook Panel")> _
     Public Property SelectedIndex() As Integer
 		Get
-			If miSelectedButton >= Me.Controls.Count Then
-				miSelectedButton = Me.Controls.Count
-			ElseIf Me.Controls.Count = 0 Then
-				miSelectedButton = -1
+			If Me.Controls.Count = 0 Then
+				Return -1
+			ElseIf miSelectedButton >= Me.Controls.Count Then
+				miSelectedButton = Me.Controls.Count - 1
 			End If
 			Return miSelectedButton
 		End Get
@@ -473,7 +473,9 @@ Partial Public Class OutlookPanel
                     moImageRec.X = moButton.moButtonRec.X + Math.Floor((miSmallBWidth / 2) - (moImageRec.Width / 2))
                     moImageRec.Y = moButton.moButtonRec.Y + Math.Floor((miButtonHeight / 2) - (moImageRec.Width / 2) - 1)
                 End If
-                e.Graphics.DrawImage(moButton.Image.ToBitmap(), moImageRec)
+                Using moImage As Bitmap = moButton.Image.ToBitmap()
+                    e.Graphics.DrawImage(moImage, moImageRec)
+                End Using
 
             End If
         Next
@@ -573,6 +575,7 @@ Partial Public Class OutlookPanel
 			' effect.
 			maColors(0, 0) = ProfessionalColors.ToolStripGradientBegin
 			maColors(0, 1) = ProfessionalColors.ToolStripGradientEnd
+			maColors(0, 2) = ProfessionalColors.ToolStripGradientEnd
 
 			maColors(1, 0) = Color.FromArgb(255, 255, 220)
 			maColors(1, 1) = Color.FromArgb(247, 192, 91)
