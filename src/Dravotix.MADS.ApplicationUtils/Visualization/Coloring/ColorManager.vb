@@ -13,6 +13,12 @@ Namespace Visualization.Coloring
         Public Shared DefaultColor As Color = Color.Chocolate
 
         Public Sub Clear()
+            For Each provider In _standardColors
+                RemoveHandler provider.SolutionColorsChanged, AddressOf AfterSolutionColorsChanged
+            Next
+            For Each provider In _overrideColors
+                RemoveHandler provider.SolutionColorsChanged, AddressOf AfterSolutionColorsChanged
+            Next
             _standardColors.Clear()
             _overrideColors.Clear()
         End Sub
