@@ -75,7 +75,7 @@ Partial Public Class GurobiSolver : Implements ISolver
                 ' -1 leaves the branching choice to the solver.
                 _gModel.Parameters.VarBranch = -1
             Case MipVariableSelectionStrategy.PseudoreducedCosts
-                _gModel.Parameters.VarBranch = 2
+                _gModel.Parameters.VarBranch = 0
             Case MipVariableSelectionStrategy.MinimumInfeasibility
                 _gModel.Parameters.VarBranch = 1
             Case MipVariableSelectionStrategy.StrongBranching
