@@ -62,7 +62,7 @@ Partial Public Class GurobiSolver
                 ElseIf (value = OptimizationSense.Maximize) AndAlso (mReportingBound = Double.MinValue) Then
                     mReportingBound = Double.MaxValue
                 End If
-                mBestObjective = CDbl(If(value = OptimizationSense.Minimize, mBestObjective = Double.MaxValue, mBestObjective = Double.MinValue))
+                mBestObjective = If(value = OptimizationSense.Minimize, Double.MaxValue, Double.MinValue)
             End Set
         End Property
 
