@@ -551,9 +551,9 @@ Public Class SolutionScatterplot
             End If
 
             _dragSelecting = False
-            _dragSelCurrAbsPt = ChartPointToScreenPoint(e.AbsoluteLocation)
             Dim new_rect As Rectangle = ChartUtil.GetNormalizedRectangle(_dragSelCurrAbsPt, _dragSelInitAbsPt)
-            ControlPaint.DrawReversibleFrame(new_rect, Me.BackColor, FrameStyle.Dashed)
+            ControlPaint.DrawReversibleFrame(new_rect, chrtPlot.BackColor, FrameStyle.Dashed)
+            _dragSelCurrAbsPt = ChartPointToScreenPoint(e.AbsoluteLocation)
 
             ' Only an unchanged mouse position counts as a single click. Moving even one pixel
             ' turns this into a box selection.
@@ -743,10 +743,12 @@ Public Class SolutionScatterplot
                     Dim y_value As Double = chrtPlot.Points(MAIN_SERIES, solutionnum).Tag
 
 
-                    _MinVisibleX = Math.Min(x_value, _MinVisibleX)
-                    _MaxVisibleX = Math.Max(x_value, _MaxVisibleX)
-                    _MinVisibleY = Math.Min(y_value, _MinVisibleY)
-                    _MaxVisibleY = Math.Max(y_value, _MaxVisibleY)
+                    If x_value <> Chart.Hidden AndAlso y_value <> Chart.Hidden Then
+                        _MinVisibleX = Math.Min(x_value, _MinVisibleX)
+                        _MaxVisibleX = Math.Max(x_value, _MaxVisibleX)
+                        _MinVisibleY = Math.Min(y_value, _MinVisibleY)
+                        _MaxVisibleY = Math.Max(y_value, _MaxVisibleY)
+                    End If
                 End If
             Next
 
