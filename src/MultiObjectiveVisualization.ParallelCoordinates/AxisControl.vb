@@ -115,7 +115,7 @@ Partial Friend Class AxisControl
     End Sub
 
     Public Sub OnLineRemoved(l As Line)
-        myAxis.OnLineAdded(l)
+        myAxis.OnLineRemoved(l)
     End Sub
 
     Public Sub OnVertexChanged(l As Line)
