@@ -175,11 +175,11 @@ Partial Public Class ParallelCoordinateControl
             'if the axis is not already in the visible region of the control...
             If axiLeft < scrLeft OrElse axiRight > scrRight Then
 
-                Dim loc As Point = Me.panMain.AutoScrollPosition
+                Dim loc As New Point(-Me.panMain.AutoScrollPosition.X, -Me.panMain.AutoScrollPosition.Y)
                 If axiLeft < scrLeft Then
-                    loc.X = -axiLeft
+                    loc.X = axiLeft
                 ElseIf axiRight > scrRight Then
-                    loc.X = -(axiLeft + axisW - Me.panMain.Width)
+                    loc.X = axiLeft + axisW - Me.panMain.Width
                 End If
                 Me.panMain.AutoScrollPosition = loc
 
