@@ -705,8 +705,9 @@ Partial Public Class ParallelCoordinateControl
       Return False
     End If
     Dim rect As New RectangleF(0, 0, Me.Width, Me.Height)
-    Dim lgb As New System.Drawing.Drawing2D.LinearGradientBrush(rect, Me.SecondaryBackgroundColor, Me.BackColor, Drawing2D.LinearGradientMode.Vertical)
-    g.FillRectangle(lgb, rect)
+    Using lgb As New System.Drawing.Drawing2D.LinearGradientBrush(rect, Me.SecondaryBackgroundColor, Me.BackColor, Drawing2D.LinearGradientMode.Vertical)
+      g.FillRectangle(lgb, rect)
+    End Using
     Return True
   End Function
 
