@@ -195,13 +195,13 @@ Partial Public Class ParallelCoordinateControl
         End If
 
         Dim idx As Integer = forAxis.Index
-        Dim tpbm As Double = tp - bm
+        Dim tpbm As Double = If(tp <> bm, tp - bm, 1.0)
 
         Try
             For Each ln As Line In _allLines
                 ' pct is 1 at tp, which gives _gradColor1, and 0 at bm, which gives _gradColor2.
                 ' For example, pct 0.25 with R values 200 and 40 gives 50 + 30 = 80.
-                Dim pct As Double = (ln.Vertices(idx) - bm) / tpbm
+                Dim pct As Double = Math.Min(Math.Max((ln.Vertices(idx) - bm) / tpbm, 0.0), 1.0)
                 Dim invPct As Double = 1 - pct
 
                 ln.Color = Color.FromArgb(CByte(_gradColor1.R * pct + _gradColor2.R * invPct), _
@@ -381,6 +381,10 @@ Partial Public Class ParallelCoordinateControl
             End If
             'Move on to next axis
         Next
+
+        If idxLoAxis <> -1 AndAlso idxHiAxis = -1 Then
+            idxHiAxis = _axisConts.Count - 1
+        End If
 
         ' When no axis meets the box, both indices stay -1 and the overload returns 0.
         Return (SelectAllInBox(box, idxLoAxis, idxHiAxis))
@@ -741,6 +745,8 @@ Partial Public Class ParallelCoordinateControl
         Try
             ResetAllGridValues()
         Finally
+            RemoveHandler gridUpper.CellValueChanged, AddressOf gridUpper_CellValueChanged
+            RemoveHandler gridLower.CellValueChanged, AddressOf gridLower_CellValueChanged
             AddHandler gridUpper.CellValueChanged, AddressOf gridUpper_CellValueChanged
             AddHandler gridLower.CellValueChanged, AddressOf gridLower_CellValueChanged
         End Try
@@ -1025,6 +1031,7 @@ Partial Public Class ParallelCoordinateControl
 
         panAxes.Controls.Remove(acRem)
         _axisConts.RemoveAt(index)
+        acRem.Dispose()
 
         'Move subsequent axes to the left by the width of the removed axes.
         For c As Integer = index To _axisConts.Count - 1
