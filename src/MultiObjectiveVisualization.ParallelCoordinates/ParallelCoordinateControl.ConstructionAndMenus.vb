@@ -372,7 +372,7 @@ Partial Public Class ParallelCoordinateControl
                     Next
                 End If
                 If key Is Nothing Then 'to numeric
-                    val = Double.Parse(txt)
+                    val = Double.Parse(txt, Globalization.NumberStyles.Any)
                 Else
                     val = Double.Parse(key.ToString)
                 End If
@@ -492,14 +492,18 @@ Partial Public Class ParallelCoordinateControl
     End Sub
 #Region "ColorSchemeImages"
     Private Function CreateSolidIcon(ByVal solidColor As Color) As System.Drawing.Bitmap
-        Return Me.CreateIcon(New SolidBrush(solidColor))
+        Using b As New SolidBrush(solidColor)
+            Return Me.CreateIcon(b)
+        End Using
     End Function
     ''' <summary>
     ''' An angle of 90 runs the gradient downward: color1 at the top and color2 at the bottom of the
     ''' 16x16 icon.
     ''' </summary>
     Private Function CreateGradientIcon(ByVal color1 As Color, ByVal color2 As Color) As System.Drawing.Bitmap
-        Return Me.CreateIcon(New System.Drawing.Drawing2D.LinearGradientBrush(New Rectangle(0, 0, 16, 16), color1, color2, 90))
+        Using b As New System.Drawing.Drawing2D.LinearGradientBrush(New Rectangle(0, 0, 16, 16), color1, color2, 90)
+            Return Me.CreateIcon(b)
+        End Using
     End Function
     Private Function CreateIcon(ByVal usingBrush As Brush) As System.Drawing.Bitmap
         Dim val As New Bitmap(16, 16)
