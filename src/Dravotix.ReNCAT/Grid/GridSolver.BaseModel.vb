@@ -324,7 +324,7 @@ Namespace Grid
             ' switch flow.
             solver.AddConstraints(flowAcross.Keys.
                              Where(Function(st) st.Item1.Line1.Capacity_kW.HasValue AndAlso st.Item1.Line2.Capacity_kW.HasValue).
-                             Select(Function(st) CType(outFlow((st.Item1.Line1, st.Item1, st.Item2)), ExpressionTerm) - outFlow(st.Item1.Line2, st.Item1, st.Item2) = CType(flowAcross(st), ExpressionTerm)))
+                             Select(Function(st) CType(outFlow((st.Item1.Line1, st.Item1, st.Item2)), ExpressionTerm) - outFlow((st.Item1.Line2, st.Item1, st.Item2)) = CType(flowAcross(st), ExpressionTerm)))
 
             ' If Line2 has no capacity, nothing flows out of Line1 through this switch.
             solver.AddConstraints(swFromLine1Set.
