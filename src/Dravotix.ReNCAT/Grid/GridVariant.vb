@@ -77,7 +77,7 @@ Namespace Grid
                 ' Hardened lines share the set with the loop above, so a line in both lists is
                 ' saved once.
                 For Each line In subgrid.HardenedLines
-                    If _reconnectedNonCritLoads.Add(line) Then
+                    If _baseGrid.IsLineNonCriticalLoadDisconnected(line) AndAlso _reconnectedNonCritLoads.Add(line) Then
                         _myCostReductions += line.NonCriticalDisconnectCost
                     End If
                 Next
