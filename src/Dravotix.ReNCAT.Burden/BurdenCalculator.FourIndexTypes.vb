@@ -94,7 +94,7 @@ Public Class BurdenCalculator(Of FacilityT, FacilityCategoryT, PopulationBlockT,
     If (blockServiceWeights IsNot Nothing)
       For Each spair in _serviceToIndex
         If (blockServiceWeights.HasPerBlockWeightsForService(spair.Key))
-          Dim arr(_blockToIndex.Count) As Double
+          Dim arr(_blockToIndex.Count-1) As Double
           _blockServiceWeights(spair.Value) = arr
           For Each bpair In _blockToIndex
             arr(bpair.Value) = blockServiceWeights.GetBlockServiceWeight(bpair.Key,spair.Key)
@@ -273,7 +273,7 @@ Public Class BurdenCalculator(Of FacilityT, FacilityCategoryT, PopulationBlockT,
   ''' _serviceToIndex, with block and service weights still included in each entry.
   ''' </summary>
   Public Function GetBurdenDetail(facilityStates As IFacilityStatusProvider(Of FacilityT)) As BurdenDetail(Of PopulationBlockT, ServiceCategoryT) Implements IBurdenProvider(Of FacilityT, PopulationBlockT, ServiceCategoryT).GetBurdenDetail
-    Dim detail(_blockCount, _serviceCount) As Double
+    Dim detail(_blockCount-1, _serviceCount-1) As Double
     Dim scalingFactors = (
       From i In Enumerable.Range(0,_orderedFacilities.Count)
           Let scalingFactor = facilityStates.FacilityServiceScalingFactor(_orderedFacilities(i))
