@@ -47,6 +47,10 @@ Public Class BurdenDetail(Of PopulationBlockT, ServiceCategoryT)
             Return 0.0
         End If
 
+        If Me._blockPopulations(blockIndex) = 0.0 Then
+            Return 0.0
+        End If
+
         Dim blockServiceBurdenSum As Double = Enumerable.Range(0, _serviceToIndex.Count).Select(Function(s) _blockServiceBurdens(blockIndex, s)).Sum()
 
         ' Per-person burden for the block. For example, service burdens 30 and 10 with population
