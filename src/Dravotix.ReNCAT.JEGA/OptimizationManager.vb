@@ -245,8 +245,9 @@ Public Class OptimizationManager
                                 End Using
                             Catch ex As Exception
                                 ' Any failure ends here, including an option name that is missing
-                                ' from the OptionNames maps. The exception is neither rethrown nor
-                                ' logged; only success = False is reported.
+                                ' from the OptionNames maps. The exception is written to the trace
+                                ' output but not rethrown; only success = False is reported.
+                                System.Diagnostics.Trace.TraceError(ex.ToString())
                                 _activeEvaluator = Nothing
                                 OnOptimizationComplete(False)
                                 _running = False
