@@ -69,18 +69,15 @@ Public Class ApplicationSettings
                 liWinRight = CType(oRegistryKey.GetValue("WinRight"), Integer)
                 liWinBottom = CType(oRegistryKey.GetValue("WinBottom"), Integer)
                 lbMaximized = CType(oRegistryKey.GetValue("WinMaximized"), Boolean)
-                ' The union starts as an empty rectangle at the origin, so X and Y only move when
-                ' a screen lies left of or above it. Widths and heights are summed, e.g. two
-                ' 1920x1040 working areas give 3840 x 2080.
+                ' The union starts as the form's working area and grows to the smallest rectangle
+                ' holding every working area, e.g. two 1920x1040 working areas side by side give
+                ' 3840 x 1040.
                 Dim loScreenBound As Drawing.Rectangle = Screen.GetWorkingArea(moForm)
                 Dim loTotalBound As Drawing.Rectangle
-                loTotalBound = New Drawing.Rectangle()
+                loTotalBound = loScreenBound
                 For Each loScreen As Screen In Screen.AllScreens
                     loScreenBound = loScreen.WorkingArea
-                    If loScreenBound.X < loTotalBound.X Then loTotalBound.X = loScreenBound.X
-                    If loScreenBound.Y < loTotalBound.Y Then loTotalBound.Y = loScreenBound.Y
-                    loTotalBound.Width += loScreenBound.Width
-                    loTotalBound.Height += loScreenBound.Height
+                    loTotalBound = Drawing.Rectangle.Union(loTotalBound, loScreenBound)
                 Next
 
                 ' Test it...
@@ -92,6 +89,7 @@ Public Class ApplicationSettings
                     moForm.WindowState = FormWindowState.Maximized
                 End If
             End If
+            oRegistryKey.Close()
         End If
 
         If moMRUMenuItem IsNot Nothing Then
@@ -105,6 +103,7 @@ Public Class ApplicationSettings
                         moMRU.Add(CType(oRegistryKey.GetValue(lsKey), String))
                     End If
                 Next
+                oRegistryKey.Close()
             End If
             ' Only the first MaxItem entries are kept.
             If moMRU.Count > miMaxMRUItem Then moMRU.RemoveRange(miMaxMRUItem, moMRU.Count - miMaxMRUItem)
@@ -116,12 +115,12 @@ Public Class ApplicationSettings
     End Sub
     Public Sub MRUAddItem(ByVal sFilePath As String)
         msCurrentFile = sFilePath
-        ' The path is removed first so it moves to the top instead of appearing twice. When the
-        ' list is full, the last entry is dropped, e.g. with MaxItem 4 and four entries the fourth
+        ' The path is removed first so it moves to the top instead of appearing twice. Entries
+        ' beyond MaxItem are dropped from the end, e.g. with MaxItem 4 and four entries the fourth
         ' goes.
         moMRU.Remove(sFilePath)
-        If moMRU.Count = miMaxMRUItem Then moMRU.RemoveAt(moMRU.Count - 1)
         moMRU.Insert(0, sFilePath)
+        If moMRU.Count > miMaxMRUItem Then moMRU.RemoveRange(miMaxMRUItem, moMRU.Count - miMaxMRUItem)
         ReBuildMRUMenu()
     End Sub
     Public Sub MRURemoveItem(ByVal sFilePath As String)
@@ -139,14 +138,14 @@ Public Class ApplicationSettings
             ' Entries go right after the anchor item, which itself is hidden.
             liSIndex = moMRUMenuItem.GetCurrentParent.Items.IndexOf(moMRUMenuItem) + 1
             moMRUMenuItem.Visible = False
+            liEIndex = moMRUMenuItem.GetCurrentParent.Items.Count - 1
+            ' The loop runs backwards so RemoveAt does not shift items not yet visited.
+            For I = liEIndex To liSIndex Step -1
+                If moMRUMenuItem.GetCurrentParent.Items(I).Tag = "MRU" Then
+                    moMRUMenuItem.GetCurrentParent.Items.RemoveAt(I)
+                End If
+            Next
             If moMRU.Count >= 1 Then
-                liEIndex = moMRUMenuItem.GetCurrentParent.Items.Count - 1
-                ' The loop runs backwards so RemoveAt does not shift items not yet visited.
-                For I = liEIndex To liSIndex Step -1
-                    If moMRUMenuItem.GetCurrentParent.Items(I).Tag = "MRU" Then
-                        moMRUMenuItem.GetCurrentParent.Items.RemoveAt(I)
-                    End If
-                Next
 
                 For I = 0 To moMRU.Count - 1
                     oToolMenuItem = New ToolStripMenuItem
@@ -206,6 +205,7 @@ Public Class ApplicationSettings
                 oRegistryKey.SetValue("WinBottom", moForm.Bottom)
             End If
         End If
+        oRegistryKey.Close()
         If moMRUMenuItem IsNot Nothing Then
             ' Deleting and recreating the key drops entries from a longer earlier list. False
             ' means no error if the key is absent.
@@ -220,6 +220,7 @@ Public Class ApplicationSettings
                     loList.Add(moMRU.Item(I))
                 End If
             Next
+            oRegistryKey.Close()
         End If
     End Sub
 
