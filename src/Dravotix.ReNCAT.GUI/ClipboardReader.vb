@@ -25,7 +25,7 @@ Public Class ClipboardReader
         txtReader.SetDelimiters(vbTab)
         Dim fields = txtReader.ReadFields
         ' For a blank line ReadFields returns Nothing, which is still added. So clipboard text of
-        ' blank lines only gives rows but a ColumnCount of 0, and Empty stays False.
+        ' blank lines only gives rows but a ColumnCount of 0, and Empty then reports True.
         mRows.Add(fields)
         If fields IsNot Nothing AndAlso fields.Length > mColCount Then
           ' ColumnCount is the widest row. Cells past a shorter row's end read as Nothing.
@@ -52,7 +52,7 @@ Public Class ClipboardReader
 
   ReadOnly Property Empty As Boolean
     Get
-      Return RowCount < 1 And ColumnCount < 1
+      Return RowCount < 1 OrElse ColumnCount < 1
     End Get
   End Property
 

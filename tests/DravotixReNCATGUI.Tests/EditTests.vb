@@ -66,6 +66,11 @@ Public Class EditTests
         grid.Select(top, load, top, _main.Col(grid, "iPowerLines", "Capacity"), False)
         _main.Click("tsFillRight")
         Assert.Equal(7.5, _main.Table("iPowerLines").Rows(0)("Capacity"))
+
+        ' Blank lines on the clipboard paste nothing.
+        Clipboard.SetText(vbCrLf)
+        _main.Click("tsEditPaste")
+        Assert.Equal({"A", "B", Nothing, "A", "B", "A", "B"}, Names())
     End Sub
 
     ''' <summary>A key message as Mono's message loop handles it: shortcuts and mnemonics first, then the control.</summary>
