@@ -51,7 +51,7 @@ Public Class DBDataSetModelBuilder
 
 				Dim hardenCost As Decimal? = _
 						If(CType(line("HardenCost"), Boolean), _
-							CType(line("HardenCost"), Decimal), Nothing)
+							CType(line("HardenCost"), Decimal?), Nothing)
 
 				builder.AddPowerLine(CInt(line("ID")), _
 														 CStr(line("Name")), _
