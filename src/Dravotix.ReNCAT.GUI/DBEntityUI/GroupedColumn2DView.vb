@@ -159,6 +159,7 @@ Namespace DBEntityUI
                     Return False
                 End If
                 DbUtilities.Update(row, _rowTable.Columns("Name").Index, value)
+                Return True
             End If
             Dim master_row As DBRow = GetCellRow(r, c)
             ' Cells with no backing value row are not created here; the edit is refused with
