@@ -82,6 +82,7 @@ Namespace DBEntityUI
             Dim total_deps = 0
             Dim deps As New List(Of DBRow)
             For Each rkey In rkeys
+                deps.Clear()
                 _table.Lookups(CInt(rkey)).CanRowBeDeleted(deps, 0)
                 total_deps += deps.Count
             Next
@@ -297,7 +298,7 @@ Namespace DBEntityUI
         Public Function Compare(x As Object, y As Object) As Integer Implements System.Collections.IComparer.Compare
             Dim xrow = _table.Lookups(CInt(x))
             Dim yrow = _table.Lookups(CInt(y))
-            Return CInt(CDbl(xrow(_columnName)) - CDbl(yrow(_columnName)))
+            Return CDbl(xrow(_columnName)).CompareTo(CDbl(yrow(_columnName)))
         End Function
     End Class
 
