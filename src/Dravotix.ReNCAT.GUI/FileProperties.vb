@@ -2,14 +2,14 @@ Public Class FileProperties
 
 #Region "Declarations"
 
-    Private Declare Function ShellExecuteEx Lib "shell32.dll" (ByRef s As SHELLEXECUTEINFO) As Integer
+    Private Declare Unicode Function ShellExecuteEx Lib "shell32.dll" (ByRef s As SHELLEXECUTEINFO) As Integer
 
     Private Const SW_SHOW As Integer = &H5
     Private Const SEE_MASK_INVOKEIDLIST As Integer = &HC
     'http://msdn.microsoft.com/en-us/library/windows/desktop/bb759784(v=vs.85).aspx
     'http://www.vbforums.com/showthread.php?112513-VB6-Showing-File-Properties
 
-    Private Structure SHELLEXECUTEINFO
+    <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential, CharSet:=Runtime.InteropServices.CharSet.Unicode)> Private Structure SHELLEXECUTEINFO
         ''' <summary>
         ''' Fields are marshalled in declaration order, so they must keep the native structure's
         ''' order.
@@ -22,12 +22,12 @@ Public Class FileProperties
         Public lpParameters As String
         Public lpDirectory As String
         Public nShow As Integer
-        Public hInstApp As Integer
+        Public hInstApp As IntPtr
         Public lpIDList As IntPtr
         Public lpClass As String
         Public hkeyClass As IntPtr
         Public dwHotKey As Integer
-        Public hIcon As Integer
+        Public hIcon As IntPtr
         Public hProcess As IntPtr
     End Structure
 
