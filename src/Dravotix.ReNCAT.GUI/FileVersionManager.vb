@@ -101,10 +101,10 @@ Public MustInherit Class FileVersionManager
 
 
     Protected Function RenameTable(ByRef oCon As OleDbConnection, ByVal sOldName As String, ByVal sNewName As String, Optional ByVal nDelay As Integer = 30) As Boolean
+        Dim oADOCon As ADODB.Connection = New ADODB.Connection()
         Try
             Dim m_oADOXCat As ADOX.Catalog
             Dim m_oADOXTable As ADOX.Table
-            Dim oADOCon As ADODB.Connection = New ADODB.Connection()
             ' ADOX needs an ADODB connection, so a second connection is opened on the same
             ' file.
             oADOCon.Open(oCon.ConnectionString)
@@ -124,6 +124,7 @@ Public MustInherit Class FileVersionManager
             oCon.Close()
             oCon.Open()
         Catch ex As Exception
+            If oADOCon.State = ADODB.ObjectStateEnum.adStateOpen Then oADOCon.Close()
             Return False
         End Try
 
@@ -131,9 +132,9 @@ Public MustInherit Class FileVersionManager
     End Function
 
     Protected Function RenameColumn(ByRef oCon As OleDbConnection, ByVal sTable As String, ByVal sOldName As String, ByVal sNewName As String, Optional ByVal nDelay As Integer = 30) As Boolean
+        Dim oADOCon As ADODB.Connection = New ADODB.Connection
         Try
             Dim m_oADOXCat As ADOX.Catalog
-            Dim oADOCon As ADODB.Connection = New ADODB.Connection
             oADOCon.Open(oCon.ConnectionString)
             ' Open the catalog using the ADODB connection object
             m_oADOXCat = New ADOX.Catalog()
@@ -151,6 +152,7 @@ Public MustInherit Class FileVersionManager
             oCon.Close()
             oCon.Open()
         Catch ex As Exception
+            If oADOCon IsNot Nothing AndAlso oADOCon.State = ADODB.ObjectStateEnum.adStateOpen Then oADOCon.Close()
             Return False
         End Try
 
@@ -162,8 +164,11 @@ Public MustInherit Class FileVersionManager
             ' The column is rebuilt as a nullable LONG whatever its former type, and its data
             ' is copied before the original is dropped. Failed statements return False rather
             ' than throwing, so the Catch only sees other errors.
-            ExecuteSQL(cnxn, "ALTER TABLE " & table_name & " ADD COLUMN TemptEmp LONG NULL", 20)
-            ExecuteSQL(cnxn, "UPDATE " & table_name & " SET TemptEmp=" & col_name, 20)
+            If Not ExecuteSQL(cnxn, "ALTER TABLE " & table_name & " ADD COLUMN TemptEmp LONG NULL", 20) Then Return False
+            If Not ExecuteSQL(cnxn, "UPDATE " & table_name & " SET TemptEmp=" & col_name, 20) Then
+                ExecuteSQL(cnxn, "ALTER TABLE " & table_name & " DROP COLUMN TemptEmp", 20)
+                Return False
+            End If
             ExecuteSQL(cnxn, "ALTER TABLE " & table_name & " DROP COLUMN " & col_name, 20)
             RenameColumn(cnxn, table_name, "TemptEmp", col_name)
         Catch ex As Exception
@@ -258,8 +263,8 @@ Public MustInherit Class FileVersionManager
         ' call.
         _sWarning = ""
 
+        Dim dbConnection As OleDbConnection = New OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;data source=" & _sFilePath)
         Try
-            Dim dbConnection As OleDbConnection = New OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;data source=" & _sFilePath)
             dbConnection.Open()
             Dim m_oConCmd As OleDbCommand = dbConnection.CreateCommand()
             m_oConCmd.CommandText = "SELECT * FROM DatabaseVersionInfo"
@@ -278,6 +283,7 @@ Public MustInherit Class FileVersionManager
             mdr.Close()
             dbConnection.Close()
         Catch ex As OleDbException
+            dbConnection.Close()
             _bValid = False
             _sWarning = String.Format("Unable to recognize file format of '{0}'.", _sFilePath)
             Return eVersionStatus.InvalidVersion
@@ -332,12 +338,16 @@ Public MustInherit Class FileVersionManager
     End Function
 
     Public Function UpdateFileVersion(ByVal sFile As String) As Boolean
+        Dim dbConnection As OleDbConnection = Nothing
         Try
-            Dim dbConnection As OleDbConnection = New OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;data source=" & sFile)
+            dbConnection = New OleDbConnection("provider=Microsoft.ACE.OLEDB.12.0;data source=" & sFile)
             dbConnection.Open()
 
             ' Perform the file modifications
-            PerformFileModifications(dbConnection)
+            If Not PerformFileModifications(dbConnection) Then
+                _bValid = False
+                Return False
+            End If
             ' This stamp must equal the current version built in CheckFileVersion, 2.2.3. If
             ' the two differ, an upgraded file is reported again as needing an update, or as
             ' coming from a newer release.
@@ -359,6 +369,8 @@ Public MustInherit Class FileVersionManager
         Catch ex As OleDbException
             _bValid = False
             Return False
+        Finally
+            If dbConnection IsNot Nothing Then dbConnection.Dispose()
         End Try
         System.GC.Collect()
         Return True

@@ -17,7 +17,11 @@ namespace ADODB
             Inner?.Dispose();
             Inner = null;
         }
+
+        public ObjectStateEnum State => Inner == null ? ObjectStateEnum.adStateClosed : ObjectStateEnum.adStateOpen;
     }
+
+    public enum ObjectStateEnum { adStateClosed = 0, adStateOpen = 1 }
 }
 
 namespace ADOX
