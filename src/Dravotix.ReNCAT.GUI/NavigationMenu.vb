@@ -269,7 +269,7 @@ Public Class NavigationMenu
     ''' <param name="e"></param>
     Private Sub OnScreenClosed(sender As UIForm, e As FormClosingEventArgs)
         ' Determine which screen this is so we can clean up the map
-        If (_formToRowMap.ContainsKey(sender)) Then
+        If (Not e.Cancel AndAlso _formToRowMap.ContainsKey(sender)) Then
             ' Get the menu item ID
             Dim row As Integer = _formToRowMap.Item(sender)
             ' Set the form to the row form in the menu
@@ -481,11 +481,11 @@ Public Class NavigationMenu
         Dim level As Integer = If(Rows(rowIndex).IsNode, Rows(rowIndex).Node.Level, 0)
         If (level > 0) Then
             ' The loop walks upward and stops at row 1, never reaching the hidden row 0. Each time
-            ' it finds an earlier node at the current level, it expands that node and moves one
-            ' level up.
+            ' it finds an earlier node one level above the current level, it expands that node and
+            ' moves one level up.
             For index As Integer = rowIndex - 1 To 1 Step -1
                 If (Rows(index).IsNode) Then
-                    If (Rows(index).Node.Level = level) Then
+                    If (Rows(index).Node.Level = level - 1) Then
                         ' Found the next level up so this should be visible after the expanded
                         Rows(index).Node.EnsureVisible()
                         Rows(index).Node.Expanded = True
