@@ -121,7 +121,7 @@ Public Class OptimizationManager
         ' Blocks the calling thread until the whole run ends, including storing solutions, with no
         ' progress reporting and no cancellation. A failure surfaces from Wait as an
         ' AggregateException.
-        Dim t = RunOptimizationAsync(dataSet, results, Nothing, Nothing)
+        Dim t = Task.Run(Function() RunOptimizationAsync(dataSet, results, Nothing, Nothing))
         t.Wait()
         Return t.Result
     End Function
