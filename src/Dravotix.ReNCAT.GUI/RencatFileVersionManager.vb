@@ -106,50 +106,44 @@ Public Class RencatFileVersionManager : Inherits FileVersionManager
 
             ' For each grid, Cost is the summed new generation cost of its subgrids, plus the
             ' DisconnectCost of its disconnected facilities and non-critical lines, plus each
-            ' switch's ClosedCost or OpenCost by state. For example, 100 + 20 + 5 + 3 = 128. Every
-            ' join is inner, so a grid with no subgrids, no disconnected facilities, no
-            ' disconnected lines or no switch states gets no TempTable row.
+            ' switch's ClosedCost or OpenCost by state. For example, 100 + 20 + 5 + 3 = 128. A grid
+            ' with no subgrids gets no TempTable row; missing facility, line or switch costs count
+            ' as zero.
             Dim groupByQuery =
             "
-SELECT C.GridID as GridID, GenCost+FacilityCost+LineCost+SwitchCost as Cost
+SELECT SG.ParentGridID as GridID, GenCost+IIF(FacilityCost IS NULL, 0, FacilityCost)+IIF(LineCost IS NULL, 0, LineCost)+IIF(SwitchCost IS NULL, 0, SwitchCost) as Cost
 INTO TempTable
-FROM (
+FROM (((
 	SELECT SG.ParentGridID, SUM(SG.NewGenerationCost) as GenCost
 	FROM oSubGrids as SG
 	GROUP BY SG.ParentGridID
 ) as SG
-INNER JOIN (
-	SELECT FC.GridID, FacilityCost, LineCost, SwitchCost
-	FROM (
-		SELECT FC.GridID, SUM(DisconnectCost) as FacilityCost
-		FROM oGridFacilityConnection as FC
-		INNER JOIN iFacilities as F
-		ON FC.FacilityID = F.ID
-		WHERE FC.IsDisconnected = TRUE
-		GROUP BY FC.GridID
-	) as FC
-	INNER JOIN (
-		SELECT SC.GridID as GridID, LineCost, SwitchCost
-		FROM (
-			SELECT NC.GridID, SUM(DisconnectCost) as LineCost
-			FROM oGridNonCriticalConnection as NC
-			INNER JOIN iPowerLines as L
-			ON NC.LineID = L.ID
-			WHERE NC.IsDisconnected = TRUE
-			GROUP BY NC.GridID
-		) AS NC
-		INNER JOIN (
-			SELECT SS.GridID, SUM(IIF(SS.IsClosed=TRUE, Sw.ClosedCost, Sw.OpenCost)) as SwitchCost
-			FROM oGridSimpleSwitchStates as SS
-			INNER JOIN iSimpleSwitches as Sw
-			ON SS.SwitchID = Sw.ID
-			GROUP BY SS.GridID
-		) AS SC
-		ON SC.GridID = NC.GridID
-	) as SNC
-	ON FC.GridID = SNC.GridID
-) as C
-ON SG.ParentGridID = C.GridID
+LEFT JOIN (
+	SELECT FC.GridID, SUM(DisconnectCost) as FacilityCost
+	FROM oGridFacilityConnection as FC
+	INNER JOIN iFacilities as F
+	ON FC.FacilityID = F.ID
+	WHERE FC.IsDisconnected = TRUE
+	GROUP BY FC.GridID
+) as FC
+ON SG.ParentGridID = FC.GridID)
+LEFT JOIN (
+	SELECT NC.GridID, SUM(DisconnectCost) as LineCost
+	FROM oGridNonCriticalConnection as NC
+	INNER JOIN iPowerLines as L
+	ON NC.LineID = L.ID
+	WHERE NC.IsDisconnected = TRUE
+	GROUP BY NC.GridID
+) AS NC
+ON SG.ParentGridID = NC.GridID)
+LEFT JOIN (
+	SELECT SS.GridID, SUM(IIF(SS.IsClosed=TRUE, Sw.ClosedCost, Sw.OpenCost)) as SwitchCost
+	FROM oGridSimpleSwitchStates as SS
+	INNER JOIN iSimpleSwitches as Sw
+	ON SS.SwitchID = Sw.ID
+	GROUP BY SS.GridID
+) AS SC
+ON SG.ParentGridID = SC.GridID
 "
 Me.ExecuteSQL(dbConnection, groupByQuery, 20)
             ' Only solutions whose grid has a TempTable row receive a Cost. Other solutions are
