@@ -27,9 +27,11 @@ Public Class RowToColStringMap
 
 		Public Function Compare(x As Integer, y As Integer) As Integer Implements IComparer(Of Integer).Compare
 			If mUseSortOrder Then
-				' Two rows with the same SortOrder compare as equal, so SortOrder values must
-				' be unique for the sorted copy to be built.
-				Return CInt(mLookups(x)("SortOrder")).CompareTo(CInt(mLookups(y)("SortOrder")))
+				' Two rows with the same SortOrder are ordered by row key, so distinct keys
+				' never compare as equal.
+				Dim result As Integer = CInt(mLookups(x)("SortOrder")).CompareTo(CInt(mLookups(y)("SortOrder")))
+				If result = 0 Then result = x.CompareTo(y)
+				Return result
 			Else
 				Return x.CompareTo(y)
 			End If
