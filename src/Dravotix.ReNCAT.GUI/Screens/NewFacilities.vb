@@ -16,13 +16,16 @@ Public Module NewFacilities
         view.AddNonStandardOperation("Remove Flooding Level Set",
                                      "Remove a new set of flooding levels",
                                      AddressOf RemoveFloodingLevelSet)
-        AddHandler dataSet.Tables("iFloodingScenarios").RowUpdated,
+        Dim onScenarioRowUpdated As DBEngine.DBTable.RowUpdatedEventHandler =
             Sub(sender, e) OnFloodScenarioRowChanged(sender, e, view)
+        AddHandler dataSet.Tables("iFloodingScenarios").RowUpdated, onScenarioRowUpdated
 
         Dim form As New frmDoubleEntityGrid(categoryView, view)
         form.AddLeftSelectionFilter(view, view.GetColumn("FacilityCategoryID").Key)
         form.Text = "Facilities"
         AddHandler form.FormClosed, AddressOf OnFormClosed
+        AddHandler form.FormClosed,
+            Sub(s, e) RemoveHandler dataSet.Tables("iFloodingScenarios").RowUpdated, onScenarioRowUpdated
         Return form
     End Function
 
@@ -53,8 +56,8 @@ Public Module NewFacilities
     End Sub
 
     Private Sub OnFormClosed(sender As Object, e As FormClosedEventArgs)
-        ' This detaches only the FormClosed handler. The RowUpdated lambda stays attached to the
-        ' scenario table.
+        ' This detaches only the FormClosed handler. The RowUpdated handler is detached by the
+        ' separate FormClosed handler added in CreateForm.
         RemoveHandler DirectCast(sender, Form).FormClosed, AddressOf OnFormClosed
     End Sub
 End Module
