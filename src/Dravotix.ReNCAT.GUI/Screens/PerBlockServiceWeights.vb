@@ -107,10 +107,12 @@ Friend Module PerBlockServiceWeights
             If value Is Nothing Then
                 If weightRow IsNot Nothing Then
                     weightRow.DeleteRow()
-                    ' The cached keys are kept, so a later lookup of this cell returns Nothing
-                    ' without scanning.
+                    ' The cached keys are cleared too, so a later lookup of this cell scans the
+                    ' table and finds a row that undo has restored.
                     If weightRow Is _cachedRow Then
                         _cachedRow = Nothing
+                        _cachedBlockID = -1
+                        _cachedServiceID = -1
                     End If
                 End If
             Else
