@@ -78,4 +78,17 @@ Public Class ViewTests
         Dim name = _main.Col(right, "iFacilities", "Name")
         Assert.Equal({"FA"}, Enumerable.Range(right.Rows.Fixed, right.Rows.Count - right.Rows.Fixed).Select(Function(r) CStr(right(r, name))))
     End Sub
+
+    <Fact>
+    Public Sub TheFacilityDamageScreenListsTheFacilitiesOfANonGridCategory()
+        _main.NewFile()
+        Dim screen = DirectCast(_main.OpenScreen("Non-Grid Facilities"), frmDoubleEntityGrid)
+        _main.AddRow(screen.LeftGrid, "iFacilityCategories", "Name", "Shelters")
+        For Each shelter In {"N1", "N2"}
+            _main.AddRow(screen.Grid, "iNonGridFacilities", "Name", shelter)
+        Next
+        Dim damage = _main.OpenScreen("Facility Damage").Grid
+        Dim name = Enumerable.Range(damage.Cols.Fixed, damage.Cols.Count - damage.Cols.Fixed).First(Function(c) damage.Cols(c).Visible)
+        Assert.Equal({"N1", "N2"}, Enumerable.Range(damage.Rows.Fixed, damage.Rows.Count - damage.Rows.Fixed).Select(Function(r) CStr(damage(r, name))))
+    End Sub
 End Class

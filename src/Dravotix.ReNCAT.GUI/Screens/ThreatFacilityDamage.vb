@@ -132,6 +132,7 @@ Module ThreatFacilityDamage
                     _activeFacilityTable = _gridFacilityTable
                     _activeDamageTable = _gridDamageTable
                 End If
+                SortingComparer = New Dravotix.ReNCAT.GUI.DBEntityUI.FieldRowComparer(_activeFacilityTable, "SortOrder")
 
                 Return DbUtilities.ActiveRows(_activeFacilityTable) _
                     .Where(Function(row) PassesAllFilters(row("ID"))) _
