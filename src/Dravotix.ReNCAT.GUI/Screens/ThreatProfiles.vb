@@ -241,6 +241,11 @@ Friend Module ThreatProfiles
                     OnEntityDeleted(rkey)
             End Select
         End Sub
+
+        Private Sub OnExclusionModified(sender As Object, e As DBEngine.DBRowUpdateEventArgs) Handles _exclusionTable.RowUpdated
+            ' Any change to an exclusion row refreshes the checkbox cell it pairs.
+            OnCellModified(e.Row("FacilityID"), e.Row("ThreatProfileID"))
+        End Sub
     End Class
 
 End Module
