@@ -44,6 +44,7 @@ Public Class Style
 
     g.FillRectangle(gb, rect)
     gb.Dispose()
+    g.Dispose()
 
     Return image
   End Function
