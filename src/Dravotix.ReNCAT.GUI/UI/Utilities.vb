@@ -40,9 +40,10 @@ Namespace UI
 		''' Open the "add multiple [entity names]" dialog and return the number of entities to add
 		''' </summary>
 		Public Function GetMultiEntityAddCount(entity_name_plural As String) As Integer
-			Dim dlg As New frmAddMultiple(entity_name_plural)
-			dlg.ShowDialog(TopLevelForm)
-			Return dlg.NumberToAdd
+			Using dlg As New frmAddMultiple(entity_name_plural)
+				dlg.ShowDialog(TopLevelForm)
+				Return dlg.NumberToAdd
+			End Using
 		End Function
 	End Module
 End Namespace
