@@ -2,8 +2,8 @@ Module Util
 
 	Public Function FormatTimeSpan(ByVal span As TimeSpan) As String
 		' Hours appear only when nonzero: 1h 5m 9s gives "1:05:09", and 5m 9s gives "05:09".
-		If span.Hours > 0 Then
-			Return span.ToString("h\:mm\:ss")
+		If span.TotalHours >= 1 Then
+			Return CLng(Math.Floor(span.TotalHours)).ToString() & span.ToString("\:mm\:ss")
 		Else
 			Return span.ToString("mm\:ss")
 		End If
