@@ -412,6 +412,8 @@ Partial Public Class frmMainMDI
             tsEditQuickAdd.Enabled = False
             tsFillDown.Enabled = False
             tsFillUp.Enabled = False
+            tsFillRight.Enabled = False
+            tsFillLeft.Enabled = False
             tsEditDuplicateRow.Enabled = False
 
             tsEditFind.Enabled = False
@@ -490,6 +492,7 @@ Partial Public Class frmMainMDI
         Dim br As Brush = New System.Drawing.Drawing2D.LinearGradientBrush(rc, ColorBegin, ColorEnd, Drawing2D.LinearGradientMode.Vertical)
         g.FillRectangle(br, rc)
         br.Dispose()
+        g.Dispose()
         Return bmp
     End Function
 
