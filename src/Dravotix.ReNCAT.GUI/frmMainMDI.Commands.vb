@@ -40,7 +40,7 @@ Partial Public Class frmMainMDI
                             vbTab & "Subtotal4{ForeColor:ControlDarkDark;}" &
                             vbTab & "Subtotal5{BackColor:WhiteSmoke;}" &
                             vbTab & "ErrorCell{BackColor:Info;}" &
-                            "GrayedOut{BackColor:Control;ForeColor:ControlDark;}"
+                            vbTab & "GrayedOut{BackColor:Control;ForeColor:ControlDark;}"
       ' The style strings take their size from My.Settings.StyleFontSize. The fSize parameter only
       ' affects the row height below.
       GlobalVariables.gGridStyleInput = GlobalVariables.gGridStyleInput.Replace("<FSIZE>", CStr(My.Settings.StyleFontSize))
@@ -775,6 +775,7 @@ Partial Public Class frmMainMDI
 
          ' Reset
          msFilePath = ""
+         FileShowProgressDisplay(False)
 
          ' Display ready cursor
          sbMain.Text = "Ready"
@@ -808,7 +809,7 @@ Partial Public Class frmMainMDI
          Catch ex As Exception
             'pass
          End Try
-         MessageBox.Show(Me, String.Format(Message.FileReadOnly, msFilePath), Application.ProductName,
+         MessageBox.Show(Me, sErr, Application.ProductName,
                         MessageBoxButtons.OK, MessageBoxIcon.Warning)
       End If
       CreateNavigationMenus()
