@@ -230,7 +230,8 @@ namespace Dravotix.ANOMLE.HighsSolver
             RunTerminationStatus terminationStatus = HighsToTerminationStatus(resultStatus);
 
             // On failure _varVals is left as it was, so Evaluate still returns the earlier values.
-            if (status == HighsStatus.kError || IndicatesNoResults(terminationStatus))
+            // A run stopped before any feasible solution has an infinite objective and nothing to read.
+            if (status == HighsStatus.kError || IndicatesNoResults(terminationStatus) || double.IsInfinity(_h.getInfo().ObjectiveValue))
             {
                 // If HiGHS result status indicates error, return empty result
                 _hasResults = false;

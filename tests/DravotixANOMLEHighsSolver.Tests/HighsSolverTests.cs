@@ -10,13 +10,13 @@ public class HighsSolverTests
 {
     // Builds the model, sends it through SolverPopulator (every start is the "no value"
     // Double.MaxValue), solves it with HiGHS and reads the values back.
-    static SolverResult Solve(Model model, out Dictionary<DecisionVariable, double> values, double targetGap = 0.0)
+    static SolverResult Solve(Model model, out Dictionary<DecisionVariable, double> values, double targetGap = 0.0, int timeLimit = 60)
     {
         using (var solver = new Dravotix.ANOMLE.HighsSolver.HighsSolver())
         {
             Assert.True(solver.InitializeOptimizationSeries(TextWriter.Null));
             var map = SolverPopulator.PopulateSolver(model, solver);
-            solver.InitializeRun(new PhaseControlParameters { TargetGap = targetGap, TimeLimitSeconds = 60, NumOfCores = 1 });
+            solver.InitializeRun(new PhaseControlParameters { TargetGap = targetGap, TimeLimitSeconds = timeLimit, NumOfCores = 1 });
             var result = solver.Solve();
             values = new Dictionary<DecisionVariable, double>();
             ResultsExtractor.SaveResultsToMap(solver, (Dictionary<DecisionVariable, int>)map, values);
@@ -56,6 +56,22 @@ public class HighsSolverTests
 
         Assert.False(result.HasResults);
         Assert.Equal(RunTerminationStatus.Infeasible, result.TerminationStatus);
+        Assert.Empty(values);
+    }
+
+    [Fact]
+    public void RunStoppedByTheTimeLimitBeforeAnySolutionReportsNoResults()
+    {
+        var model = new Model();
+        var a = model.AddVar("a", DecisionDomain.Integer, 0, 10);
+        var b = model.AddVar("b", DecisionDomain.Integer, 0, 10);
+        model.AddConstraint(3 * a + 5 * b >= 7.5);
+        model.SetObjective(OptimizationSense.Minimize, 4 * a + 7 * b);
+
+        var result = Solve(model, out var values, timeLimit: 0);
+
+        Assert.False(result.HasResults);
+        Assert.Equal(RunTerminationStatus.TimeLimit, result.TerminationStatus);
         Assert.Empty(values);
     }
 
