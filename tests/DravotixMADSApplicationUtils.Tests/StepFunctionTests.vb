@@ -68,6 +68,9 @@ Public Class StepFunctionTests
         ' A need larger than anything available never fits.
         Dim tooBig As New StepFunction(Of Integer, Integer)(0, {Tuple.Create(0, 9), Tuple.Create(1, 0)})
         Assert.Equal(Integer.MaxValue, available.FindMinimumSatisfyingOffset(tooBig))
+        ' Availability that drops below a flat need before any need step fits at no shift.
+        available = New StepFunction(Of Integer, Integer)(5, {Tuple.Create(-5, 0), Tuple.Create(0, 5)})
+        Assert.Equal(Integer.MaxValue, available.FindMinimumSatisfyingOffset(New StepFunction(Of Integer, Integer)(3)))
     End Sub
 
     <Fact>

@@ -254,6 +254,9 @@ Public Module Extensions
             Next
             ' No later availability step covers the need, so a larger offset cannot help.
             If failEndTime = -1 Then Exit While
+            ' Before its first step the need holds its minimum-domain value at every shift, so a
+            ' failure there cannot be moved away either.
+            If Not offsetNeed.StepPoints.Any OrElse offsetNeed.StepPoints(0) > failStartTime Then Exit While
             Dim lastNeedStepBeforeFailure = 0
             ' Finds the latest need step at or before the failure start. The early exit relies on
             ' StepPoints being ascending.
