@@ -389,10 +389,11 @@ Partial Public Class GurobiSolver : Implements ISolver
             Case GRB.Status.INTERRUPTED
                 'The callback records why it told gurobi to abort (target gap reached or an external abort request)
                 Return _callback.ReasonAborted
-            Case GRB.Status.INF_OR_UNBD, GRB.Status.INFEASIBLE
+            Case GRB.Status.INF_OR_UNBD, GRB.Status.INFEASIBLE, GRB.Status.UNBOUNDED
                 Return RunTerminationStatus.Infeasible
             Case Else
-                Return RunTerminationStatus.Optimal
+                'Other limits and numeric trouble prove no optimum
+                Return If(HasResults, RunTerminationStatus.ErrorWithResults, RunTerminationStatus.SolverSetupError)
         End Select
     End Function
 

@@ -19,7 +19,7 @@ namespace Gurobi
 
         public static class Status
         {
-            public const int OPTIMAL = 2, INFEASIBLE = 3, INF_OR_UNBD = 4, TIME_LIMIT = 9, INTERRUPTED = 11;
+            public const int OPTIMAL = 2, INFEASIBLE = 3, INF_OR_UNBD = 4, UNBOUNDED = 5, TIME_LIMIT = 9, INTERRUPTED = 11;
         }
 
         public static class Callback
