@@ -509,7 +509,8 @@ Public Class CbcSolver
             Return New SolverResult With {.TerminationStatus = RunTerminationStatus.Infeasible}
         End If
         result.TerminationStatus = If(status.StartsWith("Stopped on time"), RunTerminationStatus.TimeLimit, RunTerminationStatus.Optimal)
-        result.HasResults = True
+        ' A run stopped before any integer solution lists only the continuous relaxation.
+        result.HasResults = Not status.Contains("no integer solution")
         Return result
     End Function
 

@@ -49,4 +49,27 @@ Public Class CbcSolverTests
         Assert.False(result.HasResults)
         Assert.Equal(RunTerminationStatus.Infeasible, result.TerminationStatus)
     End Sub
+
+    <Fact>
+    Public Sub RunStoppedByTheTimeLimitBeforeAnIntegerSolutionReportsNoResults()
+        ' A market-split model: four equalities over 36 binaries that CBC cannot settle in a second.
+        Dim model As New Model()
+        Dim x = Enumerable.Range(0, 36).Select(Function(j) model.AddVar("x" & j, DecisionDomain.Binary, 0, 1)).ToArray()
+        Dim rnd As New Random(7)
+        For i = 1 To 4
+            Dim coef = x.Select(Function(v) rnd.Next(100)).ToArray()
+            model.AddConstraint(Enumerable.Range(0, 36).Sum(Function(j) coef(j) * x(j)) = coef.Sum() \ 2)
+        Next
+        model.SetObjective(OptimizationSense.Minimize, x.Sum(Function(v) 1 * v))
+
+        Using solver As New CbcSolver()
+            Assert.True(solver.InitializeOptimizationSeries(TextWriter.Null))
+            SolverPopulator.PopulateSolver(model, solver)
+            solver.InitializeRun(New PhaseControlParameters With {.TargetGap = 0.0, .TimeLimitSeconds = 1})
+            Dim result = solver.Solve()
+
+            Assert.False(result.HasResults)
+            Assert.Equal(RunTerminationStatus.TimeLimit, result.TerminationStatus)
+        End Using
+    End Sub
 End Class
