@@ -229,9 +229,11 @@ namespace Dravotix.ANOMLE.HighsSolver
             HighsModelStatus resultStatus = _h.GetModelStatus();
             RunTerminationStatus terminationStatus = HighsToTerminationStatus(resultStatus);
 
+            var solutionInfo = _h.getInfo();
+
             // On failure _varVals is left as it was, so Evaluate still returns the earlier values.
             // A run stopped before any feasible solution has an infinite objective and nothing to read.
-            if (status == HighsStatus.kError || IndicatesNoResults(terminationStatus) || double.IsInfinity(_h.getInfo().ObjectiveValue))
+            if (status == HighsStatus.kError || IndicatesNoResults(terminationStatus) || double.IsInfinity(solutionInfo.ObjectiveValue))
             {
                 // If HiGHS result status indicates error, return empty result
                 _hasResults = false;
@@ -255,7 +257,6 @@ namespace Dravotix.ANOMLE.HighsSolver
                 _varVals.AddRange(newSolution.colvalue);
                 _hasResults = true;
 
-                var solutionInfo = _h.getInfo();
                 double objectiveValue = solutionInfo.ObjectiveValue + _objectiveNumericTerm;
                 // HiGHS reports a relative gap. Whether the bound lies above or below the
                 // objective depends on the sense and on the sign of HiGHS's own objective, the one the gap scales.
